@@ -1,0 +1,9 @@
+using nsoftware.core;
+
+namespace nsoftware.core 
+{
+internal class CmsVersion : ibp41hw {
+	public CmsVersion() {
+	}
+}
+}

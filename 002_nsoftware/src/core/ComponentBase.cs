@@ -1,0 +1,212 @@
+using System;
+using System.Configuration;
+using System.Text;
+
+namespace nsoftware.core
+{
+    // Base for the component classes.
+    internal class ComponentBase : IDisposable {
+        protected static bool runningOnMono;
+
+        // Static data...
+        public static byte[] EmptyBytes = new byte[0];
+        public static char[] EmptyChars = new char[0];
+        public static string Empty = "";
+        public static string CR = "\r";
+        public static string LF = "\n";
+        public static string CRLF = CR + LF;
+        public static string Colon = ":";
+        public static string EmptyValue = "";
+        public static byte[] CRBytes = new byte[] { 13 };
+        public static byte[] LFBytes = new byte[] { 10 };
+        public static byte[] CRLFBytes = new byte[] { 13, 10 };
+        public static byte[] DoubleCRLFBytes = new byte[] { 13, 10, 13, 10 };
+        public static string LineBreak = CRLF;
+        public static byte[] LineBreakBytes = ibp41i.f(LineBreak);
+        public static string PathSeparator = "\\";
+
+        // Security API settings...
+        public static bool UsePlatformSecurityApi = true;
+        public static bool UseFipsCompliantApi = false;
+
+        static ComponentBase()
+        {
+            runningOnMono = false;
+            try {
+                ConfigurationSettings.GetConfig("");
+            }
+            catch (Exception) {
+            }
+            if (Type.GetType("Mono.Runtime") != null) {
+                runningOnMono = true;
+            }
+        }
+
+        public static bool IsMono() {
+            return runningOnMono;
+        }
+
+        public bool flag = false;
+        protected internal ibp41ft charsetSettings = new ibp41ft(false);
+        protected internal ibp41gl lastError = null;
+        protected internal ibp41gl deferredError = null;
+
+        protected internal bool disposed = false;
+        protected internal object syncRoot = null;
+
+        // Constructors...
+        protected internal ComponentBase(object synchronizationObject) {
+            SetSyncRoot(synchronizationObject);
+            SetCharsetMode(GetDefaultCharsetMode());
+        }
+        public object GetSyncRoot() {
+            return syncRoot;
+        }
+        public void SetSyncRoot(object synchronizationObject) {
+            if (synchronizationObject == null) {
+                throw new ibp41gl(202, "Synchronization object cannot be null.");
+            }
+
+            syncRoot = synchronizationObject;
+        }
+        // Charset mode 1 is used when the default code page is 932.
+        protected internal virtual int GetDefaultCharsetMode() {
+            if (Encoding.Default.CodePage == 932) {
+                return 1;
+            } else {
+                return 0;
+            }
+        }
+
+        ~ComponentBase()
+        {
+            Dispose();
+        }
+        // Changes & Notifications...
+        public void Dispose() {
+            try {
+                OnDispose(!disposed);
+            } finally {
+                disposed = true;
+            }
+        }
+
+        // Overridable Methods...
+        public virtual void OnDispose(bool firstTime)
+        {
+        }
+        public virtual void Notify(bool state)
+        {
+        }
+
+        // Modifiers...
+        public virtual void SetCharsetMode(int mode) {
+            charsetSettings.a(mode);
+        }
+        public virtual int GetCharsetMode() {
+            return charsetSettings.a();
+        }
+
+        public virtual void SetCharset(string charset) {
+            charsetSettings.b(charset);
+        }
+        public virtual string GetCharset() {
+            return charsetSettings.b();
+        }
+
+        // Other public methods...
+        public virtual void SetError(Exception error) { 
+            if (error == null) {
+                lastError = null;
+            } else if (lastError == null) {
+                lastError = error is ibp41gl ? (ibp41gl)error : new ibp41gl(error);
+            }
+        }
+
+        protected internal void ThrowPendingErrors() {
+            if (lastError != null) {
+                try {
+                    throw lastError;
+                } finally {
+                    lastError = null;
+                }
+            }
+
+            if (deferredError != null) {
+                try {
+                    throw deferredError;
+                } finally {
+                    deferredError = null;
+                }
+            }
+        }
+        protected internal virtual string ApplyConfig(ConfigSetting setting)
+        {
+            if (setting.NameIs("UsePlatformSecurityAPI")) {
+                if (!setting.IsQuery()) {
+                    UsePlatformSecurityApi = setting.GetBoolValue();
+                } else {
+                    return ComponentBase.Empty + UsePlatformSecurityApi;
+                }
+            }
+            else if (setting.NameIs("UseFIPSCompliantAPI")) {
+                if (!setting.IsQuery()) {
+                    UseFipsCompliantApi = setting.GetBoolValue();
+                } else {
+                    return ComponentBase.Empty + UseFipsCompliantApi;
+                }
+            }
+            else if (setting.NameIs("charset") || setting.NameIs("encoding")) {
+                if (!setting.IsQuery()) {
+                    SetCharset(setting.GetValue());
+                } else {
+                    return GetCharset();
+                }
+            } else if (setting.NameIs("charsetmode")) {
+                if (!setting.IsQuery()) {
+                    SetCharsetMode(setting.GetIntValue());
+                } else {
+                    return ComponentBase.Empty + GetCharsetMode();
+                }
+            } else {
+                throw new ibp41gl(202, "Unknown config property name \"" + setting.GetName() + "\".");
+            }
+            return ComponentBase.Empty;
+        }
+        public string Config(string setting)
+        {
+            return ApplyConfig(new ConfigSetting(setting));
+        }
+
+        public void ReportError(ibp41gl error) {
+            if (error != null) {
+                OnError(error.b(), error.a());
+            } else {
+                OnError(0, "OK");
+            }
+        }
+        public virtual void OnError(int code, string description)
+        {
+        }
+
+        public int StringLength(string text) {
+            return text.Length;
+        }
+        public virtual int CompareStrings(string first, string second) {
+            return first.Equals(second) ? 0 : -1;
+        }
+        public virtual int ComparePrefix(string first, string second, int count) {
+            if (first.Length < count || second.Length < count) return 1;
+            return ibp41i.a(first, 0, count).Equals(ibp41i.a(second, 0, count)) ? 0 : 1;
+        }
+        public int ParseInt(string text)
+        {
+            try {
+                return int.Parse(text);
+            } catch (Exception) {
+                return 0;
+            }
+        }
+
+    }
+}

@@ -1,0 +1,87 @@
+using System;
+
+namespace nsoftware.core
+{
+    // Configuration setting of the form name=value; without a value it is a query.
+    internal class ConfigSetting {
+        private string name;
+        private string value;
+        private bool isQuery;
+        private int index = -1;
+        public ConfigSetting(string text) {
+            int separator, start, end, close;
+            if (text == null || text.Length == 0) return;
+            separator = text.IndexOf("=");
+            isQuery = (separator == -1);
+            if (isQuery) {
+                name = text.Trim();
+            } else {
+                name = ibp41i.a(text, 0, separator).Trim();
+                value = separator < text.Length - 1 ? ibp41i.a(text, separator + 1).Trim() : "";
+                start = value.IndexOf("\"") + 1;
+                end = value.LastIndexOf("\"");
+                if (start > 0 && end < 0) end = value.Length;
+                if (start < 0) start = 0;
+                if (end < 0) end = value.Length;
+                value = ibp41i.a(value, start, end);
+            }
+
+            // Search for an indexer.
+            separator = name.IndexOf("[");
+            if (separator != -1) {
+                close = name.IndexOf("]", separator);
+                if (close < 0) close = name.Length;
+                if (close != separator) index = int.Parse(ibp41i.a(name, separator + 1, close));
+                name = ibp41i.a(name, 0, separator) + (close == name.Length ? "" : ibp41i.a(name, close + 1));
+            }
+        }
+        internal bool IsQuery() {
+            return isQuery;
+        }
+
+        internal bool NameIs(string candidate) {
+            return ibp41i.b(name, candidate);
+        }
+
+        internal string GetName() {
+            return name;
+        }
+
+        internal string GetRawValue() {
+            return value;
+        }
+
+        internal string GetValue() {
+            return value;
+        }
+
+        internal bool GetBoolValue() {
+            if (value.Equals("1") || ibp41i.b(value, "yes") || ibp41i.b(value, "true")) {
+                return true;
+            }
+            else if (value.Equals("0") || ibp41i.b(value, "no") || ibp41i.b(value, "false")) {
+                return false;
+            }
+            else {
+                throw new ibp41gl(202, "Error parsing boolean value \"" + name + "\": [" + value + "]");
+            }
+        }
+        internal int GetIntValue() {
+            string text = value.Trim();
+            try {
+                return text.StartsWith("0x") || text.StartsWith("0X") ?
+                    (int)ibp41i.c(ibp41i.a(text, 2)) : int.Parse(text);
+            } catch (Exception) {
+                throw new ibp41gl(202, "Error parsing integer value \"" + name + "\": [" + text + "]");
+            }
+        }
+        internal long GetLongValue() {
+            try {
+                return value.StartsWith("0x") || value.StartsWith("0X") ?
+                    ibp41i.b(ibp41i.a(value, 2)) : long.Parse(value);
+            } catch (Exception) {
+                throw new ibp41gl(202, "Error parsing long value \"" + name + "\": [" + value + "]");
+            }
+        }
+    }
+}

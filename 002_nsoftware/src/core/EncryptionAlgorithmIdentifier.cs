@@ -1,0 +1,10 @@
+using nsoftware.core.j2cs;
+
+namespace nsoftware.core
+{
+internal class EncryptionAlgorithmIdentifier : ibp41d2  {
+	public EncryptionAlgorithmIdentifier()
+	{
+	}
+}
+}

@@ -1,0 +1,54 @@
+using nsoftware.core.j2cs;
+
+
+namespace nsoftware.core
+{
+/**
+ * ExtendedCertificateOrCertificate ::= CHOICE {
+ *     certificate Certificate,
+ *     extendedCertificate [0] ExtendedCertificate }
+ */
+internal class ExtendedCertificateOrCertificate : ibp41ji
+{
+	internal Certificate certificate = null;
+	internal ExtendedCertificate extendedCertificate = null;
+	public ExtendedCertificateOrCertificate()
+	{
+	}
+
+	public override void dv(ibp41de output)
+	{
+		if (certificate == null && extendedCertificate == null)
+			throw new ibp41gl(226, "None of the choices were specified in ExtendedCertificateOrCertificate.");
+
+		if (certificate != null)
+		{
+			certificate.dv(output);
+		}
+		else
+		{
+			extendedCertificate.dv(output);
+		}
+	}
+
+	public override void dw(ibp41de input)
+	{
+		certificate = null;
+		extendedCertificate = null;
+		if (input.d() == 160)
+		{
+			extendedCertificate = new ExtendedCertificate();
+			extendedCertificate.dw(input);
+		}
+		else if (input.d() == 48)
+		{
+			certificate = new Certificate();
+			certificate.dw(input);
+		}
+		else
+		{
+			throw new ibp41gl(222, "Unrecognized ASN type found in ExtendedCertificateOrCertificate.");
+		}
+	}
+}
+}

@@ -1,0 +1,519 @@
+using System;
+using System.Security.Cryptography;
+using nsoftware.IBizPay;
+using nsoftware.core;
+using nsoftware.core.j2cs;
+namespace nsoftware.core
+{
+internal class HandshakeParameters
+{
+  public short Version;
+  public short CipherSuiteCode;
+  public byte[] ClientRandom;
+  public byte[] ServerRandom;
+  public byte[] SessionId;
+  public byte[] MasterSecret;
+  public ibp41km LocalCertificate;
+  bool hasRsaParameters = false;
+  private static object temporaryKeyLock = new object();
+  private static bool temporaryKeyCreated = false;
+  private static RSAParameters temporaryKey;
+  private RSAParameters rsaParameters;
+  public ibp41gr ExchangeKey;
+  public bool IsClient = true;
+  public bool IsResumed = false;
+  public ibp41d PeerCertificates = new ibp41d();
+  public ibp41fo ServerState = new ibp41fo();
+  public ibp41fo ClientState = new ibp41fo();
+  public bool IsSsl3()
+  {
+    return Version == 768;
+  }
+  
+  public bool IsTls()
+  {
+    return Version >= 769;
+  }
+  
+  public bool IsTls12()
+  {
+    return Version == 771;
+  }
+  
+  public bool ClientCipherActive()
+  {
+    return ClientState.b();
+  }
+  
+  public bool ServerCipherActive()
+  {
+    return ServerState.b();
+  }
+  
+  public void SetRsaParameters(RSAParameters parameters)
+  {
+    rsaParameters = parameters;
+    hasRsaParameters = true;
+  }
+  
+  public int GetKeySize()
+  {
+    if (ExchangeKey != null)
+      return ExchangeKey.f();
+    if (UsesTemporaryRsaKey())
+      return 512;
+    try
+    {
+      RSAParameters parameters = IsClient ? GetRsaPublicKey(GetPeerCertificate())
+         : GetRsaPrivateKey(LocalCertificate);
+      return new ibp41fs(parameters.Modulus).j();
+    }
+    catch (Exception )
+    {
+      return 0;
+    }
+  }
+  
+  public ibp41km GetPeerCertificate()
+  {
+    if (PeerCertificates.c() == 0)
+    {
+      return null;
+    }
+    else
+    {
+      ibp41km certificate = (ibp41km)PeerCertificates.d(0);
+      return certificate;
+    }
+  }
+  
+  public void SetLocalCipherKeys(byte[] key, byte[] iv)
+  {
+    if (IsClient)
+    {
+      ClientState.a(key, iv);
+    }
+    else
+    {
+      ServerState.a(key, iv);
+    }
+  }
+  
+  public void SetRemoteCipherKeys(byte[] key, byte[] iv)
+  {
+    if (IsClient)
+    {
+      ServerState.a(key, iv);
+    }
+    else
+    {
+      ClientState.a(key, iv);
+    }
+  }
+  
+  public void SetMacSecrets(byte[] localSecret, byte[] remoteSecret)
+  {
+    if (IsClient)
+    {
+      ServerState.a(remoteSecret);
+      ClientState.a(localSecret);
+    }
+    else
+    {
+      ServerState.a(localSecret);
+      ClientState.a(remoteSecret);
+    }
+  }
+  
+  public string GetFinishedLabel(bool local)
+  {
+    if (local)
+    {
+      if (IsSsl3())
+      {
+        return IsClient ? TlsUtil.ClientSender : TlsUtil.ServerSender;
+      }
+      else return IsClient ? TlsUtil.ClientFinishedLabel : TlsUtil.ServerFinishedLabel;
+    }
+    if (IsSsl3())
+    {
+      return IsClient ? TlsUtil.ServerSender : TlsUtil.ClientSender;
+    }
+    else return IsClient ? TlsUtil.ServerFinishedLabel : TlsUtil.ClientFinishedLabel;
+  }
+  
+  public ibp41gd CreateSessionInfo()
+  {
+    return new ibp41gd(ClientRandom, ServerRandom);
+  }
+  
+  public void CopyFrom(HandshakeParameters other)
+  {
+    SessionId = other.SessionId;
+    CipherSuiteCode = other.CipherSuiteCode;
+    IsResumed = other.IsResumed;
+    ServerRandom = other.ServerRandom;
+    rsaParameters = other.rsaParameters;
+    hasRsaParameters = other.hasRsaParameters;
+    LocalCertificate = other.LocalCertificate;
+    PeerCertificates = other.PeerCertificates;
+    Version = other.Version;
+    MasterSecret = other.MasterSecret;
+    ClientRandom = other.ClientRandom;
+  }
+  
+  public bool UsesTemporaryRsaKey()
+  {
+    if (ServerState.abf.IsExport())
+    {
+      if (LocalCertificate != null)
+      {
+        try
+        {
+          RSAParameters parameters = GetRsaPrivateKey(LocalCertificate);
+          return new ibp41fs(parameters.Modulus).j() > 512;
+        }
+        catch (CryptographicException )
+        {
+          return true;
+        }
+      }
+      else return true;
+    }
+    else
+      return false;
+  }
+  
+  public static RSAParameters GetTemporaryRsaKey()
+  {
+    if (!temporaryKeyCreated)
+    {
+      lock (temporaryKeyLock)
+      {
+        if (!temporaryKeyCreated)
+        {
+          RSA rsa = (RSA)ibp41jc.a("RSA", ibp41d4.r);
+          ibp41jc.a(rsa, 512);
+          temporaryKey = rsa.ExportParameters(true);
+          temporaryKeyCreated = true;
+        }
+      }
+    }
+    return temporaryKey;
+  }
+  
+  public byte[] Prf(byte[] secret, string label, byte[] seed, int length)
+  {
+    byte[] labelAndSeed = seed;
+    if (label.Length > 0)
+    {
+      labelAndSeed = TlsUtil.Concat(ibp41i.e(label), seed);
+    }
+    if (IsSsl3())
+    {
+      return Ssl3Prf(secret, labelAndSeed, length);
+    }
+    else if (IsTls12())
+    {
+      throw new ibp41gl(278, "TLS 1.2 Not supported yet");
+    }
+    return TlsPrf
+(secret, labelAndSeed, length);
+  }
+  
+  public byte[] TlsPrf(byte[] secret, byte[] seed, int length)
+  {
+    int secretLength = secret.Length;
+    int half = (int)Math.Ceiling(secretLength / 2.0);
+    byte[] firstHalf = new byte[half];
+    byte[] secondHalf = new byte[half];
+    ibp41o.a(secret, 0, firstHalf, 0, half);
+    ibp41o.a(secret, secretLength - half, secondHalf, 0, half);
+    HMAC md5 = new HMACMD5(firstHalf);
+    HMAC sha1 = new HMACSHA1(secondHalf);
+    byte[] md5Output = this.PHash(md5, seed, length);
+    byte[] sha1Output = this.PHash(sha1, seed, length);
+    byte[] result = new byte[md5Output.Length];
+    for (int i = 0; i < result.Length; i++)
+    {
+      result[i] = (byte)(md5Output[i] ^ sha1Output[i]);
+    }
+    return result;
+  }
+  
+  public byte[] Ssl3Prf(byte[] secret, byte[] seed, int length)
+  {
+    HashAlgorithm md5 = HashAlgorithm.Create("MD5");
+    HashAlgorithm sha1 = HashAlgorithm.Create("SHA1");
+    byte letter = (byte)'A';
+    byte[] result = new byte[length];
+    byte[] prefix = new byte[100];
+    int prefixLength = 1;
+    int remaining = result.Length;
+    int offset = 0;
+    while (remaining > 0)
+    {
+      for (int i = 0; i < prefixLength; i++)
+      {
+        prefix[i] = letter;
+      }
+      sha1.Initialize();
+      sha1.TransformBlock(prefix, 0, prefixLength, prefix, 0);
+      sha1.TransformBlock(secret, 0, secret.Length, secret, 0);
+      sha1.TransformFinalBlock(seed, 0, seed.Length);
+      byte[] inner = ibp41jc.a(sha1);
+      md5.Initialize();
+      md5.TransformBlock(secret, 0, secret.Length, secret, 0);
+      md5.TransformFinalBlock(inner, 0, inner.Length);
+      byte[] block = ibp41jc.a(md5);
+      ibp41o.a(block, 0, result, offset, block.Length);
+      remaining -= block.Length;
+      offset += block.Length;
+      prefixLength += 1;
+      letter += 1;
+    }
+    return result;
+  }
+  
+  public byte[] PHash(HMAC hmac, byte[] seed, int length)
+  {
+    byte[] result = new byte[length];
+    byte[] current = seed;
+    int hashSize = hmac.HashSize / 8;
+    byte[] buffer = new byte[hashSize + seed.Length];
+    ibp41o.a(seed, 0, buffer, hashSize, seed.Length);
+    int remaining = length;
+    int offset = 0;
+    while (remaining > 0)
+    {
+      byte[] next = hmac.ComputeHash(current);
+      ibp41o.a(next, 0, buffer, 0, next.Length);
+      byte[] block = hmac.ComputeHash(buffer);
+      int count = Math.Min(block.Length, remaining);
+      ibp41o.a(block, 0, result, offset, count);
+      offset += count;
+      remaining -= count;
+      current = next;
+    }
+    return result;
+  }
+  
+  public void WriteEncryptedPreMaster(byte[] preMaster, ibp41iy writer)
+  {
+    ibp41km certificate = GetPeerCertificate();
+    byte[] encrypted = null;
+    if (certificate.t() == 1)
+    {
+      encrypted = ibp41jc.a(GetRsaPublicKey(certificate), preMaster, ibp41d4.r);
+      int length = encrypted.Length;
+      if ((encrypted.Length & 1) != 0)
+        length -= 1;
+      if (IsTls())
+      {
+        writer.f(length);
+      }
+      writer.a(encrypted, encrypted.Length - length, length);
+    }
+    else
+    {
+      throw new ibp41gl
+(278, "Public Key Encryption only supported with RSA certificates"
+);
+    }
+  }
+  
+  public byte[] DecryptPreMaster(byte[] encrypted)
+  {
+    ibp41km certificate = LocalCertificate;
+    if (certificate.t() == 1)
+    {
+      RSAParameters parameters = UsesTemporaryRsaKey
+() ? GetTemporaryRsaKey() : GetRsaPrivateKey
+(certificate);
+      return StripLeadingZero
+(ibp41jc.a(parameters, encrypted, false, ibp41d4.r));
+    }
+    else
+    {
+      throw new ibp41gl
+(278, "Public Key Encryption only supported with RSA certificates"
+);
+    }
+  }
+  
+  public bool VerifyPeerSignature(byte[] data, byte[] signature)
+  {
+    ibp41km certificate = GetPeerCertificate();
+    return this.VerifySignature(certificate, data, signature);
+  }
+  
+  public bool VerifySignature(ibp41km certificate, byte[] data, byte[] signature)
+  {
+    if (certificate.t() == 1)
+    {
+      return ibp41jc.a(GetRsaPublicKey(certificate), signature, data, "MD5SHA1", ibp41d4.r);
+    }
+    ibp41de decoder = new ibp41de(signature);
+    decoder.q();
+    byte[] rawSignature = TlsUtil.Concat(ToBytes
+(decoder.c()), ToBytes(decoder.c()));
+    return ibp41jc.a(this.GetDsaPublicKey(certificate), rawSignature, data, "SHA1", ibp41d4.r);
+  }
+  
+  public byte[] Sign(byte[] data)
+  {
+    ibp41km certificate = LocalCertificate;
+    if (certificate.t() == 1)
+    {
+      return StripLeadingZero
+(ibp41jc.a(GetRsaPrivateKey(certificate), data, "MD5SHA1", ibp41d4.r));
+    }
+    else
+    {
+      byte[] rawSignature = ibp41jc.a(GetDsaPrivateKey(certificate), data, "SHA1", ibp41d4.r);
+      byte[] r = new byte[20];
+      byte[] s = new byte[rawSignature.Length - r.Length];
+      ibp41o.a(rawSignature, 0, r, 0, r.Length);
+      ibp41o.a(rawSignature, r.Length, s, 0, s.Length);
+      ibp41de encoder = new ibp41de();
+      encoder.u();
+      encoder.b(r, 2);
+      encoder.b(s, 2);
+      return encoder.i();
+    }
+  }
+  
+  public static byte[] StripLeadingZero(byte[] data)
+  {
+    if (data[0] == 0)
+    {
+      byte[] result = new byte[data.Length - 1];
+      ibp41o.a(data, 1, result, 0, result.Length);
+      return result;
+    }
+    else
+      return data;
+  }
+  private RSAParameters GetRsaPrivateKey(ibp41km certificate)
+  {
+    if (certificate == null)
+      throw new ibp41gl
+(278, "Have no Certificate to get private keys from");
+    RSAParameters parameters = default(RSAParameters);
+    ibp41eh key = (ibp41eh)
+certificate.e();
+    parameters.Modulus = this.ToBytes
+(key.bk());
+    parameters.D = this.ToBytes(key.bj
+());
+    if (key is ibp41j8)
+    {
+      ibp41j8 fullKey = (ibp41j8)
+key;
+      parameters.Exponent = this.ToBytes
+(fullKey.bd());
+      parameters.P = this.ToBytes(fullKey.be
+());
+      parameters.Q = this.ToBytes(fullKey.bf());
+      parameters.DP = this.ToBytes(fullKey.bg());
+      parameters.DQ = this.ToBytes(fullKey.bh());
+      parameters.InverseQ = this.ToBytes(fullKey.bi());
+    }
+    return parameters;
+  }
+  
+  private RSAParameters GetRsaPublicKey(ibp41km certificate)
+  {
+    if (certificate != null && certificate.t() == 1)
+    {
+      if (hasRsaParameters)
+      {
+        return rsaParameters;
+      }
+      ibp41hz key = (ibp41hz)
+certificate.b();
+      RSAParameters parameters = default(RSAParameters);
+      if (key != null)
+      {
+        parameters.Modulus = this.ToBytes
+(key.bk());
+        parameters.Exponent = this.ToBytes
+(key.a());
+      }
+      return parameters;
+    }
+    else
+      throw new ibp41gl(278, "No RSA Public Key Available");
+  }
+  
+  private DSAParameters GetDsaPrivateKey(ibp41km certificate)
+  {
+    if (certificate == null)
+    {
+      throw new ibp41gl
+(278, "Have no Certificate to get private keys from");
+    }
+    ibp41be key = (ibp41be)
+certificate.e();
+    DSAParameters parameters = default(DSAParameters);
+    ibp41fk domain = null;
+    if (key != null)
+    {
+      parameters.X = this.ToBytes
+(key.cn());
+      domain = key.c1();
+    }
+    if (domain != null)
+    {
+      parameters.P = this.ToBytes
+(domain.cx());
+      parameters.G = this.ToBytes
+(domain.cz());
+      parameters.Q = this.ToBytes
+(domain.cy());
+    }
+    return parameters;
+  }
+  
+  private DSAParameters GetDsaPublicKey(ibp41km certificate)
+  {
+    if (certificate != null && certificate.t() == 2)
+    {
+      ibp41kp key = (ibp41kp)
+certificate.b();
+      if (key != null)
+      {
+        DSAParameters parameters = default(DSAParameters);
+        ibp41fk domain = null;
+        if (key != null)
+        {
+          parameters.Y = this.ToBytes
+(key.c0());
+          domain = key.c1();
+        }
+        if (domain != null)
+        {
+          parameters.P = this.ToBytes
+(domain.cx());
+          parameters.G = this.ToBytes
+(domain.cz());
+          parameters.Q = this.ToBytes
+(domain.cy());
+        }
+        return parameters;
+      }
+    }
+    throw new ibp41gl
+(278, "No DSA Public Key Available");
+  }
+  
+  private byte[] ToBytes(ibp41fs value)
+  {
+    if (value == null)
+    {
+      return null;
+    }
+    else return value.l();
+  }
+}
+}

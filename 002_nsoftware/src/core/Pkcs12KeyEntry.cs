@@ -1,0 +1,15 @@
+using System;
+
+/****************************************************************
+ * Internal PKCS#12 Representation
+ */
+
+namespace nsoftware.core 
+{
+internal class Pkcs12KeyEntry 
+{
+	internal String localKeyId = ibp41d4.hx;
+	internal String friendlyName = ibp41d4.hx;
+	internal ibp41g9 keyBag = null;
+}
+}

@@ -1,0 +1,20 @@
+using nsoftware.core.j2cs;
+
+
+namespace nsoftware.core
+{
+/**
+ * The AlgorithmIdentifier object.
+ * <pre>
+ *  AlgorithmIdentifier ::= SEQUENCE {
+ *                              algorithm OBJECT IDENTIFIER,
+ *                              parameters ANY DEFINED BY algorithm OPTIONAL }
+ * </pre>
+ */
+internal class PrivateKeyAlgorithmIdentifier : ibp41d2 
+{
+	public PrivateKeyAlgorithmIdentifier() 
+	{
+	}
+}
+}

@@ -1,0 +1,79 @@
+using System;
+using nsoftware.core.j2cs;
+
+
+namespace nsoftware.core
+{
+/**
+ * the SafeBag object
+ * <pre>
+ *      SafeBag ::= Sequence {
+ *                      bagId BagId,
+ *                      bagValue [0] EXPLICIT ANY DEFINED BY bagId,
+ *                      bagAttributes Set SET OF Attributes OPTIONAL
+ *      }
+ * </pre>
+ */
+internal class SafeBag : ibp41g2 
+{
+	internal BagId bagId = new BagId();
+	internal ibp41ih bagValue = new ibp41ih(160);
+	internal ibp41ip bagAttributes = new ibp41ip();
+	public SafeBag()
+	{
+		ug = 48;
+	}
+	
+	public override void dv(ibp41de output)
+	{
+		ibp41de body = new ibp41de();
+		bagId.dv(body);
+		bagValue.dv(body);
+		if (bagAttributes.b())
+		{
+			bagAttributes.a(49);
+			bagAttributes.dv(body);
+		}
+		body.b(ug);
+		output.a(body.i(), body.m(), body.r(), body.o());
+    }
+	public override void dw(ibp41de input)
+	{
+		ibp41de body = input.x();
+		c(body);
+		bagId.dw(body);
+		ibp41gl error = null;
+		bool mismatch = !bagId.a.Equals(ibp41a5.ab);
+		if (!mismatch)
+		{
+			bagValue.a(body, new ibp41g9());
+		}
+		else
+		{
+			mismatch = !bagId.a.Equals(ibp41a5.ac);
+			if (!mismatch)
+			{
+				bagValue.a(body, new ibp41q());
+			}
+			else
+			{
+				error = new ibp41gl(224, "Unrecognized Content-Type object identifier " + bagId.a);
+			}
+		}
+
+		bool absent = !(body.d() == 49);
+		if (!absent)
+		{
+			bagAttributes.a(true);
+			bagAttributes.dw(body);
+		}
+		else
+		{
+			bagAttributes.a(false);
+		}
+		body.z();
+		absent = error == null;
+		if (!absent) throw error;
+	}
+}
+}

@@ -1,0 +1,311 @@
+namespace nsoftware.core {
+	using System;
+	using System.Security.Cryptography;
+
+	internal class ThreeDSecureSignatureVerifier {
+		private static bool VerifySignature(ibp41a certificate, byte[] signatureValue, byte[] digest) {
+			if ((certificate == null) || (signatureValue == null) || (digest == null))
+				return false;
+
+			try {
+				ibp41kg publicKey = (ibp41kg)(object)(certificate.a.g.c);
+				byte[] decrypted = ibp41k1.a(signatureValue, publicKey.a.a, publicKey.b.a);
+				ibp41h6 digestInfo = new ibp41h6();
+				digestInfo.a(decrypted);
+				byte[] signedDigest = digestInfo.b.a;
+
+				return ibp41lm.a(digest, signedDigest);
+			} catch (ibp41gl) {
+				return false;
+			}
+		}
+		private static bool VerifyCertificate(ibp41a certificate, ibp41a issuer) {
+			if ((certificate == null) || (issuer == null))
+				return false;
+
+			try {
+				string keyAlgorithm = "";
+				string hashAlgorithm = "";
+
+				if (certificate.b.a.a.Equals(ibp41a5.e)) {
+					keyAlgorithm = "rsa";
+					hashAlgorithm = "md5";
+				} else if (certificate.b.a.a.Equals(ibp41a5.d)) {
+					keyAlgorithm = "rsa";
+					hashAlgorithm = "md2";
+				} else if (certificate.b.a.a.Equals(ibp41a5.f)) {
+					keyAlgorithm = "rsa";
+					hashAlgorithm = "sha1";
+				} else
+					return false;
+
+				ibp41kg issuerKey = (ibp41kg)(object)(issuer.a.g.c);
+				byte[] decrypted = null;
+				byte[] computedDigest = null;
+
+				if (keyAlgorithm.Equals("rsa")) {
+					decrypted = ibp41k1.a(certificate.c.a, issuerKey.a.a, issuerKey.b.a);
+				}
+
+				if (hashAlgorithm.Equals("md5")) {
+					computedDigest = ibp41gt.c(certificate.a.a());
+				} else if (hashAlgorithm.Equals("md2")) {
+					computedDigest = ibp41gt.b(certificate.a.a());
+				} else if (hashAlgorithm.Equals("sha1")) {
+					computedDigest = ibp41gt.a(certificate.a.a());
+				}
+
+				ibp41h6 digestInfo = new ibp41h6();
+				digestInfo.a(decrypted);
+				byte[] signedDigest = digestInfo.b.a;
+
+				return ibp41lm.a(computedDigest, signedDigest);
+			} catch (ibp41gl) {
+				return false;
+			}
+		}
+		public static void Verify(SignedInfoXmlParser parser, nsoftware.core.j2cs.ibp41d rootCertificates, ref byte[] signingCertificate, bool skipDateCheck) {
+			byte[] signatureValue;
+			byte[] messageDigest;
+			byte[] computedDigest;
+			byte[] signedInfoBytes;
+			byte[] signedInfoDigest;
+			ibp41a certificate = null;
+			string xmldsigNamespace = "http://www.w3.org/2000/09/xmldsig#";
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignatureValue");
+				signatureValue = ibp41i.g(ibp41i.f(parser.t()));
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find signature value");
+			}
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestValue");
+				messageDigest = ibp41i.g(ibp41i.f(parser.t()));
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find message digest");
+			}
+
+			try {
+				parser.j("/ThreeDSecure/Message/PARes");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find PARes element.");
+			}
+
+			byte[] paresBytes = ibp41i.f(parser.p());
+
+			try {
+				computedDigest = ibp41gt.a(paresBytes);
+			} catch (Exception) {
+				throw new ibp41gl(535, "cannot compute hash");
+			}
+
+			if (computedDigest.Length != messageDigest.Length)
+				throw new ibp41gl(535, "digest length mismatch");
+
+			for (int index = 0; index < computedDigest.Length; index++) {
+				if (computedDigest[index] != messageDigest[index])
+					throw new ibp41gl(535, "digest value mismatch");
+			}
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find Signature");
+			}
+
+			if ((parser.o() == null) || (parser.o().Length == 0))
+				throw new ibp41gl(535, "cannot find Signature namespace");
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "unknown Signature namespace");
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find SignedInfo");
+			}
+
+			if ((parser.o() == null) || (parser.o().Length == 0))
+				throw new ibp41gl(535, "cannot find SignedInfo namespace");
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "invalid SignedInfo namespace");
+
+			signedInfoBytes = parser.signedInfoText.c();
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/CanonicalizationMethod");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find CanonicalizationMethod");
+			}
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "invalid CanonicalizationMethod namespace");
+
+			if (parser.AttributeCount() != 1)
+				throw new ibp41gl(535, "invalid CanonicalizationMethod syntax");
+
+			if (!parser.AttributeName(0).Equals("Algorithm"))
+				throw new ibp41gl(535, "missing CanonicalizationMethod Algorithm");
+
+			if (!parser.AttributeValue(0).Equals("http://www.w3.org/TR/2001/REC-xml-c14n-20010315"))
+				throw new ibp41gl(535, "bad CanonicalizationMethod Algorithm");
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/SignatureMethod");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find SignatureMethod");
+			}
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "invalid SignatureMethod namespace");
+
+			if (parser.AttributeCount() != 1)
+				throw new ibp41gl(535, "invalid SignatureMethod syntax");
+
+			if (!parser.AttributeName(0).Equals("Algorithm"))
+				throw new ibp41gl(535, "missing SignatureMethod Algorithm");
+
+			if (!parser.AttributeValue(0).Equals("http://www.w3.org/2000/09/xmldsig#rsa-sha1"))
+				throw new ibp41gl(535, "bad SignatureMethod Algorithm");
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find SignedInfo Reference");
+			}
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "invalid Reference namespace");
+
+			if (parser.AttributeCount() != 1)
+				throw new ibp41gl(535, "invalid SignedInfo Reference syntax");
+
+			if (!parser.AttributeName(0).Equals("URI"))
+				throw new ibp41gl(535, "missing Reference URI");
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestMethod");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find Digest Method");
+			}
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "invalid DigestMethod namespace");
+
+			if (parser.AttributeCount() != 1)
+				throw new ibp41gl(535, "invalid DigestMethod syntax");
+
+			if (!parser.AttributeName(0).Equals("Algorithm"))
+				throw new ibp41gl(535, "missing DigestMethod Algorithm");
+
+			if (!parser.AttributeValue(0).Equals("http://www.w3.org/2000/09/xmldsig#sha1"))
+				throw new ibp41gl(535, "bad SignatureMethod Algorithm");
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestValue");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find SignedInfo DigestValue");
+			}
+
+			if (!parser.o().Equals(xmldsigNamespace))
+				throw new ibp41gl(535, "invalid DigestValue namespace");
+
+			if (parser.AttributeCount() != 0)
+				throw new ibp41gl(535, "invalid SignedInfo DigestValue syntax");
+
+			try {
+				signedInfoDigest = ibp41gt.a(signedInfoBytes);
+			} catch (Exception) {
+				throw new ibp41gl(535, "cannot compute hash [2]");
+			}
+
+			try {
+				parser.j("/ThreeDSecure/Message/Signature/KeyInfo/X509Data");
+			} catch (ibp41gl) {
+				throw new ibp41gl(535, "cannot find signing x509 data");
+			}
+
+			int childCount = parser.m();
+			bool verified = false;
+
+			for (int index = 1; index <= childCount; index++) {
+				try {
+					parser.j("/ThreeDSecure/Message/Signature/KeyInfo/X509Data/[" + index + "]");
+				} catch (ibp41gl) {
+					throw new ibp41gl(535, "cannot find signing certificate");
+				}
+
+				if (!parser.u().Equals("X509Certificate"))
+					continue;
+
+				signingCertificate = StripWhitespace(ibp41i.e(parser.t()));
+				certificate = new ibp41a();
+
+				try {
+					certificate.a(ibp41i.d(ibp41i.g(signingCertificate)));
+				} catch (Exception) {
+					throw new ibp41gl(535, "cannot decode signing certificate");
+				}
+
+				if (VerifySignature(certificate, signatureValue, signedInfoDigest)) {
+					verified = true;
+					break;
+				}
+			}
+
+			if (!verified) {
+				throw new ibp41gl(535, "invalid signature");
+			}
+
+			ibp41d9 certificateStore = new ibp41d9(null, new Object());
+			certificateStore.a(new ibp41km(ibp41i.d(ibp41i.g(signingCertificate))));
+
+			if (!skipDateCheck) {
+				int validity = certificateStore.j().aa();
+
+				if (validity > 0)
+					throw new ibp41gl(535, "the signing certificate has expired");
+
+				if (validity < 0)
+					throw new ibp41gl(535, "the signing certificate is not yet valid");
+			}
+
+			if ((rootCertificates == null) || (rootCertificates.c() == 0) || (rootCertificates.b(0) == null)) {
+				throw new ibp41gl(535, "no CA certificate(s) specified (RootCertificate property)");
+			}
+
+			for (int index = 0; index < rootCertificates.c(); index++) {
+				byte[] rootCertificate = (byte[])(rootCertificates.b(index));
+
+				if ((rootCertificate == null) || (rootCertificate.Length == 0))
+					break;
+
+				ibp41a root = new ibp41a();
+
+				try {
+					root.a(ibp41i.d(ibp41i.g(rootCertificate)));
+
+					if (VerifyCertificate(certificate, root))
+						return;
+				} catch (Exception) {
+					// an unreadable root certificate is skipped
+				}
+			}
+
+			throw new ibp41gl(535, "the signing certificate could not be verified");
+		}
+		public static byte[] StripWhitespace(byte[] data) {
+			ibp41hy result = new ibp41hy();
+
+			for (int index = 0; index < data.Length; index++) {
+				if ((data[index] != 32) && (data[index] != 10) && (data[index] != 13) && (data[index] != 9))
+					result.a(data[index]);
+			}
+
+			return result.f();
+		}
+	}
+}

@@ -1,0 +1,243 @@
+using System;
+using System.Runtime;
+using System.Runtime.CompilerServices;
+using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
+using nsoftware.Sys.Internal.Public;
+
+namespace nsoftware.core
+{
+#pragma warning disable CS1591
+
+	delegate Object ObjectHandler(Object param);
+
+	interface IDataReceiver {
+		int Read(byte[] buffer, int offset, int count);
+		void Write(byte[] buffer, int offset, int count, int flags, int position);
+		void Write(byte[] data);
+		void SetListener(ibp41gl listener);
+		void Begin();
+		void End();
+		void Abort();
+	}
+
+	interface IResultCallback {
+		void Notify(int code);
+		void Notify(int code, string text, byte[] data);
+	}
+
+	interface ICompositeValueSource : IValueGroupSource, ibp41j6 {
+
+		ibp41fs GetCompositeValue();
+	} // ICompositeValueSource
+
+	interface IItemStore {
+
+		ibp41km[] ListItems();
+		ibp41k7 OpenItem(string name, byte[] data);
+		ibp41km[] FindItems(string filter);
+		IntPtr GetHandle();
+		string GetValue(string name, string defaultValue);
+		bool Contains(string name);
+		string Resolve(string name);
+		ibp41j6 CreateEntry(string name, string value);
+		string Describe(string name, byte[] data);
+		ibp41lg CreateFromData(string name, byte[] data);
+		void Import(int format, byte[] data, string options);
+		int GetCount();
+		void SetHandle(IntPtr handle);
+	}
+
+	interface IClientEvents {
+		void OnMessage(int code, string text);
+		void OnMessage(string name, int code, string text);
+		void OnWarning(int code, string text);
+		void OnCode(int code);
+		void OnStatus(int code, string text);
+		void OnPair(string name, string value);
+		void OnQuery(String name, Boolean[] result);
+		void OnRecord(string first, string second, string third, string fourth, string fifth, bool flag);
+		void OnWarning(string name, int code, string text);
+		void OnComplete(int code);
+		void OnTransfer(int direction, long total, int percent, byte[] data);
+	}
+
+	interface ISecureEvents {
+		void OnNotice(string text);
+		void OnValidate(byte[] data, string subject, string issuer, string status, bool[] accept);
+	}
+
+	interface IContentHandler {
+
+		void HandleBytes(byte[] data);
+		void HandleText(string text);
+		void HandleOpen(string space, string name, string fullName, bool flag);
+		void HandleLine(string text);
+		void HandleMessage(int code, string text);
+		void HandleList(string name, string[] values);
+		void HandleSection(string text);
+		void HandleInstruction(string text);
+		void HandleComment(string text);
+		void HandlePair(string name, string value);
+		void HandleClose(string space, string name, string fullName, bool flag);
+		void HandleAttribute(string name, string value);
+	}
+
+	interface IMessageHandler {
+		void HandleMessage(int code, string text);
+	}
+
+	interface IEntryValueSource : ibp41j6, IValueSource {
+
+		ibp41fs GetEntryValue();
+	} // IEntryValueSource
+
+	interface ISessionEvents {
+
+		void OnMessage(int code, string text);
+		void OnMessage(string name, int code, string text);
+		void OnWarning(int code, string text);
+		void OnPair(string name, string value);
+		void OnQuery(string name, bool[] result);
+		void OnRecord(string first, string second, string third, string fourth, string fifth, bool flag);
+		void OnCode(int code);
+		void OnTransfer(int direction, long total, int percent, byte[] data);
+		void OnComplete(int code);
+		void OnStatus(int code, string text);
+	}
+
+	interface IMessageSecureEvents : ISecureEvents {
+		void OnMessage(int code, string text);
+	}
+
+	interface ITransferEvents {
+		void OnBlock(byte[] data, string first, string second, string third, int start, int end);
+		void OnItem(byte[] data, string first, string second, string third, bool flag);
+		void OnMessage(int code, string text);
+		void OnText(string text);
+	}
+
+	interface IStatusSink {
+		void SetStatus(int code);
+	}
+
+	interface IValueGroup {
+
+		ibp41fs GetFirst();
+		ibp41fs GetSecond();
+		ibp41fs GetThird();
+	}
+
+	interface IByteSource {
+
+		byte[] GetBytes();
+	}
+
+	interface IRequestChannel {
+
+		void Write(byte[] buffer, int offset, int count);
+		void Write(byte[] buffer, int offset, int count, int flags);
+		Object GetState();
+		void SetDataReceiver(IDataReceiver pfuncAddData);
+		void SetAddress(string address);
+		void SetOption(string option);
+		void SetEnabled(bool enabled);
+		void SetItem(ibp41km item);
+		void SetState(Object state);
+		void SetTimeout(int timeout);
+		void SetHttpCallback(ibp41gb httpCallback);
+		void SetSecureCallback(ISecureEvents sastCallback);
+		void Reset();
+	}
+
+	interface IStreamControl {
+
+		void SetActive(bool active);
+		void Send(byte[] buffer, int offset, int count);
+		void SetLimit(int limit);
+		void Open();
+		void Close();
+	}
+
+	interface IBufferedSink {
+		void Append(byte[] buffer, int offset, int count);
+		byte[] ToArray();
+		long GetLength();
+	}
+
+	interface IKeyedValueSource : ibp41lg, IValueSource {
+
+		ibp41fs GetKeyedValue();
+	} // IKeyedValueSource
+
+	interface IDataEvents {
+		void OnMessage(int code, string text);
+		void OnMessage(string name, int code, string text);
+		void OnData(byte[] data, bool last);
+		void OnWarning(int code, string text);
+		void OnStatus(int code, string text);
+		void OnReset();
+	}
+	
+	interface IExtendedValueSource : IEntryValueSource {
+
+		ibp41fs GetFirstValue();
+		ibp41fs GetSecondValue();
+		ibp41fs GetThirdValue();
+		ibp41fs GetFourthValue();
+		ibp41fs GetFifthValue();
+		ibp41fs GetSixthValue();
+	} // IExtendedValueSource
+
+	interface IByteWriter {
+		void Write(byte[] buffer, int offset, int count);
+	}
+
+	interface IStringListSource {
+		String[] GetItems();
+		bool HasItems();
+	}
+
+	interface IConnectionSettings {
+		void SetName(string name);
+		String GetName();
+		void SetFirstValue(int value);
+		int GetFirstValue();
+		void SetSecondValue(int value);
+		int GetSecondValue();
+		void SetThirdValue(int value);
+		int GetThirdValue();
+		bool IsFirstFlagSet();
+		bool IsSecondFlagSet();
+		bool IsThirdFlagSet();
+		void SetItem(ibp41km item);
+		ibp41km GetItem();
+	}
+
+	interface IValueGroupSource {
+
+		IValueGroup GetValueGroup();
+	} // IValueGroupSource
+
+	interface IRawDataEvents : ISecureEvents {
+		void OnIncoming(byte[] data);
+		void OnOutgoing(byte[] data);
+		void OnEntry(string first, string second, string third);
+	}
+
+	interface IGroupedValueSource : IValueGroupSource, ibp41lg {
+
+		ibp41fs GetGroupedValue();
+	} // IGroupedValueSource
+
+	interface IValueSource {
+
+		ibp41fs GetValue();
+	} // IValueSource
+
+	interface INameSource {
+		string GetName();
+	}
+
+#pragma warning restore CS1591
+} // nsoftware.core

@@ -1,0 +1,11 @@
+namespace nsoftware.core
+{
+	internal class ibp41bt
+	{
+		internal string a = ibp41d4.hx;
+		internal ibp41ix b = null;
+		public ibp41bt()
+		{
+		}
+	}
+}

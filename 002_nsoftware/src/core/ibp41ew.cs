@@ -1,0 +1,29 @@
+namespace nsoftware.core{using System;
+
+/** Named binary value. */
+class ibp41ew : System.ICloneable {
+	private string name = "";
+	private byte[] value = new byte[0];
+
+	public ibp41ew(string name, byte[] value) {
+		this.name = name;
+		this.value = value;
+	}
+		
+	public string getName() {
+		return name;
+	}
+		
+	public byte[] getValue() {
+		return value;
+	}
+
+	public void setValue(byte[] value) {
+		this.value = ibp41i.h(value);
+	}
+		
+	public object Clone() {
+		return MemberwiseClone();
+	}
+}
+}

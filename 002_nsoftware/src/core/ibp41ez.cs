@@ -1,0 +1,20 @@
+using System;
+namespace nsoftware.core{
+	///<summary>
+	/// Internal socket callback helper class.
+	///</summary>
+	internal class ibp41ez : ibp41kh {
+		public ibp41ez(ibp41gf owner, System.Net.Sockets.Socket s, Object value) : base(owner, s, value) {
+			this.owner = owner;
+		}
+		public override void ak(ibp41gl e) { owner.f(e); }
+		public override void al(ibp41gl e) { owner.d(e); }
+		public override void am(byte[] e, bool a) { owner.d(e, a); }
+		public override void an(ibp41gl e) { owner.b(e); }
+		public override void ao() { owner.cy(); }
+		public override void ap(int e, byte[] a) { owner.bv(e, a); }
+
+		ibp41gf owner;
+	}
+
+}

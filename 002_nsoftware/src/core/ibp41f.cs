@@ -1,0 +1,71 @@
+using System;
+using nsoftware.core.j2cs;
+
+namespace nsoftware.core {
+  internal class ibp41f {
+    private string domain;
+    private string expires;
+    private string name;
+    private string path;
+    private bool secure;
+    private string value;
+    public static ibp41f a(string text) {
+      nsoftware.core.j2cs.ibp41d attributes = ibp41jz.a(text);
+      if (attributes.c() > 0) {
+        ibp41jz first = (ibp41jz) attributes.b(0);
+        string cookieName = first.b();
+        string cookieValue = first.a();
+        string cookieExpires = ibp41jz.a(attributes, "expires");
+        string cookieDomain = ibp41jz.a(attributes, "domain");
+        string cookiePath = ibp41jz.a(attributes, "path");
+        bool cookieSecure = ibp41jz.b(attributes, "secure");
+        return new ibp41f(cookieName, cookieValue, cookieExpires, cookieDomain, cookiePath, cookieSecure);
+      }
+      return null;
+    }
+    public ibp41f() : this("", "", "", "", "", false) {
+    }
+    public ibp41f(string cookieName, string cookieValue, string cookieExpires, string cookieDomain, string cookiePath, bool cookieSecure) {
+      name = cookieName;
+      value = cookieValue;
+      expires = cookieExpires;
+      domain = cookieDomain;
+      path = cookiePath;
+      secure = cookieSecure;
+    }
+    public string e() {
+      return name;
+    }
+    public string a() {
+      return value;
+    }
+    public string b() {
+      return expires;
+    }
+    public string f() {
+      return domain;
+    }
+    public string c() {
+      return path;
+    }
+    public bool d() {
+      return secure;
+    }
+    public override bool Equals(object o) {
+      if (o is string) {
+        return name.Equals(o);
+      }
+      if (o is ibp41f) {
+        ibp41f other = (ibp41f) o;
+        return name.Equals(other.name) && domain.Equals(other.domain) && path.Equals(other.path);
+      }
+      return base.Equals(o);
+    }
+    public override int GetHashCode() {
+      return base.GetHashCode();
+    }
+    public override string ToString() {
+      return name + "=" + value;
+    }
+  }
+}

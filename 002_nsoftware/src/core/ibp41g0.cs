@@ -1,0 +1,164 @@
+namespace nsoftware.core{using System;using System.IO;using System.Collections;using System.Security.Cryptography;
+
+/** Certificate and cipher utilities */
+internal class ibp41g0 : ibp41d4 {
+	// Bottom 8 bits of the flags
+	public static int[] KEY_USAGE_BITS = new int[] {
+			1 << 7,
+			1 << 6,
+			1 << 5,
+			1 << 4,
+			1 << 3,
+			1 << 2,
+			1 << 1,
+			1 << 0
+	};
+
+	public static string[] KEY_USAGE_STRINGS = new string[] {
+		"Digital Signatures",
+		"Key Authentication",
+		"Key Encryption",
+		"Data Encryption",
+		"Key Agreement",
+		"Certificate Signing",
+		"Key Signing",
+		"Encryption Only",
+		};
+	public static string EOL_RE = "(?:\\r\\n|\\r|\\n)";
+	public static string LWSP_RE = "[ \\t]";
+	public static string BASE64_RE = "[a-zA-Z0-9+/]+={0,2}";
+
+	public static string HEADER_RE =
+		"((-{4,5})" + LWSP_RE + "?BEGIN ((((.+) (PRIVATE|PUBLIC)) KEY)|CERTIFICATE)" + LWSP_RE + "?\\2)" + EOL_RE +
+		"*((?:.*:(?:" + LWSP_RE + "(?:[^\\\\\\r\\n]*(?:\\\\" + EOL_RE + "?)?)*)?" + EOL_RE + ")*)" + EOL_RE +
+		"*((?:" + BASE64_RE + EOL_RE + "?)+)" + EOL_RE +
+		"*(\\2" + LWSP_RE + "?END \\3" + LWSP_RE + "?\\2)" + EOL_RE + "*";
+
+	public static string HEADER_LINE_RE =
+		"(.*):(?:" + LWSP_RE + "((?:[^\\\\\\r\\n]*(?:\\\\" + EOL_RE + ")*)))?" + EOL_RE;
+
+	public static string OPENSSH_CERTIFIER_RE =
+			"ssh-(rsa|dsa) (" + BASE64_RE + ")(?: (.*))?";
+
+	// Mapping of OIDs to X500Symbols
+	protected internal static Hashtable DN_X500_STYLE = new Hashtable();
+	static ibp41g0() {
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.a1, "E");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.ap, "CN");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.ar, "C");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.@as, "L");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.at, "S");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.au, "STREET");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.av, "O");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.aw, "OU");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.ax, "T");
+		ibp41gj.a(DN_X500_STYLE, ibp41a5.ay, "PostalCode");
+	}
+	public static string oidToOpenSSLSymbol(string oid) {
+		return (string)ibp41gj.a(DN_X500_STYLE, oid);
+	}
+	public static byte[] readFile(string filename) {
+		nsoftware.core.j2cs.ibp41e fis = null;
+		try {
+			fis = new nsoftware.core.j2cs.ibp41e(filename);
+		} catch (System.IO.IOException) {
+			string str = "Could not open file (" + filename + ").";
+			throw new ibp41gl(303, str);
+		}
+		nsoftware.core.j2cs.ibp41f file = new nsoftware.core.j2cs.ibp41f(filename);
+		byte[] ret = new byte[(int)(file.c())];
+		int read = 0;
+		int offset = 0;
+		try {
+			while ((read = fis.cb(ret, offset, ret.Length - offset)) > 0 && offset < ret.Length) offset += read;
+		} catch (System.IO.IOException) {
+			throw new ibp41gl(305, "Could not read file contents (" + filename + ").");
+		} finally {
+			try {
+				fis.cl();
+			} catch (System.IO.IOException) { }
+		}
+		if (offset < ret.Length) {
+			string str = "Could not read file contents: reached unexpected EOF (" + filename + ").";
+			throw new ibp41gl(305, str);
+		}
+		return ret;
+	}
+
+	protected internal static byte[] stripPemArmor(byte[] b) {
+			ibp41o m = new ibp41o(HEADER_RE, 4);
+			if (m.a(ibp41i.a(b))) {
+				b = readB64(ibp41i.e(m.a(9)));
+			}
+			return b;
+	}
+	protected internal static IntPtr parseClientCert(byte[] data) {
+		string str;
+		if (data == null || data.Length == 0) {
+			str = "The certificate could not be decoded: certificate data is empty.";
+			throw new ibp41gl(280, str);
+		}
+		data = stripPemArmor(data);
+		IntPtr tmp_h = nsoftware.Sys.Internal.Public.ibp41i.a(65537, data, data.Length);
+		if (tmp_h == IntPtr.Zero) {
+			str = "The certificate could not be decoded: " + nsoftware.Sys.Internal.Public.ibp41v.b();
+			throw new ibp41gl(280, str);
+		}
+		return tmp_h;
+	}
+	public static byte[] readB64(byte[] bytes) {
+		if (!ibp41i.c(bytes)) {
+			bytes = ibp41i.b(1, bytes);
+		}
+		return bytes;
+	}
+
+	public static byte[] decryptCert(byte[] cipherText, string password, string cipher, byte[] iv, bool zeroIv) {
+		if (cipher != null && !(ibp41i.b(cipher, "none"))) {
+			SymmetricAlgorithm ee = null;
+			byte[] bytes = null, srin = null;
+			if (cipher.Equals("DES-EDE3-CBC") || cipher.Equals("3des-cbc")) {
+				bytes = new byte[24];
+				if (zeroIv) srin = new byte[8];
+				ee = new ibp41da(); 		// DES-EDE3-CBC
+				ibp41jc.a(ee, CipherMode.CBC);
+			} else {
+				string str = "Cannot open certificate store: unknown algorithm identifer \"" + cipher + "\".";
+				throw new ibp41gl(271, str);
+			}
+			ibp41jc.a(ee, PaddingMode.None);
+			try {
+				ibp41a6 ma = new ibp41a6();
+				ma.b(password);
+				ma.a(iv);
+				ma.a(0, bytes, (byte[])null, zeroIv);
+				ICryptoTransform ct = ee.CreateDecryptor(bytes, zeroIv ? srin : iv);
+				cipherText = ct.TransformFinalBlock(cipherText, 0, cipherText.Length);
+			} catch (System.Exception e) {
+				string str = "Cannot open certificate store: could not decrypt data (" + ibp41gl.c(e) + ").";
+				throw new ibp41gl(271, str);
+			}
+		}
+		return cipherText;
+	}
+
+	protected internal ibp41g0(object obj) :
+		base(obj)
+	{ }
+
+	/** Looks for a comma separated name in the string, in the given or in reversed order. */
+	public static bool containsInEitherOrder(string chars, string mString) {
+		if (mString.IndexOf(chars) >= 0) {
+			return true;
+		} else {
+			string[] abterms = ibp41i.a(chars, ", ", true);
+			chars = "";
+			for (int j = 0; j < abterms.Length; j++) {
+				string temp = abterms[j];
+				chars = (chars.Length > 0 ? (temp + ", ") : temp) + chars;
+			}
+			return (mString.IndexOf(chars) >= 0);
+		}
+	}
+}
+}

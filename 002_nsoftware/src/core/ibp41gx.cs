@@ -1,0 +1,147 @@
+using System;
+using System.Collections;
+using nsoftware.Sys.Internal.Public;
+
+namespace nsoftware.core {
+    class SessionEntry {
+
+        private byte[] sessionId;
+        private byte[] key;
+        private long createdAt;
+        private String owner;
+
+        public SessionEntry(byte[] sessionId, byte[] key) {
+            this.sessionId = sessionId;
+            this.key = key;
+            createdAt = nsoftware.core.j2cs.ibp41o.a();
+        }
+
+
+        public byte[] GetSessionId() {
+            return sessionId;
+        }
+
+
+        public byte[] GetKey() {
+            return key;
+        }
+
+
+        public void SetOwner(String value) {
+            owner = value;
+        }
+
+
+        public bool IsOwner(String value) {
+            if (value != null) {
+                return value.Equals(owner);
+            }
+            return false;
+        }
+
+
+        public String GetCacheKey() {
+            return ToCacheKey(sessionId);
+        }
+
+
+        public bool IsValid() {
+            long now = nsoftware.core.j2cs.ibp41o.a();
+            return now < createdAt + Lifetime;
+        }
+
+
+        public bool IsOlderThan(SessionEntry other) {
+            if (other == null) {
+                return true;
+            }
+            return createdAt < other.createdAt;
+        }
+
+
+        public static String ToCacheKey(byte[] id) {
+            byte[] encoded = ibp41i6.a(id, true);
+            String text = ibp41i.a(encoded);
+            return text;
+        }
+
+
+        public bool MatchesSessionId(byte[] id) {
+            if (id.Length != sessionId.Length) return false;
+            for (int i = 0; i < id.Length; i++)
+                if (id[i] != sessionId[i])
+                    return false;
+            return true;
+        }
+
+        public static long Lifetime = 36000000;
+    }
+
+
+    class SessionCache {
+
+        private Hashtable sessions = new Hashtable(); // map from session id to session entry
+
+        object lockObject = new Object();
+        int maxSize;
+
+        
+        public void Add(SessionEntry entry) {
+            lock (lockObject) {
+                ibp41gj.a(sessions, entry.GetCacheKey(), entry);
+                if (ibp41gj.a(sessions) > maxSize)
+                    Purge();
+
+            }
+        }
+
+
+        // This gets the session corresponding to the session Id. If the session is not found or is expired, return null. 
+        public SessionEntry Get(byte[] sessionId) {
+            lock (lockObject) {
+                String key = SessionEntry.ToCacheKey(sessionId);
+                SessionEntry entry = (SessionEntry)ibp41gj.a(sessions, key);
+                if (entry != null) {
+                    if (!entry.IsValid()) {
+                        ibp41gj.a(sessions, key, null);
+                        entry = null;
+                    }
+                }
+                return entry;
+            }
+        }
+
+                   
+        private void Purge() {
+            nsoftware.core.j2cs.ibp41d expired = new nsoftware.core.j2cs.ibp41d();
+            SessionEntry oldest = null; // cache entry to be removed (the oldest one)
+
+            IEnumerator keys = ibp41gj.b(sessions);
+            while (keys.MoveNext()) {
+                String key = (String)keys.Current;
+                SessionEntry entry = (SessionEntry)ibp41gj.a(sessions, key);
+                if (!entry.IsValid()) {
+                    expired.Add(key);
+                }
+                if (entry.IsOlderThan(oldest)) oldest = entry; // cache entry to be removed
+            }
+            if (oldest != null) { // remove the oldest entry
+                ibp41gj.a(sessions, oldest.GetCacheKey(), null);
+            }
+            for (int i = 0; i < expired.c(); i++) {
+                ibp41gj.a(sessions, (String)expired.d(i), null);
+            }
+        }
+
+
+    }
+
+
+    class WildcardEntry : ibp41gm {
+        
+ 
+        public WildcardEntry(Object first, Object second) : base(first, second) {            
+            ax("*");
+        }
+    }
+}

@@ -1,0 +1,91 @@
+namespace nsoftware.core{using System;using Microsoft.Win32;using System.Globalization;
+
+/** Date and Time functions */
+internal class ibp41hp {
+	private DateTime time;
+
+	public static string DateFormat = "MM/dd/yyyy HH:mm:ss";
+
+	public static string[] Formats = new string[] {
+		"ddd, d MMM yy HH:mm:ss zzz",
+		"ddd, d MMM yyyy HH:mm:ss zzz",
+		"d MMM yy HH:mm:ss zzz",
+		"d MMM yyyy HH:mm:ss zzz",
+		"ddd, d MMM yy HH:mm:ss zz",
+		"ddd, d MMM yyyy HH:mm:ss zz",
+		"ddd, d MMM yy HH:mm:ss zzz",
+		"ddd, d MMM yyyy HH:mm:ss zzz",
+		"ddd, d MMM yy HH:mm:ss z",
+		"ddd, d MMM yyyy HH:mm:ss z",
+		"ddd, dd MMM yyyy HH:mm:ss 'GMT'",
+		"dddd, MMMM dd, yyyy h:mm:ss tt",
+		"dddd, MMMM dd yyyy h:mm tt",
+		"R",
+		"s",
+		"U",
+		"u",
+		"G",
+		"g",
+		"F",
+		"f",
+		"yyMMddHHmmssZ",
+		"yyyyMMddHHmmssZ",
+		"yyMMddHHmmsszzzz",
+		"yyyyMMddHHmmsszzzz",
+		"dd-MMM-yyyy HH:mm:ss"
+		};
+
+	private static DateTimeFormatInfo formatProvider = new CultureInfo("en-US", false).DateTimeFormat;
+
+	public static string FormatNow(string format) {
+		return (new ibp41hp().Format(format));
+	}
+
+	internal static DateTime Parse(string source) {
+		DateTime dt;
+		try {
+			dt = DateTime.ParseExact(source, Formats, formatProvider, DateTimeStyles.AllowWhiteSpaces);
+			try {
+				RegistryKey rk = Registry.LocalMachine.OpenSubKey("SYSTEM\\CurrentControlSet\\Control\\TimeZoneInformation");
+				if (rk != null) {
+					bool b = ((int)rk.GetValue("DisableAutoDaylightTimeSet", 0) == 1);
+					if (!b) {
+						TimeZone tz = TimeZone.CurrentTimeZone;
+						if (tz.IsDaylightSavingTime(dt) && !tz.IsDaylightSavingTime(DateTime.Now)) dt = dt.AddHours(-1);
+						else if (!(tz.IsDaylightSavingTime(dt)) && tz.IsDaylightSavingTime(DateTime.Now)) dt = dt.AddHours(1);
+					}
+					rk.Close();
+				}
+			} catch {  }
+			return dt;
+		} catch (Exception) { }
+		throw new ibp41gl(202, "Date string is in an unknown format.");
+	}
+
+	public ibp41hp() :
+		this(DateTime.Now) { }
+
+	public ibp41hp(DateTime time) {
+		this.time = time;
+	}
+
+	internal static string Format(DateTime time, string format) {
+		try {
+			return time.ToString(format);
+		} catch (Exception) { }
+		throw new ibp41gl(202, "Could not understand date format string.");
+	}
+
+	public DateTime getTime() {
+		return time;
+	}
+
+	public override string ToString() {
+		return Format(DateFormat);
+	}
+
+	public string Format(string format) {
+		return Format(getTime(), format);
+	}
+}
+}
