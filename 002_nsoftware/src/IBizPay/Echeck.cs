@@ -5,6 +5,8 @@ using System.Windows.Forms;
 using System.Text;
 using System.Threading;
 using nsoftware.core;
+using ISSLEventSink = nsoftware.core.ibp41ci;
+using IEcheckEventSink = nsoftware.core.ibp41ep;
 
 namespace nsoftware.IBizPay {
     /// <summary>
@@ -188,6 +190,8 @@ namespace nsoftware.IBizPay {
         }
         
         
+        void IEcheckEventSink.a(int errorCode, string description) { fireError(errorCode, description); }
+
         private void fireError(int errorCode, string description) {
             if (OnError != null) {
                 EcheckErrorEventArgs e = new EcheckErrorEventArgs();
@@ -211,7 +215,7 @@ namespace nsoftware.IBizPay {
         }
     
         
-        void ISSLEventSink.FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
+        void ISSLEventSink.ba(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
             if (OnSSLServerAuthentication != null) {
                 EcheckSSLServerAuthenticationEventArgs e = new EcheckSSLServerAuthenticationEventArgs();
                 e._CertEncodedB = certEncoded;
@@ -241,7 +245,7 @@ namespace nsoftware.IBizPay {
                 accept[0] = e._Accept;
             }
         }
-        void ISSLEventSink.FireSSLStatus(string message) {
+        void ISSLEventSink.a9(string message) {
             if (OnSSLStatus != null) {
                 EcheckSSLStatusEventArgs e = new EcheckSSLStatusEventArgs();
                 e._Message = message;

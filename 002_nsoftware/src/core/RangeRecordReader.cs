@@ -46,7 +46,7 @@ internal class RangeRecordReader : ibp41il {
 		else if (name.Equals("end")) end = currentText;
 		else if (name.Equals("action")) action = currentText;
 		else if (name.Equals("CR")) {
-			target.alm.Add(new RangeRecord(begin, end, action));
+			target.alm.Add(new ibp41ht(begin, end, action));
 			target.a(begin, end, action);
 			currentText = ""; begin = ""; end = ""; action = "";
 		} else if (name.Equals("extension")) hasExtension = true;

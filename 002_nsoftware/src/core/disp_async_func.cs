@@ -4,6 +4,7 @@ using System.Runtime.CompilerServices;
 using System.Security.Cryptography;
 using System.Security.Cryptography.X509Certificates;
 using nsoftware.Sys.Internal.Public;
+using ISecureEvents = nsoftware.core.ibp41ci;
 
 namespace nsoftware.core
 {
@@ -62,9 +63,9 @@ namespace nsoftware.core
 		void OnTransfer(int direction, long total, int percent, byte[] data);
 	}
 
-	interface ISecureEvents {
-		void OnNotice(string text);
-		void OnValidate(byte[] data, string subject, string issuer, string status, bool[] accept);
+	interface ibp41ci {
+		void a9(string text);
+		void ba(byte[] data, string subject, string issuer, string status, bool[] accept);
 	}
 
 	interface IContentHandler {
@@ -83,8 +84,8 @@ namespace nsoftware.core
 		void HandleAttribute(string name, string value);
 	}
 
-	interface IMessageHandler {
-		void HandleMessage(int code, string text);
+	interface ibp41e7 {
+		void ad(int code, string text);
 	}
 
 	interface IEntryValueSource : ibp41j6, IValueSource {
@@ -106,8 +107,8 @@ namespace nsoftware.core
 		void OnStatus(int code, string text);
 	}
 
-	interface IMessageSecureEvents : ISecureEvents {
-		void OnMessage(int code, string text);
+	interface ibp41ep : ibp41ci {
+		void a(int code, string text);
 	}
 
 	interface ITransferEvents {
@@ -193,9 +194,9 @@ namespace nsoftware.core
 		void Write(byte[] buffer, int offset, int count);
 	}
 
-	interface IStringListSource {
-		String[] GetItems();
-		bool HasItems();
+	interface ibp41jx {
+		String[] a();
+		bool b();
 	}
 
 	interface IConnectionSettings {
@@ -219,10 +220,10 @@ namespace nsoftware.core
 		IValueGroup GetValueGroup();
 	} // IValueGroupSource
 
-	interface IRawDataEvents : ISecureEvents {
-		void OnIncoming(byte[] data);
-		void OnOutgoing(byte[] data);
-		void OnEntry(string first, string second, string third);
+	interface ibp41kj : ibp41ci {
+		void a(byte[] data);
+		void b(byte[] data);
+		void a(string first, string second, string third);
 	}
 
 	interface IGroupedValueSource : IValueGroupSource, ibp41lg {

@@ -1,0 +1,32 @@
+namespace nsoftware.core.j2cs
+{
+  // Byte array <-> string, one char per byte (ISO-8859-1), for the components' string views of binary values.
+  internal static class ibp41h
+  {
+    public static string a(byte[] data)
+    {
+      return TextUtil.GetString(data, TextUtil.Latin1);
+    }
+
+    public static byte[] a(string text)
+    {
+      return TextUtil.Latin1Bytes(text);
+    }
+  }
+
+  internal static class StringHelper
+  {
+    public static string FromBytes(byte[] data)
+    {
+      return ibp41h.a(data);
+    }
+  }
+
+  internal static class ByteText
+  {
+    public static string Decode(byte[] data)
+    {
+      return ibp41h.a(data);
+    }
+  }
+}
