@@ -1,7 +1,8 @@
 namespace nsoftware.core.j2cs
 {
   // Byte array <-> string, one char per byte (ISO-8859-1), for the components' string views of binary values.
-  internal static class ibp41h
+  // Partial: the same class is also the output sink base of the zip writer (ibp41lp, ibp41j3), written apart.
+  internal partial class ibp41h
   {
     public static string a(byte[] data)
     {
