@@ -10,6 +10,7 @@ namespace nsoftware.Tests {
         [Test]
         public void ComponentMethodIsRefusedWithoutRuntimeLicence() {
             using (Cardvalidator validator = new Cardvalidator()) {
+                Assert.AreEqual("", validator.RuntimeLicense);
                 Assert.Throws<LicenseException>(() => validator.ValidateCard());
                 Assert.Throws<LicenseException>(() => validator.Reset());
             }
