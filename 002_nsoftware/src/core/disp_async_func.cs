@@ -67,20 +67,20 @@ namespace nsoftware.core
 		void OnValidate(byte[] data, string subject, string issuer, string status, bool[] accept);
 	}
 
-	interface IContentHandler {
+	interface ibp41d8 {
 
-		void HandleBytes(byte[] data);
-		void HandleText(string text);
-		void HandleOpen(string space, string name, string fullName, bool flag);
-		void HandleLine(string text);
-		void HandleMessage(int code, string text);
-		void HandleList(string name, string[] values);
-		void HandleSection(string text);
-		void HandleInstruction(string text);
-		void HandleComment(string text);
-		void HandlePair(string name, string value);
-		void HandleClose(string space, string name, string fullName, bool flag);
-		void HandleAttribute(string name, string value);
+		void aa(byte[] data);
+		void af(string text);
+		void y(string space, string name, string fullName, bool flag);
+		void ac(string text);
+		void ad(int code, string text);
+		void ae(string name, string[] values);
+		void ag(string text);
+		void ah(string text);
+		void ab(string text);
+		void ai(string name, string value);
+		void z(string space, string name, string fullName, bool flag);
+		void aj(string name, string value);
 	}
 
 	interface IMessageHandler {
