@@ -38,6 +38,10 @@ namespace nsoftware.core {
 		private long fileDebit = 0;
 		private long fileCredit = 0;
 		private const string RootElement = "ACHFile";
+		/// <summary>
+		/// A filler record: a whole record of nines.
+		/// </summary>
+		private static readonly string filler = az.PadRight(94, '9');
 		private static readonly string[] recordNames = {
 			"FileHeaderRecord", "BatchHeaderRecord", "DetailRecord", "AddendaRecord", "BatchControlRecord", "FileControlRecord" };
 		/// <summary>
@@ -122,7 +126,7 @@ namespace nsoftware.core {
 			StartConversion();
 			xml.a("<" + RootElement + ">");
 			foreach (string line in lines) {
-				if (line.Equals(az)) continue;
+				if (line.Equals(filler)) continue;
 				records++;
 				char type = line[0];
 				if (inDetail && type != '7') {
@@ -234,8 +238,8 @@ namespace nsoftware.core {
 						throw new ibp41gl(-1, "Unknown record element: " + record.LocalName + ".");
 				}
 			}
-			for (int filler = records; filler % aci != 0; filler++) {
-				ach.d(az);
+			for (int count = records; count % aci != 0; count++) {
+				ach.d(filler);
 				ach.d("\r\n");
 			}
 			WriteOutput(ach);
