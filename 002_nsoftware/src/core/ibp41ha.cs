@@ -1,5 +1,4 @@
 using System;
-using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
@@ -11,7 +10,7 @@ namespace nsoftware.core
 	/// </summary>
 	internal class ibp41ha : XmlTreeNode
 	{
-		internal ibp41ha(ibp41ha parentNode, ibp41iu nodeName, ibp41d attributeList, ibp41d namespaceList, int start, int end) : base(parentNode, nodeName, attributeList, namespaceList, start, end)
+		internal ibp41ha(ibp41ha parentNode, ibp41iu nodeName, j2cs.ibp41d attributeList, j2cs.ibp41d namespaceList, int start, int end) : base(parentNode, nodeName, attributeList, namespaceList, start, end)
 		{
 		}
 
@@ -20,7 +19,7 @@ namespace nsoftware.core
 			return GetChildCount();
 		}
 
-		public ibp41ha a(ibp41r step, bool matchSelf)
+		public ibp41ha a(j2cs.ibp41r step, bool matchSelf)
 		{
 			return (ibp41ha)Select(step, matchSelf);
 		}
@@ -50,17 +49,17 @@ namespace nsoftware.core
 			return GetQualifiedName();
 		}
 
-		internal ibp41d g
+		internal j2cs.ibp41d g
 		{
 			get { return attributes; }
 		}
 
-		internal ibp41d amo
+		internal j2cs.ibp41d amo
 		{
 			get { return namespaces; }
 		}
 
-		internal ibp41a h
+		internal j2cs.ibp41a h
 		{
 			get { return text; }
 		}
