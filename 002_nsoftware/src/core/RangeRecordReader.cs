@@ -49,7 +49,7 @@ internal class RangeRecordReader : ibp41il {
 			target.alm.Add(new RangeRecord(begin, end, action));
 			target.a(begin, end, action);
 			currentText = ""; begin = ""; end = ""; action = "";
-		} else if (name.Equals("extension")) hasExtension = true;
+		} else if (name.Equals("Extension")) hasExtension = true;
 	}
 }
 }
