@@ -39,5 +39,8 @@ internal class AlgorithmIdentifier : ibp41g2 {
 			content.z();
 		}
 	}
+	// Field names as the callers use them (declaration order).
+	internal ibp41dh a { get { return algorithm; } set { algorithm = value; } }
+	internal ibp41g2 b { get { return parameters; } set { parameters = value; } }
 }
 }

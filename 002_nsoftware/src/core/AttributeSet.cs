@@ -37,5 +37,7 @@ internal class AttributeSet : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal j2cs.ibp41d a { get { return attributes; } set { attributes = value; } }
 }
 }

@@ -33,5 +33,8 @@ internal class AttributeTypeAndValue : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal AttributeTypeOid a { get { return attributeType; } set { attributeType = value; } }
+	internal ibp41g2 b { get { return attributeValue; } set { attributeValue = value; } }
 }
 }

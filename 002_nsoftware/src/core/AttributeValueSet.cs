@@ -38,5 +38,7 @@ internal class AttributeValueSet : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal j2cs.ibp41d a { get { return values; } set { values = value; } }
 }
 }

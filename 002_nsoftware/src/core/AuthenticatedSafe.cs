@@ -43,5 +43,7 @@ internal class AuthenticatedSafe : ibp41g2
 		}
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal nsoftware.core.j2cs.ibp41d a { get { return contentInfos; } set { contentInfos = value; } }
 }
 }

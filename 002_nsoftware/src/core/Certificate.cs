@@ -6,7 +6,7 @@ namespace nsoftware.core
 internal class Certificate : ibp41g2
 {
 	internal TbsCertificate tbsCertificate = new TbsCertificate();
-	internal ibp41d2 signatureAlgorithm = new ibp41d2();
+	internal AlgorithmIdentifier signatureAlgorithm = new AlgorithmIdentifier();
 	internal ibp41ff signature = new ibp41ff();
 	public Certificate()
 	{
@@ -32,5 +32,9 @@ internal class Certificate : ibp41g2
 		signature.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal TbsCertificate a { get { return tbsCertificate; } set { tbsCertificate = value; } }
+	internal AlgorithmIdentifier b { get { return signatureAlgorithm; } set { signatureAlgorithm = value; } }
+	internal ibp41ff c { get { return signature; } set { signature = value; } }
 }
 }

@@ -7,8 +7,8 @@ namespace nsoftware.core
 {
 internal class ContentInfo : ibp41g2 
 {
-	internal ibp41e3        contentType = new ibp41e3();
-	internal ibp41ih content = new ibp41ih(160);
+	internal ContentTypeOid        contentType = new ContentTypeOid();
+	internal ExplicitTagged content = new ExplicitTagged(160);
 	internal bool                  isBer = false;
 	public ContentInfo()
 	{
@@ -46,35 +46,35 @@ internal class ContentInfo : ibp41g2
 			body.z();
 		} else {
 			error = null;
-			condition = !contentType.a.Equals(ibp41a5.h);
+			condition = !contentType.a.Equals(Oids.Pkcs7EnvelopedData);
 			if (!condition)
 			{
-				content.a(body, new ibp41d1());
+				content.a(body, new EnvelopedData());
 			}
 			else
 			{
-				condition = !contentType.a.Equals(ibp41a5.i);
+				condition = !contentType.a.Equals(Oids.Pkcs7SignedData);
 				if (!condition)
 				{
 					content.a(body, new SignedData());
 				}
 				else
 				{
-					condition = !contentType.a.Equals(ibp41a5.g);
+					condition = !contentType.a.Equals(Oids.Pkcs7Data);
 					if (!condition)
 					{
-						content.a(body, new ibp41jp());
+						content.a(body, new DataContent());
 					}
 					else
 					{
-						condition = !contentType.a.Equals(ibp41a5.p);
+						condition = !contentType.a.Equals(Oids.CompressedData);
 						if (!condition)
 						{
 							content.a(body, new DigestedData());
 						}
 						else
 						{
-							condition = !contentType.a.Equals(ibp41a5.j);
+							condition = !contentType.a.Equals(Oids.Pkcs7EncryptedData);
 							if (!condition)
 							{
 								content.a(body, new EncryptedData());
@@ -92,5 +92,9 @@ internal class ContentInfo : ibp41g2
 			if (!condition) throw error;
 		}
 	}
+	// Field names as the callers use them (declaration order).
+	internal ContentTypeOid a { get { return contentType; } set { contentType = value; } }
+	internal ExplicitTagged b { get { return content; } set { content = value; } }
+	internal bool c { get { return isBer; } set { isBer = value; } }
 }
 }

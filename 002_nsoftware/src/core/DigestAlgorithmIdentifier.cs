@@ -3,7 +3,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class DigestAlgorithmIdentifier : ibp41d2 
+internal class DigestAlgorithmIdentifier : AlgorithmIdentifier 
 {
 	public DigestAlgorithmIdentifier()
 	{

@@ -3,7 +3,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class DigestEncryptionAlgorithmIdentifier : ibp41d2 
+internal class DigestEncryptionAlgorithmIdentifier : AlgorithmIdentifier 
 {
 	public DigestEncryptionAlgorithmIdentifier() 
 	{

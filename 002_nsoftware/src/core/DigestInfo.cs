@@ -30,5 +30,8 @@ internal class DigestInfo : ibp41g2
 		digest.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal DigestAlgorithmIdentifier a { get { return digestAlgorithm; } set { digestAlgorithm = value; } }
+	internal DigestValue b { get { return digest; } set { digest = value; } }
 }
 }

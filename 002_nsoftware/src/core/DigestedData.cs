@@ -7,7 +7,7 @@ namespace nsoftware.core
  */
 internal class DigestedData : ibp41g2 
 {
-	internal ibp41eb version = new ibp41eb();
+	internal CmsVersion version = new CmsVersion();
 	internal DigestedDataAlgorithmIdentifier digestAlgorithm = new DigestedDataAlgorithmIdentifier();
 	internal ContentInfo contentInfo = new ContentInfo();
 	public DigestedData()

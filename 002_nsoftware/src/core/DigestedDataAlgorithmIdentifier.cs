@@ -3,7 +3,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class DigestedDataAlgorithmIdentifier : ibp41d2 
+internal class DigestedDataAlgorithmIdentifier : AlgorithmIdentifier 
 {
 	public DigestedDataAlgorithmIdentifier() 
 	{

@@ -32,5 +32,9 @@ internal class DsaParameters : ibp41g2
 		g.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal ibp41g4 a { get { return p; } set { p = value; } }
+	internal ibp41g4 b { get { return q; } set { q = value; } }
+	internal ibp41g4 c { get { return g; } set { g = value; } }
 }
 }

@@ -34,5 +34,9 @@ internal class EncryptedContentInfo : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal ContentTypeOid a { get { return contentType; } set { contentType = value; } }
+	internal ContentEncryptionAlgorithmIdentifier b { get { return contentEncryptionAlgorithm; } set { contentEncryptionAlgorithm = value; } }
+	internal EncryptedContent c { get { return encryptedContent; } set { encryptedContent = value; } }
 }
 }

@@ -2,8 +2,8 @@ namespace nsoftware.core
 {
 internal class EncryptedData : ibp41g2 
 {
-	internal ibp41eb version = new ibp41eb();
-	internal ibp41h5 encryptedContentInfo = new ibp41h5();
+	internal CmsVersion version = new CmsVersion();
+	internal EncryptedContentInfo encryptedContentInfo = new EncryptedContentInfo();
 	public EncryptedData()
 	{
 		ug = 48;
@@ -26,5 +26,8 @@ internal class EncryptedData : ibp41g2
 		encryptedContentInfo.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal CmsVersion a { get { return version; } set { version = value; } }
+	internal EncryptedContentInfo b { get { return encryptedContentInfo; } set { encryptedContentInfo = value; } }
 }
 }

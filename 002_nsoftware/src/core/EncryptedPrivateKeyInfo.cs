@@ -30,5 +30,8 @@ internal class EncryptedPrivateKeyInfo : ibp41g2  {
 		encryptedData.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal EncryptionAlgorithmIdentifier a { get { return encryptionAlgorithm; } set { encryptionAlgorithm = value; } }
+	internal ibp41hi b { get { return encryptedData; } set { encryptedData = value; } }
 }
 }

@@ -2,7 +2,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class EncryptionAlgorithmIdentifier : ibp41d2  {
+internal class EncryptionAlgorithmIdentifier : AlgorithmIdentifier  {
 	public EncryptionAlgorithmIdentifier()
 	{
 	}

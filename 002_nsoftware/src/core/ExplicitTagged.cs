@@ -35,5 +35,9 @@ internal class ExplicitTagged : ibp41g2 {
 
 		content.z();
 	}
+
+	// Names as the callers use them.
+	internal ibp41g2 xg { get { return inner; } set { inner = value; } }
+	public void a(ibp41de input, ibp41g2 value) { DecodeAs(input, value); }
 }
 }

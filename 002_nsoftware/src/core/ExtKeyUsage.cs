@@ -55,5 +55,8 @@ internal class ExtKeyUsage : ibp41g2
 		}
 		body.z();
 	}
+	// Names as the callers use them.
+	internal nsoftware.core.j2cs.ibp41d xh { get { return keyPurposes; } set { keyPurposes = value; } }
+	public void a(ibp41dh keyPurpose) { AddKeyPurpose(keyPurpose); }
 }
 }

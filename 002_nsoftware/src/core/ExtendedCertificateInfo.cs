@@ -5,7 +5,7 @@ namespace nsoftware.core
 {
 internal class ExtendedCertificateInfo : ibp41g2
 {
-	internal ibp41eb version   = new ibp41eb();
+	internal CmsVersion version   = new CmsVersion();
 	internal Certificate certificate     = new Certificate();
 	internal ibp41ju attributes  = new ibp41ju();
 	

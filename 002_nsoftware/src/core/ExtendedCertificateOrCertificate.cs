@@ -50,5 +50,8 @@ internal class ExtendedCertificateOrCertificate : ibp41ji
 			throw new ibp41gl(222, "Unrecognized ASN type found in ExtendedCertificateOrCertificate.");
 		}
 	}
+	// Field names as the callers use them (declaration order).
+	internal Certificate a { get { return certificate; } set { certificate = value; } }
+	internal ExtendedCertificate b { get { return extendedCertificate; } set { extendedCertificate = value; } }
 }
 }

@@ -3,7 +3,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class ExtendedCertificateSignatureAlgorithm : ibp41d2
+internal class ExtendedCertificateSignatureAlgorithm : AlgorithmIdentifier
 {
 	public ExtendedCertificateSignatureAlgorithm()
 	{

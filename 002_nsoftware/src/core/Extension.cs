@@ -53,5 +53,9 @@ internal class Extension : ibp41g2
 		extnValue.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal ibp41dh a { get { return extnId; } set { extnId = value; } }
+	internal ibp41g2 b { get { return critical; } set { critical = value; } }
+	internal ibp41hi c { get { return extnValue; } set { extnValue = value; } }
 }
 }

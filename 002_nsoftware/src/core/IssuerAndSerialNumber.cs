@@ -30,5 +30,8 @@ internal class IssuerAndSerialNumber : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal X500Name a { get { return issuer; } set { issuer = value; } }
+	internal CertificateSerialNumber b { get { return serialNumber; } set { serialNumber = value; } }
 }
 }

@@ -22,7 +22,7 @@ internal class OtherPrimeInfos : ibp41g2
 			if (!(infos.d(index) is OtherPrimeInfo))
 				throw new ibp41gl(222, "Type validation error in OtherPrimeInfos.");
 			
-			((ibp41du)infos.d(index)).dv(body);
+			((OtherPrimeInfo)infos.d(index)).dv(body);
 			
 			index++;
 		}

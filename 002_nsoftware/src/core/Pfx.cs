@@ -5,7 +5,7 @@ namespace nsoftware.core
 {
 internal class Pfx : ibp41g2 
 {
-	internal ibp41eb version = new ibp41eb();
+	internal CmsVersion version = new CmsVersion();
 	internal ContentInfo authSafe = new ContentInfo();
 	internal MacData macData = new MacData();
 
@@ -44,5 +44,9 @@ internal class Pfx : ibp41g2
 		}
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal CmsVersion a { get { return version; } set { version = value; } }
+	internal ContentInfo b { get { return authSafe; } set { authSafe = value; } }
+	internal MacData c { get { return macData; } set { macData = value; } }
 }
 }

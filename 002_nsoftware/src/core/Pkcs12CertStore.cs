@@ -57,14 +57,14 @@ namespace nsoftware.core
 
 		private void ParsePfx(byte[] pfx)
 		{
-			var pfxData = new ibp41k9();
+			var pfxData = new Pfx();
 			pfxData.a(pfx);
 
-			var authSafe = new ibp41d0();
+			var authSafe = new AuthenticatedSafe();
 
 			int i;
-			ibp41iw contentInfo;
-			ibp41v encryptedData;
+			ContentInfo contentInfo;
+			EncryptedData encryptedData;
 			String algorithm;
 			ibp41g2 parameters;
 			byte[] decrypted;
@@ -76,15 +76,15 @@ namespace nsoftware.core
 
 			for (i = 0; i < authSafe.a.c(); i++)
 			{
-				contentInfo = (ibp41iw)authSafe.a.d(i);
+				contentInfo = (ContentInfo)authSafe.a.d(i);
 
 				if (contentInfo.b.inner is DataContent)
 				{
 					ParseSafeContents(((DataContent)contentInfo.b.inner).a);
 				}
-				else if (contentInfo.b.inner is ibp41v)
+				else if (contentInfo.b.inner is EncryptedData)
 				{
-					encryptedData = (ibp41v)contentInfo.b.inner;
+					encryptedData = (EncryptedData)contentInfo.b.inner;
 					algorithm = encryptedData.b.b.a.a;
 					parameters = encryptedData.b.b.b;
 
@@ -96,20 +96,20 @@ namespace nsoftware.core
 
 		private void ParseSafeContents(byte[] data)
 		{
-			var safeContents = new ibp41gw();
+			var safeContents = new SafeContents();
 			safeContents.a(data);
 
 			for (int i = 0; i < safeContents.a.c(); ++i)
 			{
-				var bag = (ibp41cp)safeContents.a.d(i);
+				var bag = (SafeBag)safeContents.a.d(i);
 
-				if (bag.b.inner is ibp41q)
+				if (bag.b.inner is CertBag)
 				{
-					var certBag = (ibp41q)bag.b.inner;
+					var certBag = (CertBag)bag.b.inner;
 					if (certBag.a.a.Equals(Oids.X509CertificateType))
 					{
-						var certificate = new ibp41ix();
-						certificate.a(((ibp41io)certBag.b.inner).a);
+						var certificate = new ExtendedCertificateOrCertificate();
+						certificate.a(((ibp41hi)certBag.b.inner).a);
 
 						var certEntry = new ibp41bt();
 						certEntry.a = GetBagAttribute(bag.c.a, Oids.LocalKeyId);
@@ -118,12 +118,12 @@ namespace nsoftware.core
 						wl.Add(certEntry);
 					}
 				}
-				else if (bag.b.inner is ibp41g9)
+				else if (bag.b.inner is EncryptedPrivateKeyInfo)
 				{
 					var keyEntry = new Pkcs12KeyEntry();
 					keyEntry.localKeyId = GetBagAttribute(bag.c.a, Oids.LocalKeyId);
 					keyEntry.friendlyName = GetBagAttribute(bag.c.a, Oids.FriendlyName);
-					keyEntry.keyBag = (ibp41g9)bag.b.inner;
+					keyEntry.keyBag = (EncryptedPrivateKeyInfo)bag.b.inner;
 					keyEntries.Add(keyEntry);
 				}
 			}
@@ -133,7 +133,7 @@ namespace nsoftware.core
 		{
 			for (int i = 0; i < attributes.c(); ++i)
 			{
-				var attribute = (ibp41id)attributes.d(i);
+				var attribute = (Pkcs9Attribute)attributes.d(i);
 				if (attribute.a.a.Equals(oid))
 				{
 					var value = (ibp41g2)attribute.b.a.d(0);
@@ -209,7 +209,7 @@ namespace nsoftware.core
 			}
 
 			var encodedParams = parameters.a();
-			var pbeParams = new ibp41t();
+			var pbeParams = new Pkcs12PbeParams();
 			pbeParams.a(encodedParams);
 
 			var keyGenerator = new ibp41cs();
@@ -285,7 +285,7 @@ namespace nsoftware.core
 			}
 		}
 
-		private byte[] DecryptPrivateKeyInfo(ibp41g9 keyBag)
+		private byte[] DecryptPrivateKeyInfo(EncryptedPrivateKeyInfo keyBag)
 		{
 			byte[] decrypted = null;
 
@@ -297,14 +297,14 @@ namespace nsoftware.core
 				decrypted = DecryptPbe(keyBag.b.a, algorithm, parameters);
 			}
 
-			var keyInfo = new ibp41r();
+			var keyInfo = new PrivateKeyInfo();
 			keyInfo.a(decrypted);
 
 			keyAlgorithm = keyInfo.b.a.a;
 			if (keyAlgorithm.Equals(Oids.RsaEncryption) == true)
 			{
 				var rsaKey = ibp41i.h(keyInfo.c.a);
-				keyInfo = new ibp41r();
+				keyInfo = new PrivateKeyInfo();
 				keyInfo.a.a = 0;
 				keyInfo.b.a.a = keyAlgorithm;
 				keyInfo.c.a = rsaKey;
@@ -333,11 +333,11 @@ namespace nsoftware.core
 		{
 			if (keyEntries.c() > 0)
 			{
-				ibp41g9 keyBag;
+				EncryptedPrivateKeyInfo keyBag;
 				byte[] decrypted;
 				String algorithm;
 				ibp41g2 parameters;
-				ibp41r keyInfo;
+				PrivateKeyInfo keyInfo;
 
 				keyBag = ((Pkcs12KeyEntry)keyEntries.d(0)).keyBag;
 				decrypted = null;
@@ -346,7 +346,7 @@ namespace nsoftware.core
 
 				decrypted = DecryptPbe(keyBag.b.a, algorithm, parameters);
 
-				keyInfo = new ibp41r();
+				keyInfo = new PrivateKeyInfo();
 				keyInfo.a(decrypted);
 
 				keyAlgorithm = keyInfo.b.a.a;
@@ -383,14 +383,14 @@ namespace nsoftware.core
 					decrypted = DecryptPbe(entry.keyBag.b.a, algorithm, parameters);
 				}
 
-				var keyInfo = new ibp41r();
+				var keyInfo = new PrivateKeyInfo();
 				keyInfo.a(decrypted);
 
 				keyAlgorithm = keyInfo.b.a.a;
 
 				if (keyAlgorithm.Equals(Oids.RsaEncryption) == true)
 				{
-					var rsaKey = new ibp41am();
+					var rsaKey = new RsaPrivateKey();
 					rsaKey.a(keyInfo.c.a);
 
 					var modulus = new ibp41fs(1, rsaKey.b.a);
@@ -408,10 +408,10 @@ namespace nsoftware.core
 				}
 				else if (keyAlgorithm.Equals(Oids.Dsa) == true)
 				{
-					var dsaParams = new ibp41h4();
+					var dsaParams = new DsaParameters();
 					dsaParams.a(keyInfo.b.b.a());
 
-					var dsaKey = new ibp41d5();
+					var dsaKey = new IntegerValue();
 					dsaKey.a(keyInfo.c.a);
 
 					var x = new ibp41fs(1, dsaKey.a);

@@ -10,6 +10,6 @@ internal class Pkcs12KeyEntry
 {
 	internal String localKeyId = ibp41d4.hx;
 	internal String friendlyName = ibp41d4.hx;
-	internal ibp41g9 keyBag = null;
+	internal EncryptedPrivateKeyInfo keyBag = null;
 }
 }

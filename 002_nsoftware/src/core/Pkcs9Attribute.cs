@@ -31,5 +31,8 @@ internal class Pkcs9Attribute : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal AttributeTypeOid a { get { return attributeType; } set { attributeType = value; } }
+	internal AttributeValueSet b { get { return attributeValues; } set { attributeValues = value; } }
 }
 }

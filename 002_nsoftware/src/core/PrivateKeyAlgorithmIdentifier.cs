@@ -11,7 +11,7 @@ namespace nsoftware.core
  *                              parameters ANY DEFINED BY algorithm OPTIONAL }
  * </pre>
  */
-internal class PrivateKeyAlgorithmIdentifier : ibp41d2 
+internal class PrivateKeyAlgorithmIdentifier : AlgorithmIdentifier 
 {
 	public PrivateKeyAlgorithmIdentifier() 
 	{

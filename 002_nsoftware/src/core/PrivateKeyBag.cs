@@ -2,7 +2,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-	internal class PrivateKeyBag : ibp41du 
+	internal class PrivateKeyBag : PrivateKeyInfo 
 	{
 		public PrivateKeyBag()
 		{

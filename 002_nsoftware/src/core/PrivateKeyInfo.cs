@@ -5,10 +5,10 @@ namespace nsoftware.core
 {
 internal class PrivateKeyInfo : ibp41g2 
 {
-	internal ibp41eb version = new ibp41eb();
+	internal CmsVersion version = new CmsVersion();
 	internal PrivateKeyAlgorithmIdentifier privateKeyAlgorithm = new PrivateKeyAlgorithmIdentifier();
 	internal PrivateKeyOctets privateKey = new PrivateKeyOctets();
-	internal ibp41dx attributes = new ibp41dx();
+	internal AttributeSet attributes = new AttributeSet();
 	public PrivateKeyInfo()
 	{
 		ug = (byte)48;
@@ -49,5 +49,10 @@ internal class PrivateKeyInfo : ibp41g2
 		}
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal CmsVersion a { get { return version; } set { version = value; } }
+	internal PrivateKeyAlgorithmIdentifier b { get { return privateKeyAlgorithm; } set { privateKeyAlgorithm = value; } }
+	internal PrivateKeyOctets c { get { return privateKey; } set { privateKey = value; } }
+	internal AttributeSet d { get { return attributes; } set { attributes = value; } }
 }
 }

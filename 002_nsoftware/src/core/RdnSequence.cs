@@ -36,5 +36,7 @@ internal class RdnSequence : ibp41g2 {
 
 		content.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal j2cs.ibp41d a { get { return relativeNames; } set { relativeNames = value; } }
 }
 }

@@ -4,7 +4,7 @@ using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
 internal class RsaPrivateKey : ibp41g2 {
-	internal ibp41eb version = new ibp41eb();
+	internal CmsVersion version = new CmsVersion();
 	internal ibp41g4 modulus = new ibp41g4();
 	internal ibp41g4 publicExponent = new ibp41g4();
 	internal ibp41g4 privateExponent = new ibp41g4();
@@ -65,5 +65,16 @@ internal class RsaPrivateKey : ibp41g2 {
 		}
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal CmsVersion a { get { return version; } set { version = value; } }
+	internal ibp41g4 b { get { return modulus; } set { modulus = value; } }
+	internal ibp41g4 c { get { return publicExponent; } set { publicExponent = value; } }
+	internal ibp41g4 d { get { return privateExponent; } set { privateExponent = value; } }
+	internal ibp41g4 e { get { return prime1; } set { prime1 = value; } }
+	internal ibp41g4 f { get { return prime2; } set { prime2 = value; } }
+	internal ibp41g4 g { get { return exponent1; } set { exponent1 = value; } }
+	internal ibp41g4 h { get { return exponent2; } set { exponent2 = value; } }
+	internal ibp41g4 i { get { return coefficient; } set { coefficient = value; } }
+	internal OtherPrimeInfos j { get { return otherPrimeInfos; } set { otherPrimeInfos = value; } }
 }
 }

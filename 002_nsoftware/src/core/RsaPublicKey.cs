@@ -40,5 +40,8 @@ internal class RsaPublicKey : ibp41g2
 		publicExponent.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal ibp41g4 a { get { return modulus; } set { modulus = value; } }
+	internal ibp41g4 b { get { return publicExponent; } set { publicExponent = value; } }
 }
 }

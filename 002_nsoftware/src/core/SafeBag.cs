@@ -17,8 +17,8 @@ namespace nsoftware.core
 internal class SafeBag : ibp41g2 
 {
 	internal BagId bagId = new BagId();
-	internal ibp41ih bagValue = new ibp41ih(160);
-	internal ibp41ip bagAttributes = new ibp41ip();
+	internal ExplicitTagged bagValue = new ExplicitTagged(160);
+	internal AttributeSet bagAttributes = new AttributeSet();
 	public SafeBag()
 	{
 		ug = 48;
@@ -43,17 +43,17 @@ internal class SafeBag : ibp41g2
 		c(body);
 		bagId.dw(body);
 		ibp41gl error = null;
-		bool mismatch = !bagId.a.Equals(ibp41a5.ab);
+		bool mismatch = !bagId.a.Equals(Oids.ShroudedKeyBag);
 		if (!mismatch)
 		{
-			bagValue.a(body, new ibp41g9());
+			bagValue.a(body, new EncryptedPrivateKeyInfo());
 		}
 		else
 		{
-			mismatch = !bagId.a.Equals(ibp41a5.ac);
+			mismatch = !bagId.a.Equals(Oids.CertBag);
 			if (!mismatch)
 			{
-				bagValue.a(body, new ibp41q());
+				bagValue.a(body, new CertBag());
 			}
 			else
 			{
@@ -75,5 +75,9 @@ internal class SafeBag : ibp41g2
 		absent = error == null;
 		if (!absent) throw error;
 	}
+	// Field names as the callers use them (declaration order).
+	internal BagId a { get { return bagId; } set { bagId = value; } }
+	internal ExplicitTagged b { get { return bagValue; } set { bagValue = value; } }
+	internal AttributeSet c { get { return bagAttributes; } set { bagAttributes = value; } }
 }
 }

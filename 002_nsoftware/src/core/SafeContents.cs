@@ -41,5 +41,7 @@ internal class SafeContents : ibp41g2
 		}
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal nsoftware.core.j2cs.ibp41d a { get { return bags; } set { bags = value; } }
 }
 }

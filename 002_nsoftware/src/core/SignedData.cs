@@ -10,7 +10,7 @@ namespace nsoftware.core
  */
 internal class SignedData : ibp41g2 
 {
-	internal ibp41eb version = new ibp41eb();
+	internal CmsVersion version = new CmsVersion();
 	internal DigestAlgorithmIdentifiers digestAlgorithms = new DigestAlgorithmIdentifiers();
 	internal ContentInfo contentInfo = new ContentInfo(true);
 	internal ExtendedCertificatesAndCertificates certificates = new ExtendedCertificatesAndCertificates();

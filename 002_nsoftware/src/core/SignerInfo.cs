@@ -5,10 +5,10 @@ namespace nsoftware.core
 {
 internal class SignerInfo : ibp41g2 
 {
-	internal ibp41eb version = new ibp41eb();
-	internal ibp41gx issuerAndSerialNumber = new ibp41gx();
+	internal CmsVersion version = new CmsVersion();
+	internal IssuerAndSerialNumber issuerAndSerialNumber = new IssuerAndSerialNumber();
 	internal DigestAlgorithmIdentifier digestAlgorithm = new DigestAlgorithmIdentifier();
-	internal ibp41dx authenticatedAttributes = new ibp41dx();
+	internal AttributeSet authenticatedAttributes = new AttributeSet();
 	internal DigestEncryptionAlgorithmIdentifier digestEncryptionAlgorithm = new DigestEncryptionAlgorithmIdentifier();
 	internal EncryptedDigest encryptedDigest = new EncryptedDigest();
 	internal ibp41ju unauthenticatedAttributes = new ibp41ju();

@@ -22,7 +22,7 @@ namespace nsoftware.core
  */
 internal class SubjectPublicKeyInfo : ibp41g2
 {
-	internal ibp41d2 algorithm = new ibp41d2();
+	internal AlgorithmIdentifier algorithm = new AlgorithmIdentifier();
 	internal ibp41ff keyData = new ibp41ff();
 	internal ibp41g2 publicKey = null;
 	public SubjectPublicKeyInfo()
@@ -57,13 +57,13 @@ internal class SubjectPublicKeyInfo : ibp41g2
 
 		ibp41de keyStream = new ibp41de(keyBytes);
 		
-		if (algorithm.a.a.Equals(ibp41a5.c))
+		if (algorithm.a.a.Equals(Oids.RsaEncryption))
 		{
 			RsaPublicKey key = new RsaPublicKey();
 			key.dw(keyStream);
 			publicKey = key;
 		}
-		else if (algorithm.a.a.Equals(ibp41a5.a))
+		else if (algorithm.a.a.Equals(Oids.Dsa))
 		{
 			ibp41g4 key = new ibp41g4();
 			key.dw(keyStream);
@@ -76,5 +76,9 @@ internal class SubjectPublicKeyInfo : ibp41g2
 		
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal AlgorithmIdentifier a { get { return algorithm; } set { algorithm = value; } }
+	internal ibp41ff b { get { return keyData; } set { keyData = value; } }
+	internal ibp41g2 c { get { return publicKey; } set { publicKey = value; } }
 }
 }

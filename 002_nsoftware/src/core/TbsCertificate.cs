@@ -5,12 +5,12 @@ namespace nsoftware.core
 {
 internal class TbsCertificate : ibp41g2 
 {
-	internal ibp41ih version = new ibp41ih(160);
-	internal ibp41gq serialNumber = new ibp41gq();
-	internal ibp41d2 signature = new ibp41d2();
-	internal ibp41i7 issuer = new ibp41i7();
+	internal ExplicitTagged version = new ExplicitTagged(160);
+	internal CertificateSerialNumber serialNumber = new CertificateSerialNumber();
+	internal AlgorithmIdentifier signature = new AlgorithmIdentifier();
+	internal X500Name issuer = new X500Name();
 	internal Validity validity = new Validity();
-	internal ibp41i7 subject = new ibp41i7();
+	internal X500Name subject = new X500Name();
 	internal SubjectPublicKeyInfo subjectPublicKeyInfo = new SubjectPublicKeyInfo();
 	internal ibp41ju issuerUniqueId = new ibp41ju();
 	internal ibp41ju subjectUniqueId = new ibp41ju();
@@ -24,7 +24,7 @@ internal class TbsCertificate : ibp41g2
 		issuerUniqueId.a(false);
 		subjectUniqueId.a(false);
 		extensions.a(false);
-		version.xg = new ibp41eb();
+		version.xg = new CmsVersion();
 	}
 
 	public override void dv(ibp41de output)
@@ -100,5 +100,16 @@ internal class TbsCertificate : ibp41g2
 		
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal ExplicitTagged a { get { return version; } set { version = value; } }
+	internal CertificateSerialNumber b { get { return serialNumber; } set { serialNumber = value; } }
+	internal AlgorithmIdentifier c { get { return signature; } set { signature = value; } }
+	internal X500Name d { get { return issuer; } set { issuer = value; } }
+	internal Validity e { get { return validity; } set { validity = value; } }
+	internal X500Name f { get { return subject; } set { subject = value; } }
+	internal SubjectPublicKeyInfo g { get { return subjectPublicKeyInfo; } set { subjectPublicKeyInfo = value; } }
+	internal ibp41ju h { get { return issuerUniqueId; } set { issuerUniqueId = value; } }
+	internal ibp41ju i { get { return subjectUniqueId; } set { subjectUniqueId = value; } }
+	internal ibp41ju j { get { return extensions; } set { extensions = value; } }
 }
 }

@@ -3,14 +3,14 @@ namespace nsoftware.core {
 	using System.Security.Cryptography;
 
 	internal class ThreeDSecureSignatureVerifier {
-		private static bool VerifySignature(ibp41a certificate, byte[] signatureValue, byte[] digest) {
+		private static bool VerifySignature(Certificate certificate, byte[] signatureValue, byte[] digest) {
 			if ((certificate == null) || (signatureValue == null) || (digest == null))
 				return false;
 
 			try {
-				ibp41kg publicKey = (ibp41kg)(object)(certificate.a.g.c);
+				RsaPublicKey publicKey = (RsaPublicKey)(object)(certificate.a.g.c);
 				byte[] decrypted = ibp41k1.a(signatureValue, publicKey.a.a, publicKey.b.a);
-				ibp41h6 digestInfo = new ibp41h6();
+				DigestInfo digestInfo = new DigestInfo();
 				digestInfo.a(decrypted);
 				byte[] signedDigest = digestInfo.b.a;
 
@@ -19,7 +19,7 @@ namespace nsoftware.core {
 				return false;
 			}
 		}
-		private static bool VerifyCertificate(ibp41a certificate, ibp41a issuer) {
+		private static bool VerifyCertificate(Certificate certificate, Certificate issuer) {
 			if ((certificate == null) || (issuer == null))
 				return false;
 
@@ -27,19 +27,19 @@ namespace nsoftware.core {
 				string keyAlgorithm = "";
 				string hashAlgorithm = "";
 
-				if (certificate.b.a.a.Equals(ibp41a5.e)) {
+				if (certificate.b.a.a.Equals(Oids.Md5WithRsa)) {
 					keyAlgorithm = "rsa";
 					hashAlgorithm = "md5";
-				} else if (certificate.b.a.a.Equals(ibp41a5.d)) {
+				} else if (certificate.b.a.a.Equals(Oids.Md2WithRsa)) {
 					keyAlgorithm = "rsa";
 					hashAlgorithm = "md2";
-				} else if (certificate.b.a.a.Equals(ibp41a5.f)) {
+				} else if (certificate.b.a.a.Equals(Oids.Sha1WithRsa)) {
 					keyAlgorithm = "rsa";
 					hashAlgorithm = "sha1";
 				} else
 					return false;
 
-				ibp41kg issuerKey = (ibp41kg)(object)(issuer.a.g.c);
+				RsaPublicKey issuerKey = (RsaPublicKey)(object)(issuer.a.g.c);
 				byte[] decrypted = null;
 				byte[] computedDigest = null;
 
@@ -55,7 +55,7 @@ namespace nsoftware.core {
 					computedDigest = ibp41gt.a(certificate.a.a());
 				}
 
-				ibp41h6 digestInfo = new ibp41h6();
+				DigestInfo digestInfo = new DigestInfo();
 				digestInfo.a(decrypted);
 				byte[] signedDigest = digestInfo.b.a;
 
@@ -70,7 +70,7 @@ namespace nsoftware.core {
 			byte[] computedDigest;
 			byte[] signedInfoBytes;
 			byte[] signedInfoDigest;
-			ibp41a certificate = null;
+			Certificate certificate = null;
 			string xmldsigNamespace = "http://www.w3.org/2000/09/xmldsig#";
 
 			try {
@@ -242,7 +242,7 @@ namespace nsoftware.core {
 					continue;
 
 				signingCertificate = StripWhitespace(ibp41i.e(parser.t()));
-				certificate = new ibp41a();
+				certificate = new Certificate();
 
 				try {
 					certificate.a(ibp41i.d(ibp41i.g(signingCertificate)));
@@ -283,7 +283,7 @@ namespace nsoftware.core {
 				if ((rootCertificate == null) || (rootCertificate.Length == 0))
 					break;
 
-				ibp41a root = new ibp41a();
+				Certificate root = new Certificate();
 
 				try {
 					root.a(ibp41i.d(ibp41i.g(rootCertificate)));

@@ -30,5 +30,8 @@ internal class Validity : ibp41g2
 		notAfter.dw(body);
 		body.z();
 	}
+	// Field names as the callers use them (declaration order).
+	internal ibp41if a { get { return notBefore; } set { notBefore = value; } }
+	internal ibp41if b { get { return notAfter; } set { notAfter = value; } }
 }
 }

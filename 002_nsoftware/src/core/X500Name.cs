@@ -16,5 +16,7 @@ internal class X500Name : ibp41g2 {
 	public override void dw(ibp41de input) {
 		rdnSequence.dw(input);
 	}
+	// Field names as the callers use them (declaration order).
+	internal RdnSequence a { get { return rdnSequence; } set { rdnSequence = value; } }
 }
 }

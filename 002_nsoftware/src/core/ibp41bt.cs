@@ -3,7 +3,7 @@ namespace nsoftware.core
 	internal class ibp41bt
 	{
 		internal string a = ibp41d4.hx;
-		internal ibp41ix b = null;
+		internal ExtendedCertificateOrCertificate b = null;
 		public ibp41bt()
 		{
 		}

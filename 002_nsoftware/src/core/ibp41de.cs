@@ -534,5 +534,34 @@ internal class ibp41de {
 		}
 		return this.bin_stream_w.a();
 	}
+	// Short names under which the ASN.1 classes call this codec.
+	internal void a(byte[] data, bool definite, int length, bool eocInline) { append(data, definite, length, eocInline); }
+	internal void a(int value, int type) { encodeInteger(value, type); }
+	internal void a(string oid, int type) { toObjectId(oid, type); }
+	internal void a(byte[] value, int type) { toTaggedBitString(value, type); }
+	internal string a() { return getObjectIDString(); }
+	internal void a(bool value) { setDefiniteLength(value); }
+	internal byte[] aa() { return getBitString(); }
+	internal void b(int tag) { setTag(tag); }
+	internal void b(byte[] value, int type) { toTagged(value, type); }
+	internal void b(string oid) { toObjectId(oid); }
+	internal byte[] c() { return getEncoding(); }
+	internal void c(int value) { toInteger(value); }
+	internal int d() { return peekByte(); }
+	internal void h() { toNull(); }
+	internal byte[] i() { return serialize(); }
+	internal ibp41de j() { return decap(); }
+	internal bool m() { return isDefiniteLength(); }
+	internal bool n() { return atEnd(); }
+	internal bool o() { return hasInlineEoc(); }
+	internal int p() { return getInteger(); }
+	internal void q() { getType(); }
+	internal int r() { return getStLength(); }
+	internal int t() { return peekType(); }
+	internal void u() { setSequenceTag(); }
+	internal bool v() { return hasInputStream(); }
+	internal ibp41de x() { return getSubBERDecoder(); }
+	internal int y() { return getTag(); }
+	internal void z() { finish(); }
 }
 }

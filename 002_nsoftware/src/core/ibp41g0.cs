@@ -43,16 +43,16 @@ internal class ibp41g0 : ibp41d4 {
 	// Mapping of OIDs to X500Symbols
 	protected internal static Hashtable DN_X500_STYLE = new Hashtable();
 	static ibp41g0() {
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.a1, "E");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.ap, "CN");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.ar, "C");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.@as, "L");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.at, "S");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.au, "STREET");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.av, "O");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.aw, "OU");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.ax, "T");
-		ibp41gj.a(DN_X500_STYLE, ibp41a5.ay, "PostalCode");
+		ibp41gj.a(DN_X500_STYLE, Oids.EmailAddress, "E");
+		ibp41gj.a(DN_X500_STYLE, Oids.CommonName, "CN");
+		ibp41gj.a(DN_X500_STYLE, Oids.Country, "C");
+		ibp41gj.a(DN_X500_STYLE, Oids.Locality, "L");
+		ibp41gj.a(DN_X500_STYLE, Oids.State, "S");
+		ibp41gj.a(DN_X500_STYLE, Oids.Street, "STREET");
+		ibp41gj.a(DN_X500_STYLE, Oids.Organization, "O");
+		ibp41gj.a(DN_X500_STYLE, Oids.OrganizationalUnit, "OU");
+		ibp41gj.a(DN_X500_STYLE, Oids.Title, "T");
+		ibp41gj.a(DN_X500_STYLE, Oids.PostalCode, "PostalCode");
 	}
 	public static string oidToOpenSSLSymbol(string oid) {
 		return (string)ibp41gj.a(DN_X500_STYLE, oid);

@@ -295,7 +295,7 @@ namespace nsoftware.core
 		public String d() 
 		{ 
 			String result = ibp41d4.hx;
-			byte[] value = f(ibp41a5.a4);
+			byte[] value = f(Oids.SubjectAltName);
 
 			if (value != null && value.Length > 0) {
 				ibp41de reader = new ibp41de(value);
@@ -385,12 +385,12 @@ namespace nsoftware.core
 		/// <returns>MS certificate template string</returns>
 		public String ae()
 		{
-			byte[] value = f(ibp41a5.a7);
+			byte[] value = f(Oids.ExtendedKeyUsage);
 
 			if (value != null && value.Length > 0)
 			{
 				String result = ibp41d4.hx;
-				ibp41ig templates = new ibp41ig();
+				ExtKeyUsage templates = new ExtKeyUsage();
 				templates.a(value);
 
 				for (int index=0; index<templates.xh.c(); index++)
@@ -414,7 +414,7 @@ namespace nsoftware.core
 			if (!isNew)
 				throw new ibp41gl(202, "This property may not be set when a certificate is loaded.");
 			
-			ibp41ig templates = new ibp41ig();
+			ExtKeyUsage templates = new ExtKeyUsage();
 			String[] names = ibp41i.c(value, ",");
 
 			for (int index=0; index<names.Length; index++)
@@ -424,7 +424,7 @@ namespace nsoftware.core
 				template.a = name;
 				templates.a(template);
 			}
-			a(ibp41a5.a7, templates.a());
+			a(Oids.ExtendedKeyUsage, templates.a());
 		}
 
 		/// <summary>
@@ -432,7 +432,7 @@ namespace nsoftware.core
 		/// </summary>
 		/// <returns>EFS information</returns>
 		public String ad() {
-			byte[] value = f(ibp41a5.a6);
+			byte[] value = f(Oids.AuthorityKeyIdentifier);
             
 			// Build EFS string
 			if (value != null && value.Length > 0) {
@@ -442,7 +442,7 @@ namespace nsoftware.core
 				while (!reader.n()) {
 					ibp41de item = new ibp41de(reader.c());
 					item.q();
-					if (item.a().Equals(ibp41a5.ap)) {
+					if (item.a().Equals(Oids.CommonName)) {
 						return ibp41i.b(item.c());
 					}
 				}
@@ -691,7 +691,7 @@ namespace nsoftware.core
 		/// <returns>Key Usage bit settings</returns>
 		public int p()
 		{
-			byte[] value = f(ibp41a5.a3);
+			byte[] value = f(Oids.KeyUsage);
 			if (value != null && value.Length > 0)
 			{
 				ibp41ff bits = new ibp41ff();
@@ -720,7 +720,7 @@ namespace nsoftware.core
 				ibp41ff bits = new ibp41ff();
 				bits.a = ibp41i.a(keyUsage, 2);
 
-				a(ibp41a5.a3, bits.a());
+				a(Oids.KeyUsage, bits.a());
 			}
 			else
 			{
@@ -730,7 +730,7 @@ namespace nsoftware.core
 				if (extensions != null) {
 					for(int index=0; index < extensions.c(); ++index) {
 						ibp41ew extension = (ibp41ew)extensions.b(index);
-						if (ibp41a5.a3.Equals(extension.b())) {
+						if (Oids.KeyUsage.Equals(extension.b())) {
 							extensions.a(index);
 							break;
 						}

@@ -136,9 +136,9 @@ namespace nsoftware.core
 				}
 			}
 		}
-		private ibp41ix ParseCertificate(byte[] data)
+		private ExtendedCertificateOrCertificate ParseCertificate(byte[] data)
 		{
-			ibp41ix certificate = new ibp41ix();
+			ExtendedCertificateOrCertificate certificate = new ExtendedCertificateOrCertificate();
 			certificate.a(data);
 			return certificate;
 		}
@@ -332,46 +332,46 @@ namespace nsoftware.core
 			}
 			return info;
 		}
-		protected internal byte[] e(ibp41ix certificate)
+		protected internal byte[] e(ExtendedCertificateOrCertificate certificate)
 		{
 			return ibp41i.h(certificate.a());
 		}
-		protected internal string c(ibp41ix certificate)
+		protected internal string c(ExtendedCertificateOrCertificate certificate)
 		{
 			System.DateTime date = ibp41hp.a(certificate.a.a.e.a.a);
 			return ibp41hp.a(date, "dd-MMM-yyyy HH:mm:ss");
 		}
-		protected internal string j(ibp41ix certificate)
+		protected internal string j(ExtendedCertificateOrCertificate certificate)
 		{
 			System.DateTime date = ibp41hp.a(certificate.a.a.e.b.a);
 			return ibp41hp.a(date, "dd-MMM-yyyy HH:mm:ss");
 		}
-		protected internal nsoftware.core.j2cs.ibp41d l(ibp41ix certificate)
+		protected internal nsoftware.core.j2cs.ibp41d l(ExtendedCertificateOrCertificate certificate)
 		{
 			nsoftware.core.j2cs.ibp41d extensions = new nsoftware.core.j2cs.ibp41d();
 			if (certificate.a.a.j.e)
 			{
-				ibp41dl list = new ibp41dl();
+				Extensions list = new Extensions();
 				list.a(certificate.a.a.j.uh);
 				for (int index = 0; index < list.a.c(); index++)
 				{
-					ibp41cg extension = (ibp41cg)list.a.d(index);
+					Extension extension = (Extension)list.a.d(index);
 					extensions.Add(new ibp41ew(extension.a.a, extension.c.a));
 				}
 			}
 			return extensions;
 		}
-		protected internal string b(ibp41ix certificate)
+		protected internal string b(ExtendedCertificateOrCertificate certificate)
 		{
 			nsoftware.core.j2cs.ibp41d names = certificate.a.a.d.a.a;
 			string result = ibp41d4.hx;
 			for (int index = 0; index < names.c(); index++)
 			{
-				ibp41cy relativeName = (ibp41cy)names.d(index);
+				RelativeDistinguishedName relativeName = (RelativeDistinguishedName)names.d(index);
 				nsoftware.core.j2cs.ibp41d attributes = relativeName.a;
 				for (int attributeIndex = 0; attributeIndex < attributes.c(); attributeIndex++)
 				{
-					ibp41bj attribute = (ibp41bj)attributes.d(attributeIndex);
+					AttributeTypeAndValue attribute = (AttributeTypeAndValue)attributes.d(attributeIndex);
 					string attributeName = attribute.a.a;
 					string attributeValue = ibp41d4.hx;
 					if (attribute.b.ug == 30)
@@ -402,33 +402,33 @@ namespace nsoftware.core
 			}
 			return result;
 		}
-		protected internal static string a(ibp41ix certificate)
+		protected internal static string a(ExtendedCertificateOrCertificate certificate)
 		{
 			byte[] keyData = certificate.a.a.g.a();
 			string algorithm = certificate.a.a.g.a.a.a;
-			if (algorithm.Equals(ibp41a5.c))
+			if (algorithm.Equals(Oids.RsaEncryption))
 			{
 				keyData = ibp41i.c(keyData, "RSA PUBLIC KEY");
 			}
 			else
 			{
-				if (algorithm.Equals(ibp41a5.a))
+				if (algorithm.Equals(Oids.Dsa))
 				{
 					keyData = ibp41i.c(keyData, "DSA PUBLIC KEY");
 				}
 			}
 			return ibp41i.b(keyData);
 		}
-		protected internal string d(ibp41ix certificate)
+		protected internal string d(ExtendedCertificateOrCertificate certificate)
 		{
 			string algorithm = certificate.a.a.g.a.a.a;
-			if (algorithm.Equals(ibp41a5.c))
+			if (algorithm.Equals(Oids.RsaEncryption))
 			{
 				return ibp41km.vl;
 			}
 			else
 			{
-				if (algorithm.Equals(ibp41a5.a))
+				if (algorithm.Equals(Oids.Dsa))
 				{
 					return ibp41km.vm;
 				}
@@ -438,12 +438,12 @@ namespace nsoftware.core
 				}
 			}
 		}
-		protected internal int k(ibp41ix certificate)
+		protected internal int k(ExtendedCertificateOrCertificate certificate)
 		{
 			ibp41g2 publicKey = certificate.a.a.g.c;
-			if (publicKey is ibp41kg)
+			if (publicKey is RsaPublicKey)
 			{
-				return RoundedKeySize(((ibp41kg)publicKey).a.a);
+				return RoundedKeySize(((RsaPublicKey)publicKey).a.a);
 			}
 			else
 			{
@@ -459,7 +459,7 @@ namespace nsoftware.core
 			int bits = new ibp41fs(modulus).j();
 			return (bits + 7) / 8 * 8;
 		}
-		protected internal string i(ibp41ix certificate)
+		protected internal string i(ExtendedCertificateOrCertificate certificate)
 		{
 			byte[] serial = certificate.a.a.b.a;
 			string hex = new ibp41fs(1, serial).k(16).ToUpper();
@@ -469,22 +469,22 @@ namespace nsoftware.core
 			}
 			return hex;
 		}
-		protected internal string m(ibp41ix certificate)
+		protected internal string m(ExtendedCertificateOrCertificate certificate)
 		{
 			string algorithm = certificate.a.b.a.a;
-			if (algorithm.Equals(ibp41a5.ak))
+			if (algorithm.Equals(Oids.Sha1WithRsaSignature))
 			{
 				return "sha1RSA";
 			}
 			else
 			{
-				if (algorithm.Equals(ibp41a5.f))
+				if (algorithm.Equals(Oids.Sha1WithRsa))
 				{
 					return "RSA_SHA1RSA";
 				}
 				else
 				{
-					if (algorithm.Equals(ibp41a5.b))
+					if (algorithm.Equals(Oids.DsaWithSha1))
 					{
 						return "DATA_STRUCTURE";
 					}
@@ -495,17 +495,17 @@ namespace nsoftware.core
 				}
 			}
 		}
-		protected internal string f(ibp41ix certificate)
+		protected internal string f(ExtendedCertificateOrCertificate certificate)
 		{
 			nsoftware.core.j2cs.ibp41d names = certificate.a.a.f.a.a;
 			string result = ibp41d4.hx;
 			for (int index = 0; index < names.c(); index++)
 			{
-				ibp41cy relativeName = (ibp41cy)names.d(index);
+				RelativeDistinguishedName relativeName = (RelativeDistinguishedName)names.d(index);
 				nsoftware.core.j2cs.ibp41d attributes = relativeName.a;
 				for (int attributeIndex = 0; attributeIndex < attributes.c(); attributeIndex++)
 				{
-					ibp41bj attribute = (ibp41bj)attributes.d(attributeIndex);
+					AttributeTypeAndValue attribute = (AttributeTypeAndValue)attributes.d(attributeIndex);
 					string attributeName = attribute.a.a;
 					string attributeValue = ibp41d4.hx;
 					if (attribute.b.ug == 30)
@@ -536,9 +536,9 @@ namespace nsoftware.core
 			}
 			return result;
 		}
-		protected internal string g(ibp41ix certificate)
+		protected internal string g(ExtendedCertificateOrCertificate certificate)
 		{
-			switch (((ibp41eb)certificate.a.a.a.xg).a)
+			switch (((CmsVersion)certificate.a.a.a.xg).a)
 			{
 				case 0:
 				{
@@ -608,7 +608,7 @@ namespace nsoftware.core
 				return h(found.b);
 			}
 		}
-		protected internal ibp41lg h(ibp41ix certificate)
+		protected internal ibp41lg h(ExtendedCertificateOrCertificate certificate)
 		{
 			if (certificate == null)
 			{
@@ -618,18 +618,18 @@ namespace nsoftware.core
 			ibp41g2 keyInfo = certificate.a.a.g.c;
 			try
 			{
-				if (keyInfo is ibp41kg)
+				if (keyInfo is RsaPublicKey)
 				{
 					ibp41jl factory = ibp41jl.a("RSA");
-					ibp41fs modulus = new ibp41fs(1, ((ibp41kg)keyInfo).a.a);
-					ibp41fs exponent = new ibp41fs(1, ((ibp41kg)keyInfo).b.a);
+					ibp41fs modulus = new ibp41fs(1, ((RsaPublicKey)keyInfo).a.a);
+					ibp41fs exponent = new ibp41fs(1, ((RsaPublicKey)keyInfo).b.a);
 					publicKey = factory.c(new ibp41cc(modulus, exponent));
 				}
 				else
 				{
 					if (keyInfo is ibp41g4)
 					{
-						ibp41h4 parameters = new ibp41h4();
+						DsaParameters parameters = new DsaParameters();
 						parameters.a(certificate.a.a.g.a.b.a());
 						ibp41fs y = new ibp41fs(1, ((ibp41g4)keyInfo).a);
 						ibp41fs p = new ibp41fs(1, parameters.a.a);
@@ -791,7 +791,7 @@ namespace nsoftware.core
 		public ibp41km[] dh(string friendlyName)
 		{
 			nsoftware.core.j2cs.ibp41d chain = new nsoftware.core.j2cs.ibp41d();
-			ibp41ix certificate = null;
+			ExtendedCertificateOrCertificate certificate = null;
 			for (int index = 0; index < wl.c(); index++)
 			{
 				ibp41bt entry = (ibp41bt)wl.d(index);
@@ -830,7 +830,7 @@ namespace nsoftware.core
 			ibp41km[] certificates = new ibp41km[wl.c()];
 			for (int index = 0; index < certificates.Length; index++)
 			{
-				ibp41ix certificate = ((ibp41bt)wl.d(index)).b;
+				ExtendedCertificateOrCertificate certificate = ((ibp41bt)wl.d(index)).b;
 				certificates[index] = new ibp41km(ibp41i.c(e(certificate), "CERTIFICATE"));
 			}
 			return certificates;
