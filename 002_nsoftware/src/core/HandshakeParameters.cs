@@ -400,15 +400,15 @@ internal class HandshakeParameters
       throw new ibp41gl
 (278, "Have no Certificate to get private keys from");
     RSAParameters parameters = default(RSAParameters);
-    ibp41eh key = (ibp41eh)
+    IEntryValueSource key = (IEntryValueSource)
 certificate.e();
     parameters.Modulus = this.ToBytes
 (key.bk());
     parameters.D = this.ToBytes(key.bj
 ());
-    if (key is ibp41j8)
+    if (key is IExtendedValueSource)
     {
-      ibp41j8 fullKey = (ibp41j8)
+      IExtendedValueSource fullKey = (IExtendedValueSource)
 key;
       parameters.Exponent = this.ToBytes
 (fullKey.bd());
@@ -430,7 +430,7 @@ key;
       {
         return rsaParameters;
       }
-      ibp41hz key = (ibp41hz)
+      IKeyedValueSource key = (IKeyedValueSource)
 certificate.b();
       RSAParameters parameters = default(RSAParameters);
       if (key != null)
@@ -453,10 +453,10 @@ certificate.b();
       throw new ibp41gl
 (278, "Have no Certificate to get private keys from");
     }
-    ibp41be key = (ibp41be)
+    ICompositeValueSource key = (ICompositeValueSource)
 certificate.e();
     DSAParameters parameters = default(DSAParameters);
-    ibp41fk domain = null;
+    IValueGroup domain = null;
     if (key != null)
     {
       parameters.X = this.ToBytes
@@ -479,12 +479,12 @@ certificate.e();
   {
     if (certificate != null && certificate.t() == 2)
     {
-      ibp41kp key = (ibp41kp)
+      IGroupedValueSource key = (IGroupedValueSource)
 certificate.b();
       if (key != null)
       {
         DSAParameters parameters = default(DSAParameters);
-        ibp41fk domain = null;
+        IValueGroup domain = null;
         if (key != null)
         {
           parameters.Y = this.ToBytes

@@ -28,7 +28,7 @@ namespace nsoftware.core
 
 	interface ICompositeValueSource : IValueGroupSource, ibp41j6 {
 
-		ibp41fs GetCompositeValue();
+		ibp41fs cn(); // private value x
 	} // ICompositeValueSource
 
 	interface IItemStore {
@@ -89,7 +89,7 @@ namespace nsoftware.core
 
 	interface IEntryValueSource : ibp41j6, IValueSource {
 
-		ibp41fs GetEntryValue();
+		ibp41fs bj(); // private exponent
 	} // IEntryValueSource
 
 	interface ISessionEvents {
@@ -123,14 +123,14 @@ namespace nsoftware.core
 
 	interface IValueGroup {
 
-		ibp41fs GetFirst();
-		ibp41fs GetSecond();
-		ibp41fs GetThird();
+		ibp41fs cx(); // p
+		ibp41fs cy(); // q
+		ibp41fs cz(); // g
 	}
 
 	interface IByteSource {
 
-		byte[] GetBytes();
+		byte[] c2(); // encoded key
 	}
 
 	interface IRequestChannel {
@@ -167,7 +167,7 @@ namespace nsoftware.core
 
 	interface IKeyedValueSource : ibp41lg, IValueSource {
 
-		ibp41fs GetKeyedValue();
+		ibp41fs a(); // public exponent
 	} // IKeyedValueSource
 
 	interface IDataEvents {
@@ -181,12 +181,12 @@ namespace nsoftware.core
 	
 	interface IExtendedValueSource : IEntryValueSource {
 
-		ibp41fs GetFirstValue();
-		ibp41fs GetSecondValue();
-		ibp41fs GetThirdValue();
-		ibp41fs GetFourthValue();
-		ibp41fs GetFifthValue();
-		ibp41fs GetSixthValue();
+		ibp41fs bd(); // public exponent
+		ibp41fs be(); // prime p
+		ibp41fs bf(); // prime q
+		ibp41fs bg(); // exponent p
+		ibp41fs bh(); // exponent q
+		ibp41fs bi(); // CRT coefficient
 	} // IExtendedValueSource
 
 	interface IByteWriter {
@@ -216,7 +216,7 @@ namespace nsoftware.core
 
 	interface IValueGroupSource {
 
-		IValueGroup GetValueGroup();
+		IValueGroup c1(); // domain parameters
 	} // IValueGroupSource
 
 	interface IRawDataEvents : ISecureEvents {
@@ -227,12 +227,12 @@ namespace nsoftware.core
 
 	interface IGroupedValueSource : IValueGroupSource, ibp41lg {
 
-		ibp41fs GetGroupedValue();
+		ibp41fs c0(); // public value y
 	} // IGroupedValueSource
 
 	interface IValueSource {
 
-		ibp41fs GetValue();
+		ibp41fs bk(); // modulus
 	} // IValueSource
 
 	interface INameSource {

@@ -134,7 +134,7 @@ namespace nsoftware.core {
 			}
 		}
 		
-		private class RsaPublicKey : ibp41hz {
+		private class RsaPublicKey : IKeyedValueSource {
 			private ibp41fs modulus = null;
 			private ibp41fs publicExponent = null;
 			internal RsaPublicKey(ibp41cc spec) {
@@ -172,10 +172,10 @@ namespace nsoftware.core {
 				return base.GetHashCode();
 			}
 			public override bool Equals(object obj) {
-				if (!(obj is ibp41hz))
+				if (!(obj is IKeyedValueSource))
 					return false;
 				
-				ibp41hz Spec = (ibp41hz) obj;
+				IKeyedValueSource Spec = (IKeyedValueSource) obj;
 				if (Spec.bk().Equals(modulus) && Spec.a().Equals(publicExponent))
 					return true;
 				
@@ -183,7 +183,7 @@ namespace nsoftware.core {
 			}
 		}
 		
-		private class RsaPrivateKey : ibp41eh {
+		private class RsaPrivateKey : IEntryValueSource {
 			private ibp41fs modulus = null;
 			private ibp41fs privateExponent = null;
 			internal RsaPrivateKey(ibp41ct spec) {
@@ -206,10 +206,10 @@ namespace nsoftware.core {
 				return base.GetHashCode();
 			}
 			public override bool Equals(object obj) {
-				if (!(obj is ibp41eh))
+				if (!(obj is IEntryValueSource))
 					return false;
 
-				ibp41eh Spec = (ibp41eh) obj;
+				IEntryValueSource Spec = (IEntryValueSource) obj;
 				if (Spec.bk().Equals(modulus) && Spec.bj().Equals(privateExponent))
 					return true;
 
@@ -217,7 +217,7 @@ namespace nsoftware.core {
 			}
 		}
 		
-		private class RsaCrtPrivateKey : ibp41j8 {
+		private class RsaCrtPrivateKey : IExtendedValueSource {
 			private ibp41fs modulus = null;
 			private ibp41fs privateExponent = null;
 			private ibp41fs publicExponent = null;
@@ -298,10 +298,10 @@ namespace nsoftware.core {
 				return base.GetHashCode();
 			}
 			public override bool Equals(object obj) {
-				if (!(obj is ibp41j8))
+				if (!(obj is IExtendedValueSource))
 					return false;
 
-				ibp41j8 Spec = (ibp41j8) obj;
+				IExtendedValueSource Spec = (IExtendedValueSource) obj;
 				if (Spec.bk().Equals(modulus) && Spec.bd().Equals(publicExponent) && Spec.bj().Equals(privateExponent) && Spec.be().Equals(primeP) && Spec.bf().Equals(primeQ) && Spec.bg().Equals(primeExponentP) && Spec.bh().Equals(primeExponentQ) && Spec.bi().Equals(crtCoefficient))
 					return true;
 
@@ -375,7 +375,7 @@ namespace nsoftware.core {
 			}
 			return new ibp41ah.DsaPrivateKey((ibp41dz) spec);
 		}
-		private class DsaParameters : ibp41fk {
+		private class DsaParameters : IValueGroup {
 			private ibp41fs prime = null;
 			private ibp41fs subprime = null;
 			private ibp41fs generator = null;
@@ -394,9 +394,9 @@ namespace nsoftware.core {
 				return generator;
 			}
 		}
-		private class DsaPublicKey : ibp41kp {
+		private class DsaPublicKey : IGroupedValueSource {
 			private ibp41fs publicValue = null;
-			private ibp41fk parameters = null;
+			private IValueGroup parameters = null;
 			internal DsaPublicKey(ibp41ej spec) {
 				publicValue = spec.b();
 				parameters = new ibp41ah.DsaParameters(spec.d(), spec.a(), spec.c());
@@ -404,7 +404,7 @@ namespace nsoftware.core {
 			public ibp41fs c0() {
 				return publicValue;
 			}
-			public ibp41fk c1() {
+			public IValueGroup c1() {
 				return parameters;
 			}
 			public byte[] c2() {
@@ -435,20 +435,20 @@ namespace nsoftware.core {
 				return base.GetHashCode();
 			}
 			public override bool Equals(object obj) {
-				if (!(obj is ibp41kp))
+				if (!(obj is IGroupedValueSource))
 					return false;
 				
-				ibp41kp Spec = (ibp41kp) obj;
-				ibp41fk Pms = Spec.c1();
+				IGroupedValueSource Spec = (IGroupedValueSource) obj;
+				IValueGroup Pms = Spec.c1();
 				if (Pms.cx().Equals(parameters.cx()) && Pms.cy().Equals(parameters.cy()) && Pms.cz().Equals(parameters.cz()) && Spec.c0().Equals(publicValue))
 					return true;
 				
 				return false;
 			}
 		}
-		private class DsaPrivateKey : ibp41be {
+		private class DsaPrivateKey : ICompositeValueSource {
 			private ibp41fs privateValue = null;
-			private ibp41fk parameters = null;
+			private IValueGroup parameters = null;
 			internal DsaPrivateKey(ibp41dz spec) {
 				privateValue = spec.b();
 				parameters = new ibp41ah.DsaParameters(spec.d(), spec.a(), spec.c());
@@ -456,7 +456,7 @@ namespace nsoftware.core {
 			public ibp41fs cn() {
 				return privateValue;
 			}
-			public ibp41fk c1() {
+			public IValueGroup c1() {
 				return parameters;
 			}
 			public byte[] c2() {
@@ -484,11 +484,11 @@ namespace nsoftware.core {
 				return base.GetHashCode();
 			}
 			public override bool Equals(object obj) {
-				if (!(obj is ibp41be))
+				if (!(obj is ICompositeValueSource))
 					return false;
 				
-				ibp41be Spec = (ibp41be) obj;
-				ibp41fk Pms = Spec.c1();
+				ICompositeValueSource Spec = (ICompositeValueSource) obj;
+				IValueGroup Pms = Spec.c1();
 				if (Pms.cx().Equals(parameters.cx()) && Pms.cy().Equals(parameters.cy()) && Pms.cz().Equals(parameters.cz()) && Spec.cn().Equals(privateValue))
 					return true;
 				

@@ -877,7 +877,7 @@ namespace nsoftware.core
 			{
 				flags = 32;
 			}
-			ibp41j8 rsaKey = (ibp41j8)storeKey.wd;
+			IExtendedValueSource rsaKey = (IExtendedValueSource)storeKey.wd;
 			int keyBits = (rsaKey.bk().j() + 7) / 8 * 8;
 			ibp41hy blob = new ibp41hy();
 			blob.e(ibp41i.f(""));
