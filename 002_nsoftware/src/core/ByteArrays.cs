@@ -2,8 +2,9 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-	internal class ByteArrays
+	internal class ibp41lm
 	{
+		public static bool a(byte[] first, byte[] second) { return AreEqual(first, second); }
 
 		public static bool AreEqual(byte[] first, byte[] second)
 		{

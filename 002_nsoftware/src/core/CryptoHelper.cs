@@ -5,10 +5,29 @@ namespace nsoftware.core {
 	/// <summary>
 	///  A set of static helper methods wrapping common operations on the .NET cryptography classes.
 	/// </summary>
-	internal class CryptoHelper {
+	internal class ibp41jc {
 		#region Static Operator Methods
 
 		// Unsigned right-shift.
+		// Names as the callers use them.
+		public static void a(SymmetricAlgorithm A_0, CipherMode A_1) { SetMode(A_0, A_1); }
+		public static void a(SymmetricAlgorithm A_0, PaddingMode A_1) { SetPadding(A_0, A_1); }
+		public static void b(SymmetricAlgorithm A_0, byte[] A_1) { SetIV(A_0, A_1); }
+		public static void a(SymmetricAlgorithm A_0, byte[] A_1) { SetKey(A_0, A_1); }
+		public static void a(KeyedHashAlgorithm A_0, byte[] A_1) { SetKey(A_0, A_1); }
+		public static void a(AsymmetricAlgorithm A_0, int A_1) { SetKeySize(A_0, A_1); }
+		public static int b(HashAlgorithm A_0) { return GetHashSize(A_0); }
+		public static byte[] a(HashAlgorithm A_0) { return GetHash(A_0); }
+		public static HashAlgorithm b(string A_0, bool A_1) { return CreateHashAlgorithm(A_0, A_1); }
+		public static AsymmetricAlgorithm a(string A_0, bool A_1) { return CreateAsymmetricAlgorithm(A_0, A_1); }
+		public static byte[] a(Object A_0, byte[] A_1, string A_2, bool A_3) { return SignHash(A_0, A_1, A_2, A_3); }
+		public static bool a(Object A_0, byte[] A_1, byte[] A_2, string A_3, bool A_4) { return VerifyHash(A_0, A_1, A_2, A_3, A_4); }
+		public static byte[] a(Object A_0, byte[] A_1, bool A_2) { return Encrypt(A_0, A_1, A_2); }
+		public static byte[] a(Object A_0, byte[] A_1, bool A_2, bool A_3) { return Decrypt(A_0, A_1, A_2, A_3); }
+		public static byte[] a(ibp41fs A_0) { return GetKeyBytes(A_0); }
+		public static bool a(KeySizes[] A_0, int A_1) { return IsLegalSize(A_0, A_1); }
+		public static void a(KeySizes[] A_0) { ThrowInvalidSize(A_0); }
+
 		public static int UnsignedShiftRight(int A_0, int A_1) {
 			return (int)(((uint)A_0) >> A_1);
 		}
@@ -80,11 +99,11 @@ namespace nsoftware.core {
 				} else if (l_Type.Equals("md2")) {
 					return new ibp41ij();
 				} else if (l_Type.Equals("md4")) {
-					return new ibp41d3();
+					return new Md4();
 				} else if (l_Type.Equals("md5")) {
 					return new MD5CryptoServiceProvider();
 				} else if (l_Type.Equals("md5sha1")) {
-					return new ibp41ex();
+					return new Md5Sha1();
 				} else {
 					throw new ibp41gl(202, "Hash algorithm \"" + A_0 + "\" is not supported.");
 				}
@@ -109,7 +128,7 @@ namespace nsoftware.core {
 				if (l_Type.Equals("rsa")) {
 					return new ibp41bs(false);
 				} else if (l_Type.Equals("dsa")) {
-					return new ibp41cl(false);
+					return new ManagedDsa(false);
 				} else {
 					throw new CryptographicException("Asymmetric algorithm \"" + A_0 + "\" is not supported.");
 				}
@@ -136,7 +155,7 @@ namespace nsoftware.core {
 					l_DSAKey.ImportParameters((DSAParameters)A_0);
 					return l_DSAKey.SignHash(A_1, A_2);
 				} else {
-					ibp41cl l_DSAKey = (ibp41cl)l_Key;
+					ManagedDsa l_DSAKey = (ManagedDsa)l_Key;
 					l_DSAKey.ImportParameters((DSAParameters)A_0);
 					return l_DSAKey.a(A_1, A_2);
 				}
@@ -162,7 +181,7 @@ namespace nsoftware.core {
 						l_DSAKey.ImportParameters((DSAParameters)A_0);
 						return l_DSAKey.VerifyHash(A_2, A_3, A_1);
 					} else {
-						ibp41cl l_DSAKey = (ibp41cl)l_Key;
+						ManagedDsa l_DSAKey = (ManagedDsa)l_Key;
 						l_DSAKey.ImportParameters((DSAParameters)A_0);
 						return l_DSAKey.a(A_2, A_3, A_1);
 					}

@@ -2,8 +2,12 @@ using System.Security.Cryptography;
 
 namespace nsoftware.core
 {
-	internal class HashHelper
+	internal class ibp41gt
 	{
+		// Names as the callers use them.
+		public static byte[] a(byte[] data) { return ComputeSha1(data); }
+		public static byte[] b(byte[] data) { return ComputeCustomHash(data); }
+		public static byte[] c(byte[] data) { return ComputeMd5(data); }
 
 		public static byte[] ComputeMd5(byte[] data)
 		{

@@ -212,7 +212,7 @@ namespace nsoftware.core
 			var pbeParams = new Pkcs12PbeParams();
 			pbeParams.a(encodedParams);
 
-			var keyGenerator = new ibp41cs();
+			var keyGenerator = new Pkcs12KeyGenerator();
 			keyGenerator.a(pbeParams.a.a);
 			keyGenerator.b("SHA1");
 			keyGenerator.a(password);

@@ -2,8 +2,9 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-	internal class RsaDecryptor
+	internal class ibp41k1
 	{
+		public static byte[] a(byte[] data, byte[] modulus, byte[] exponent) { return Decrypt(data, modulus, exponent); }
 
 		public static byte[] Decrypt(byte[] data, byte[] modulus, byte[] exponent)
 		{

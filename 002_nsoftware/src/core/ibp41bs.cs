@@ -107,7 +107,7 @@ namespace nsoftware.core {
             byte[] shorterMessage = new byte[size];
             Array.Copy(message, 0, shorterMessage, size - message.Length,
                                             message.Length);
-            ibp41kx mgf = new ibp41kx();
+            Mgf1MaskGenerator mgf = new Mgf1MaskGenerator();
             byte[] part = new byte[(size - 20) - 1];
             Array.Copy(shorterMessage, 20 + 1, part, 0, (size - 20) - 1);
             byte[] first = mgf.dl(part, 20);

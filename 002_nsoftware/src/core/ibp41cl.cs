@@ -185,6 +185,9 @@ namespace nsoftware.core
       if (parameters.X != null)
         m_x = new ibp41fs(1, parameters.X);
     }
+    // Names as the callers use them.
+    public byte[] a(byte[] rgbHash, string str) { return SignHash(rgbHash, str); }
+    public bool a(byte[] rgbHash, string str, byte[] rgbSignature) { return VerifyHash(rgbHash, str, rgbSignature); }
     public byte[] SignHash(byte[] rgbHash, string str)
     {
       if (rgbHash == null) 
@@ -560,6 +563,12 @@ namespace nsoftware.core
     /// Sets the hash algorithm used for the derivation.
     /// </summary>
     public void SetHashAlgorithm(string hashAlgorithm){m_hashAlg = hashAlgorithm;}
+    // Names as the callers use them.
+    public void b(string hashAlgorithm){SetHashAlgorithm(hashAlgorithm);}
+    public void a(string password){SetPassword(password);}
+    public void a(byte[] salt){SetSalt(salt);}
+    public byte[] a(int iterations, int length){return DeriveKey(iterations, length);}
+    public byte[] b(int iterations, int length){return DeriveIV(iterations, length);}
     /// <summary>
     /// Sets the user password used for the derivation.
     /// </summary>
@@ -696,6 +705,7 @@ namespace nsoftware.core
   {
     private string m_hashName;
     public Mgf1MaskGenerator() { m_hashName="SHA1"; }
+    public byte[] dl(byte[] seed, int length) { return GenerateMask(seed, length); }
     public override byte[] GenerateMask(byte[] seed, int length)
     {
       if ( seed == null )

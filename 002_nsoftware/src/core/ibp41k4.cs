@@ -258,7 +258,7 @@ namespace nsoftware.core {
       }
     }
     private static byte[] Md4(byte[] data) {
-      ibp41d3 algorithm = new ibp41d3();
+      Md4 algorithm = new Md4();
       try {
         byte[] hash = algorithm.ComputeHash(data);
         return hash;
