@@ -150,10 +150,10 @@ namespace nsoftware.core {
 		protected static void CheckKey(byte[] A_0, int A_1) {
 			#region Member
 
-			if (IsWeakKey(A_0, 0)) {
+			if (IsWeakKey(A_0, A_1)) {
 				throw new CryptographicException("Attempt to set key with weak key");
 			}
-			if (IsSemiWeakKey(A_0, 0)) {
+			if (IsSemiWeakKey(A_0, A_1)) {
 				throw new CryptographicException("Attempt to set key with semi weak key");
 			}
 

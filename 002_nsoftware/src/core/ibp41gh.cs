@@ -1,7 +1,7 @@
 namespace nsoftware.core {
     using System.Security.Cryptography;
 
-    internal class ibp41gh : ibp41dc {
+    internal class ibp41gh : DesAlgorithm {
         public ibp41gh() {
             LegalKeySizesValue = new KeySizes[] {
                                                   new KeySizes(((64 / 1) * 2), ((64 / 1) * 3), 64)};
@@ -20,10 +20,10 @@ namespace nsoftware.core {
 
         public override void bb(byte[] key) {
             base.bb(key);
-            ibp41dc.c(KeyValue, 0);
-            ibp41dc.c(KeyValue, 8);
+            CheckKey(KeyValue, 0);
+            CheckKey(KeyValue, 8);
             if (KeyValue.Length == 24) {
-                ibp41dc.c(KeyValue, 16);
+                CheckKey(KeyValue, 16);
             }
         }
     }

@@ -300,14 +300,14 @@ namespace nsoftware.core {
       return durableKey;
     }
     private static void DesEncrypt(byte[] key, byte[] data, byte[] output, int offset) {
-      if (ibp41dc.a(key) || ibp41dc.b(key)) {
+      if (DesAlgorithm.IsWeakKey(key) || DesAlgorithm.IsSemiWeakKey(key)) {
         for (int i = offset; i < offset + 8; i++) {
           output[i] = 0;
         }
       }
       else {
         try {
-          ibp41f4 cipher = new ibp41f4();
+          DesAlgorithm cipher = new DesAlgorithm();
           ibp41jc.a(cipher, System.Security.Cryptography.PaddingMode.None);
           ibp41jc.a(cipher, System.Security.Cryptography.CipherMode.ECB);
           ibp41jc.a(cipher, key);
