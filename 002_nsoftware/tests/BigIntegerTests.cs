@@ -35,10 +35,10 @@ namespace nsoftware.Tests
 		}
 
 		[Test]
-		public void BitLengthAndShift()
+		public void BitLengthAndPow()
 		{
 			Assert.AreEqual(8, new ibp41fs(1, new byte[] { 0x80 }).j());
-			Assert.AreEqual(161, ibp41fs.hg.h(160).j());
+			Assert.AreEqual(161, ibp41fs.a(2).h(160).j());
 		}
 
 		[Test]

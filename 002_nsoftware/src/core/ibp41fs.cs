@@ -185,10 +185,10 @@ namespace nsoftware.core
 			return new ibp41fs(v - other.v);
 		}
 
-		// shiftLeft
-		public ibp41fs h(int n)
+		// pow (TWO.h(160) is TWO_POW_160 in the DSA parameter generation)
+		public ibp41fs h(int exponent)
 		{
-			return new ibp41fs(v << n);
+			return new ibp41fs(BigInteger.Pow(v, exponent));
 		}
 
 		// isProbablePrime
