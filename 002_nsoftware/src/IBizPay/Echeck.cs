@@ -5,6 +5,9 @@ using System.Windows.Forms;
 using System.Text;
 using System.Threading;
 using nsoftware.core;
+using CoreException = nsoftware.core.ibp41gl;
+using CoreBase = nsoftware.core.ibp41d4;
+using CoreUtils = nsoftware.core.ibp41gj;
 
 namespace nsoftware.IBizPay {
     /// <summary>
@@ -233,7 +236,7 @@ namespace nsoftware.IBizPay {
                     CoreException exception = new CoreException(le, -1, "External application error: " + le.Message);
                     if (OnError != null) {
                         EcheckErrorEventArgs err = new EcheckErrorEventArgs();
-                        err._ErrorCode = exception.Code; err._Description = exception.Message;
+                        err._ErrorCode = exception.Code(); err._Description = exception.Message;
                         OnError(this, err);
                     }
                     obj.RaiseError(exception);
@@ -259,7 +262,7 @@ namespace nsoftware.IBizPay {
                     CoreException exception = new CoreException(le, -1, "External application error: " + le.Message);
                     if (OnError != null) {
                         EcheckErrorEventArgs err = new EcheckErrorEventArgs();
-                        err._ErrorCode = exception.Code; err._Description = exception.Message;
+                        err._ErrorCode = exception.Code(); err._Description = exception.Message;
                         OnError(this, err);
                     }
                     obj.RaiseError(exception);

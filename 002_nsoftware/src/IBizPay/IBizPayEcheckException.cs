@@ -1,6 +1,7 @@
 using System;
 using System.Runtime.Serialization;
 using nsoftware.core;
+using CoreException = nsoftware.core.ibp41gl;
 
 namespace nsoftware.IBizPay {
     /// <summary>

@@ -1,11 +1,12 @@
 using System;
 using System.Configuration;
 using System.Text;
+using ComponentBase = nsoftware.core.ibp41d4;
 
 namespace nsoftware.core
 {
     // Base for the component classes.
-    internal class ComponentBase : IDisposable {
+    internal class ibp41d4 : IDisposable {
         protected static bool runningOnMono;
 
         // Static data...
@@ -29,7 +30,7 @@ namespace nsoftware.core
         public static bool UsePlatformSecurityApi = true;
         public static bool UseFipsCompliantApi = false;
 
-        static ComponentBase()
+        static ibp41d4()
         {
             runningOnMono = false;
             try {
@@ -55,7 +56,7 @@ namespace nsoftware.core
         protected internal object syncRoot = null;
 
         // Constructors...
-        protected internal ComponentBase(object synchronizationObject) {
+        protected internal ibp41d4(object synchronizationObject) {
             SetSyncRoot(synchronizationObject);
             SetCharsetMode(GetDefaultCharsetMode());
         }
@@ -78,24 +79,24 @@ namespace nsoftware.core
             }
         }
 
-        ~ComponentBase()
+        ~ibp41d4()
         {
             Dispose();
         }
         // Changes & Notifications...
         public void Dispose() {
             try {
-                OnDispose(!disposed);
+                c7(!disposed);
             } finally {
                 disposed = true;
             }
         }
 
         // Overridable Methods...
-        public virtual void OnDispose(bool firstTime)
+        public virtual void c7(bool firstTime)
         {
         }
-        public virtual void Notify(bool state)
+        public virtual void bp(bool state)
         {
         }
 
@@ -140,7 +141,7 @@ namespace nsoftware.core
                 }
             }
         }
-        protected internal virtual string ApplyConfig(ConfigSetting setting)
+        protected internal virtual string cw(ibp41w setting)
         {
             if (setting.NameIs("UsePlatformSecurityAPI")) {
                 if (!setting.IsQuery()) {
@@ -175,17 +176,17 @@ namespace nsoftware.core
         }
         public string Config(string setting)
         {
-            return ApplyConfig(new ConfigSetting(setting));
+            return cw(new ibp41w(setting));
         }
 
         public void ReportError(ibp41gl error) {
             if (error != null) {
-                OnError(error.b(), error.a());
+                bz(error.b(), error.a());
             } else {
-                OnError(0, "OK");
+                bz(0, "OK");
             }
         }
-        public virtual void OnError(int code, string description)
+        public virtual void bz(int code, string description)
         {
         }
 
@@ -208,5 +209,46 @@ namespace nsoftware.core
             }
         }
 
+
+        // Names the callers use.
+        public static byte[] b { get { return EmptyBytes; } }
+        public static string hx { get { return Empty; } }
+        public static string hz { get { return CRLF; } }
+        public static string h { get { return Colon; } }
+        public static byte[] j { get { return CRBytes; } }
+        public static byte[] k { get { return LFBytes; } }
+        public static byte[] l { get { return CRLFBytes; } }
+        public static byte[] m { get { return DoubleCRLFBytes; } }
+        public static bool q { get { return UsePlatformSecurityApi; } set { UsePlatformSecurityApi = value; } }
+        public static bool r { get { return UseFipsCompliantApi; } set { UseFipsCompliantApi = value; } }
+
+        // Licence-check switch read by every component constructor: the
+        // runtime licence check always applies.
+        public static bool a() {
+            return false;
+        }
+        public static bool IsLicenseCheckDisabled() {
+            return a();
+        }
+
+        protected internal object x { get { return syncRoot; } set { syncRoot = value; } }
+        protected internal ibp41gl u { get { return lastError; } set { lastError = value; } }
+        protected internal ibp41ft t { get { return charsetSettings; } }
+
+        public void e(object synchronizationObject) {
+            SetSyncRoot(synchronizationObject);
+        }
+        public object dd() {
+            return GetSyncRoot();
+        }
+        public void d(Exception error) {
+            SetError(error);
+        }
+        protected internal void dh() {
+            ThrowPendingErrors();
+        }
+        public string bj(string setting) {
+            return Config(setting);
+        }
     }
 }

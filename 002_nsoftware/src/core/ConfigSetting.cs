@@ -3,12 +3,12 @@ using System;
 namespace nsoftware.core
 {
     // Configuration setting of the form name=value; without a value it is a query.
-    internal class ConfigSetting {
+    internal class ibp41w {
         private string name;
         private string value;
         private bool isQuery;
         private int index = -1;
-        public ConfigSetting(string text) {
+        public ibp41w(string text) {
             int separator, start, end, close;
             if (text == null || text.Length == 0) return;
             separator = text.IndexOf("=");
@@ -82,6 +82,32 @@ namespace nsoftware.core
             } catch (Exception) {
                 throw new ibp41gl(202, "Error parsing long value \"" + name + "\": [" + value + "]");
             }
+        }
+
+        // Names the callers use.
+        internal bool a() {
+            return IsQuery();
+        }
+        internal bool a(string candidate) {
+            return NameIs(candidate);
+        }
+        internal bool NameEquals(string candidate) {
+            return NameIs(candidate);
+        }
+        internal int b() {
+            return GetIntValue();
+        }
+        internal string c() {
+            return GetValue();
+        }
+        internal bool d() {
+            return GetBoolValue();
+        }
+        internal long e() {
+            return GetLongValue();
+        }
+        internal string f() {
+            return GetRawValue();
         }
     }
 }

@@ -2,7 +2,8 @@ using System;
 using System.Net.Sockets;
 
 namespace nsoftware.core {
-    class LibraryException : Exception {
+    // LibraryException: the library's error (code + description); ibp41li derives from it.
+    class ibp41gl : Exception {
         public static string GetMessage(Exception error) {
             return error.Message;
         }
@@ -11,8 +12,8 @@ namespace nsoftware.core {
 
 
         private static int GetCode(Exception error) {
-            if (error is LibraryException) {
-                return ((LibraryException)error).Code();
+            if (error is ibp41gl) {
+                return ((ibp41gl)error).Code();
             }
             else if (error is SocketException) {
                 return ((SocketException)error).ErrorCode;
@@ -21,22 +22,22 @@ namespace nsoftware.core {
         }
 
         private static String GetDescription(Exception error) {
-            if (error is LibraryException) {
-                return ((LibraryException)error).Description();
+            if (error is ibp41gl) {
+                return ((ibp41gl)error).Description();
             }
             else return "System error: " + GetMessage(error);
         }
 
-        public LibraryException(int code, string message)
+        public ibp41gl(int code, string message)
             : this((Exception)null, code, message) {
         }
 
-        public LibraryException(Exception error)
+        public ibp41gl(Exception error)
             : this(error, GetCode(error), GetDescription(error)) {
         }
 
         int code = 0;
-        public LibraryException(System.Exception inner, int code, String message) : base(message, inner) {
+        public ibp41gl(System.Exception inner, int code, String message) : base(message, inner) {
             this.code = code;
         }
 
@@ -46,6 +47,18 @@ namespace nsoftware.core {
 
         public virtual String Description() {
             return Message;
+        }
+
+        public string a() {
+            return Description();
+        }
+
+        public int b() {
+            return Code();
+        }
+
+        public static string c(Exception error) {
+            return GetMessage(error);
         }
 
 

@@ -1,6 +1,8 @@
 using System;
 using System.Security.Cryptography;
 
+using ComponentBase = nsoftware.core.ibp41d4;
+
 namespace nsoftware.core
 {
     // Represents a packet of data that is written and read sequentially.

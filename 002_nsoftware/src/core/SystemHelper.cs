@@ -4,7 +4,7 @@ using System.Collections;
 using System.Threading;
 
 namespace nsoftware.core {
-    class SystemHelper
+    class ibp41gj
     {
         public static void ArrayCopy(byte[] source, int sourceOffset, byte[] target, int targetOffset, int length)
        {
@@ -56,6 +56,52 @@ namespace nsoftware.core {
                return 0;
            else
                return ((System.Net.IPEndPoint)socket.RemoteEndPoint).Port;
+       }
+
+       // Names the callers use.
+       public static Thread a()
+       {
+           return CurrentThread();
+       }
+       public static void a(Object monitor)
+       {
+           NotifyAll(monitor);
+       }
+       public static void a(Object monitor, int timeout)
+       {
+           Wait(monitor, timeout);
+       }
+       public static void Sleep(Object monitor, int timeout)
+       {
+           Wait(monitor, timeout);
+       }
+       public static Object a(IDictionary map, Object key)
+       {
+           return Get(map, key);
+       }
+       public static Object a(IDictionary map, int key)
+       {
+           return Get(map, key);
+       }
+       public static void a(IDictionary map, Object key, Object value)
+       {
+           Put(map, key, value);
+       }
+       public static int a(IDictionary map)
+       {
+           return Count(map);
+       }
+       public static IEnumerator b(IDictionary map)
+       {
+           return Keys(map);
+       }
+       public static int a(Socket socket)
+       {
+           return RemotePort(socket);
+       }
+       public static String b(Socket socket)
+       {
+           return RemoteAddress(socket);
        }
     }
 }

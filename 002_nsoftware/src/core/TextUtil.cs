@@ -2,6 +2,7 @@ using System;
 using System.Globalization;
 using System.Text;
 using nsoftware.core.j2cs;
+using LibraryException = nsoftware.core.ibp41gl;
 
 namespace nsoftware.core {
     class TextUtil : ibp41x {
