@@ -1,3 +1,5 @@
+using ByteBuffer = nsoftware.core.ibp41hy;
+
 namespace nsoftware.core {
 	using System;
 	using System.Text;
@@ -5,14 +7,14 @@ namespace nsoftware.core {
 	using Microsoft.Win32;
 	
 	
-	internal class ByteBuffer {
+	internal class ibp41hy {
 		private byte[] buffer;
 		private int length;
 		private int fixedSize;
 		private String encoding = Encoding.Default.WebName;
 		private bool collectGarbage = false;
 
-		internal ByteBuffer() : base() {
+		internal ibp41hy() : base() {
 			buffer = new byte[256];
 			fixedSize = -1;
 		}
@@ -198,6 +200,107 @@ namespace nsoftware.core {
 		}
 		public String a() {
 			return ibp41i.a(buffer, 0, length, encoding);
+		}
+
+		// Names the callers use.
+		internal ByteBuffer a(byte[] data) {
+			return Set(data);
+		}
+		internal ByteBuffer a(byte[] data, int offset, int count) {
+			return Set(data, offset, count);
+		}
+		internal ByteBuffer a(byte value) {
+			return AppendByte(value);
+		}
+		internal int b() {
+			return GetLength();
+		}
+		internal int b(byte[] pattern) {
+			return LastIndexOf(pattern);
+		}
+		internal int b(byte[] pattern, int start) {
+			return IndexOf(pattern, start);
+		}
+		internal ByteBuffer b(int start) {
+			return Truncate(start);
+		}
+		internal byte[] b(int start, int end) {
+			return ToArray(start, end);
+		}
+		internal ByteBuffer b(byte[] data, int start, int end) {
+			return Append(data, start, end);
+		}
+		internal ByteBuffer b(string text) {
+			return Append(text);
+		}
+		internal void c() {
+			Reset();
+		}
+		internal byte c(int index) {
+			return ByteAt(index);
+		}
+		internal ByteBuffer c(byte[] data) {
+			return SetOrAppend(data);
+		}
+		internal ByteBuffer c(byte[] data, int start, int end) {
+			return SetOrAppend(data, start, end);
+		}
+		internal int d(byte[] pattern) {
+			return IndexOf(pattern);
+		}
+		internal byte[] d(int start) {
+			return ToArray(start);
+		}
+		internal ByteBuffer e(byte[] data) {
+			return Append(data);
+		}
+		internal ByteBuffer e(int value) {
+			return AppendByte((byte)value);
+		}
+		internal byte[] f() {
+			return ToArray();
+		}
+		internal static bool a(byte[] first, byte[] second) {
+			return AreEqual(first, second);
+		}
+		internal static bool b(byte[] data, byte[] suffix) {
+			return EndsWith(data, suffix);
+		}
+		internal static bool c(byte[] data, byte[] prefix) {
+			return StartsWith(data, prefix);
+		}
+		internal static int b(byte[] data, byte[] pattern, int start, int end) {
+			return IndexOf(data, pattern, start, end);
+		}
+		internal static int a(byte[] data, byte[] pattern, int start, int stop) {
+			return LastIndexOf(data, pattern, start, stop);
+		}
+		internal ByteBuffer append(byte[] data) {
+			return Append(data);
+		}
+		internal ByteBuffer append(int value) {
+			return AppendByte((byte)value);
+		}
+		internal ByteBuffer appendTerminator(string text) {
+			return Append(text);
+		}
+		internal void clear() {
+			Reset();
+		}
+		internal int find(byte[] pattern) {
+			return IndexOf(pattern);
+		}
+		internal byte[] getBuffer() {
+			return GetBuffer();
+		}
+		internal ByteBuffer remove(int start, int end) {
+			return Remove(start, end);
+		}
+		internal ByteBuffer setSourceCharset(string encodingName) {
+			return SetEncoding(encodingName);
+		}
+		internal string toString() {
+			return a();
 		}
 	}
 }

@@ -1,6 +1,7 @@
 using System;
 using System.Text;
 using nsoftware.core.j2cs;
+using TextUtil = nsoftware.core.ibp41i;
 
 namespace nsoftware.core {
     class HeaderEncoder : TextUtil {

@@ -5,7 +5,7 @@ using nsoftware.core.j2cs;
 using LibraryException = nsoftware.core.ibp41gl;
 
 namespace nsoftware.core {
-    class TextUtil : ibp41x {
+    class ibp41i : ibp41x {
         internal static string UsAscii = "US-ASCII";
         internal static string Utf8 = "UTF-8";
         internal static string Latin1 = "ISO-8859-1";
@@ -577,5 +577,63 @@ namespace nsoftware.core {
 
             return builder.b();
         }
+
+        // Names the callers use.
+        public static string a(string text, int start, int end) { return Substring(text, start, end); }
+        public static string a(string text, int start) { return Substring(text, start); }
+        public static string a(ibp41a builder, int start, int end) { return Substring(builder, start, end); }
+        public static string a(ibp41a builder, int start) { return Substring(builder, start); }
+        public static char b(ibp41a builder, int index) { return CharAt(builder, index); }
+        public static string[] a(string text, string delimiters, bool trim) { return Split(text, delimiters, trim); }
+        public static string[] c(string text, string delimiters) { return Split(text, delimiters); }
+        public static string a(string[] values, string separator) { return Join(values, separator); }
+        public static bool b(string first, string second) { return EqualsIgnoreCase(first, second); }
+        internal static bool a(byte[] first, byte[] second) { return CertificatesEqual(first, second); }
+        internal static bool b(byte[] first, byte[] second) { return BytesEqual(first, second); }
+        internal static string a(byte[] data, int offset, int length, string charset) { return GetString(data, offset, length, charset); }
+        internal static string a(byte[] data, string charset) { return GetString(data, charset); }
+        internal static byte[] a(string text, string charset) { return GetBytes(text, charset); }
+        internal static string a(byte[] data) { return DefaultString(data); }
+        internal static string b(byte[] data) { return Latin1String(data); }
+        internal static string d(byte[] data, int offset, int length) { return Latin1String(data, offset, length); }
+        internal static byte[] d(string text) { return Utf8Bytes(text); }
+        internal static byte[] e(string text) { return Latin1Bytes(text); }
+        internal static byte[] f(string text) { return DefaultBytes(text); }
+        internal static long a(byte[] data, int offset, int length) { return ReadLongLittleEndian(data, offset, length); }
+        internal static long b(byte[] data, int offset, int length) { return ReadLong(data, offset, length); }
+        internal static void a(long value, byte[] buffer, int offset, int length) { WriteLongLittleEndian(value, buffer, offset, length); }
+        internal static void b(long value, byte[] buffer, int offset, int length) { WriteLong(value, buffer, offset, length); }
+        internal static int e(byte[] data, int offset, int length) { return ReadInt(data, offset, length); }
+        internal static string a(int value) { return ToHex(value); }
+        internal static string c(int value) { return ToHexByte(value); }
+        internal static byte[] a(int value, int length) { return IntToBytes(value, length); }
+        internal static string b(long value, int length) { return EncodeLong(value, length); }
+        internal static string a(long value, int length, bool option) { return EncodeLong(value, length, option); }
+        internal static string a(int format, string text) { return Encode(format, text); }
+        internal static string a(int format, string text, bool option) { return Encode(format, text, option); }
+        internal static byte[] a(int format, byte[] data) { return Encode(format, data); }
+        internal static byte[] a(int format, byte[] data, bool option) { return Encode(format, data, option); }
+        internal static byte[] a(int format, byte[] data, int offset, int length) { return Encode(format, data, offset, length); }
+        internal static string b(int format, string text) { return Decode(format, text); }
+        internal static byte[] b(int format, byte[] data) { return Decode(format, data); }
+        internal static byte[] b(int format, byte[] data, int offset, int length) { return Decode(format, data, offset, length); }
+        internal static char[] a(string text) { return ToNullTerminatedChars(text); }
+        internal static long b(string text) { return ParseHexLong(text); }
+        internal static long c(string text) { return ParseHexInt(text); }
+        internal static bool c(byte[] data) { return IsBinary(data); }
+        internal static byte[] c(byte[] data, string label) { return PemDecode(data, label); }
+        internal static byte[] f(byte[] data, int offset, int length) { return Copy(data, offset, length); }
+        internal static byte[] h(byte[] data, int offset, int length) { return Copy(data, offset, length); }
+        internal static byte[] h(byte[] data) { return Copy(data); }
+        internal static byte[] g(byte[] data) { return Base64Decode(data); }
+        internal static string g(string text) { return Capitalize(text); }
+        internal static string h(string text) { return NotNull(text); }
+        internal static byte[] base64Decode(byte[] data) { return Base64Decode(data); }
+        internal static byte[] base64Encode(byte[] data) { return Base64Encode(data); }
+        internal static byte[] encode(string text) { return DefaultBytes(text); }
+        internal static string decode(byte[] data) { return DefaultString(data); }
+        internal static string decode(byte[] data, int offset, int length) { return DefaultString(data, offset, length); }
+        internal static string rtrim(string text) { return text == null ? null : text.TrimEnd(); }
+        internal static bool equals(string first, string second) { return EqualsIgnoreCase(first, second); }
     }
 }
