@@ -16,20 +16,4 @@ namespace nsoftware.IBizPay{
     internal IBizPayAchconverterException(nsoftware.core.ibp41gl e) : base(e) {}
   }
 
-  public class AchconverterErrorEventArgs : EventArgs {
-    internal int _ErrorCode = 0;
-    public int ErrorCode {
-      get {
-        return _ErrorCode;
-      }
-    }
-    internal String _Description = null;
-    public String Description {
-      get {
-        return _Description;
-      }
-    }
-    public AchconverterErrorEventArgs() {
-      
-    }
-}}
+}

@@ -1,11 +1,12 @@
 using System;
 using nsoftware.core.j2cs;
+using HeaderAttribute = nsoftware.core.ibp41jz;
 
 namespace nsoftware.core
 {
 
 /* This is an internal class and is subject to change without notice. */
-internal class HeaderAttribute
+internal class ibp41jz
 {
     private static String trim(char[] buf, int start, int end,
                                bool trimWhitespace, bool trimQuotes)
@@ -158,7 +159,7 @@ internal class HeaderAttribute
     private String name = "";
     private String value = "";
 
-    public HeaderAttribute(String name, String value)
+    public ibp41jz(String name, String value)
     {
         this.name = name;
         this.value = value;
@@ -192,6 +193,37 @@ internal class HeaderAttribute
     public override String ToString()
     {
         return name + "=\"" + value + "\"";
+    }
+
+    // Names the callers use.
+    public static ibp41d a(String s)
+    {
+        return ParseAttributes(s);
+    }
+
+    public static String a(ibp41d parameters, String param)
+    {
+        return getParamValue(parameters, param);
+    }
+
+    public static bool b(ibp41d parameters, String name)
+    {
+        return hasParam(parameters, name);
+    }
+
+    public String a()
+    {
+        return GetValue();
+    }
+
+    public String b()
+    {
+        return GetName();
+    }
+
+    public bool c(String n)
+    {
+        return nameEquals(n);
     }
 }
 }

@@ -4,12 +4,12 @@ using System.Collections;
 namespace nsoftware.core 
 {
     // Enumerator that passes every item of an inner enumerator through a converter.
-    internal class MappingEnumerator : IEnumerator {
+    internal class ibp41er : IEnumerator {
         // Converts the items returned by the inner enumerator.
         private ibp41al converter;
         // MoveNext and Reset are delegated to the inner enumerator.
         private IEnumerator inner = null;
-        internal MappingEnumerator( IEnumerator source, ibp41al itemConverter ) {
+        internal ibp41er( IEnumerator source, ibp41al itemConverter ) {
             inner = source;
             converter = itemConverter;
         }

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using nsoftware.core.j2cs;
+using StreamConnection = nsoftware.core.j2cs.ibp41p;
 
 
 namespace nsoftware.core

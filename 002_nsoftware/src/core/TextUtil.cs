@@ -296,7 +296,7 @@ namespace nsoftware.core {
             int start = buffer.d(beginLine);
 
             if (start == -1) {
-                ibp41f file = new ibp41f(DefaultString(data));
+                j2cs.ibp41f file = new j2cs.ibp41f(DefaultString(data));
 
                 if (file.b()) {
                     ibp41e input = null;

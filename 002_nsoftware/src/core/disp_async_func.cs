@@ -9,7 +9,7 @@ namespace nsoftware.core
 {
 #pragma warning disable CS1591
 
-	delegate Object ObjectHandler(Object param);
+	delegate Object ibp41al(Object param);
 
 	interface IDataReceiver {
 		int Read(byte[] buffer, int offset, int count);

@@ -1,3 +1,4 @@
+using ibp41o = nsoftware.core.RegexMatcher;
 namespace nsoftware.core{using System;using System.IO;using System.Collections;using System.Security.Cryptography;
 
 /** Certificate and cipher utilities */

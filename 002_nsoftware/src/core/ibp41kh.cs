@@ -1,3 +1,4 @@
+using ibp41o = nsoftware.core.j2cs.ibp41o;
 using System;
 using System.IO;
 using System.Net;

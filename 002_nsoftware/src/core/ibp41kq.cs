@@ -1,3 +1,4 @@
+using ibp41o = nsoftware.core.RegexMatcher;
 using System;
 namespace nsoftware.core
 {

@@ -1,3 +1,5 @@
+using StreamConnection = nsoftware.core.j2cs.ibp41p;
+
 namespace nsoftware.core.j2cs
 {
 /// <summary>
@@ -5,7 +7,7 @@ namespace nsoftware.core.j2cs
 /// bytes and byte arrays. By default it works on a memory stream.
 /// </summary>
 
-internal class StreamConnection
+internal class ibp41p
 {
 
 
@@ -15,12 +17,12 @@ internal class StreamConnection
 
 	protected internal System.IO.Stream stream;
 
-	internal StreamConnection(System.IO.Stream stream)
+	internal ibp41p(System.IO.Stream stream)
 	{
 	  this.stream = stream;
 	}
 
-	internal StreamConnection() : this(new System.IO.MemoryStream()) {}
+	internal ibp41p() : this(new System.IO.MemoryStream()) {}
 
 	public static System.IO.Stream GetStream(StreamConnection connection) {
 	  return connection.stream;
@@ -63,6 +65,56 @@ internal class StreamConnection
 	public virtual void Close() {
 	  if (stream != null) {
 		stream.Close (); }}
+
+	// Names the callers use; each passes to the method above it names, so a
+	// class may override either.
+	public virtual int b() {
+	  return Available(); }
+
+	public virtual long b9(long count) {
+	  return Skip(count); }
+
+	public virtual int ca() {
+	  return ReadByte(); }
+
+	public virtual int b8(byte[] buffer) {
+	  return cb(buffer, 0, buffer.Length); }
+
+	public virtual int cb(byte[] buffer, int offset, int length) {
+	  return Read(buffer, offset, length); }
+
+	public virtual void cm(int value) {
+	  WriteByte(value); }
+
+	public virtual void cg(uint value) {
+	  WriteLong(value); }
+
+	public virtual void ch(char value) {
+	  WriteChar(value); }
+
+	public virtual void cj(byte[] buffer, int offset, int length) {
+	  Write(buffer, offset, length); }
+
+	public virtual void ci(byte[] buffer) {
+	  cj(buffer, 0, buffer.Length); }
+
+	public virtual void cl() {
+	  Close(); }
+
+	public virtual void ck() {
+	  Flush(); }
+
+	public long available() {
+	  return b(); }
+
+	public void write(byte[] buffer, int offset, int length) {
+	  cj(buffer, offset, length); }
+
+	public void write(byte[] buffer) {
+	  ci(buffer); }
+
+	public void close() {
+	  cl(); }
 
 	public virtual void Flush() {
 	  stream.Flush (); }}

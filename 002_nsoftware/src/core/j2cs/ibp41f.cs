@@ -1,0 +1,26 @@
+using System;
+using System.IO;
+
+namespace nsoftware.core.j2cs
+{
+	/// <summary>
+	/// A path in the file system (file).
+	/// </summary>
+	internal class ibp41f
+	{
+		private string path;
+
+		internal ibp41f(string path) { this.path = path; }
+
+		internal string GetPath() { return path; }
+
+		// Whether the file exists.
+		internal bool b() { return File.Exists(path); }
+
+		// Length of the file in bytes (0 when it does not exist).
+		internal long c() { return b() ? new FileInfo(path).Length : 0; }
+
+		// Name of the file, without its folder.
+		internal string f() { return Path.GetFileName(path); }
+	}
+}

@@ -1,0 +1,13 @@
+using System;
+using System.IO;
+
+namespace nsoftware.core.j2cs
+{
+	/// <summary>
+	/// Input stream reading a byte array.
+	/// </summary>
+	internal class ibp41g : ibp41p
+	{
+		internal ibp41g(byte[] data) : base(new MemoryStream(data, false)) { }
+	}
+}
