@@ -3,6 +3,7 @@ using System.Globalization;
 using System.Text;
 using nsoftware.core.j2cs;
 using LibraryException = nsoftware.core.ibp41gl;
+using TextUtil = nsoftware.core.ibp41i;
 
 namespace nsoftware.core {
     class ibp41i : ibp41x {

@@ -22,6 +22,9 @@ namespace nsoftware.core.j2cs
 		// The last item.
 		internal object a() { return this[Count - 1]; }
 
+		// Whether the list is empty.
+		internal bool b() { return Count == 0; }
+
 		internal object b(int index) { return this[index]; }
 
 		internal object d(int index) { return this[index]; }
