@@ -1,8 +1,10 @@
+using ibp41f = nsoftware.core.HttpCookieEntry;
 using System;
 using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
-  internal class ibp41f {
+  // An HTTP cookie (name, value, expiry, domain, path, secure flag).
+  internal class HttpCookieEntry {
     private string domain;
     private string expires;
     private string name;
@@ -23,9 +25,9 @@ namespace nsoftware.core {
       }
       return null;
     }
-    public ibp41f() : this("", "", "", "", "", false) {
+    public HttpCookieEntry() : this("", "", "", "", "", false) {
     }
-    public ibp41f(string cookieName, string cookieValue, string cookieExpires, string cookieDomain, string cookiePath, bool cookieSecure) {
+    public HttpCookieEntry(string cookieName, string cookieValue, string cookieExpires, string cookieDomain, string cookiePath, bool cookieSecure) {
       name = cookieName;
       value = cookieValue;
       expires = cookieExpires;

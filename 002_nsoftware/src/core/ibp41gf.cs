@@ -1,3 +1,6 @@
+using ibp41a = nsoftware.Sys.Internal.Public.ibp41a;
+using ibp41p = nsoftware.core.j2cs.ibp41p;
+using ibp41r = nsoftware.core.j2cs.ibp41r;
 using System;
 using System.Net.Sockets;
 using System.Net;

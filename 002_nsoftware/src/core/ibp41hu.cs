@@ -1,3 +1,4 @@
+using ibp41f = nsoftware.core.HttpCookieEntry;
 using System;
 using System.IO;
 using nsoftware.core.j2cs;

@@ -22,5 +22,17 @@ namespace nsoftware.core.j2cs
 
 		// Name of the file, without its folder.
 		internal string f() { return Path.GetFileName(path); }
+
+		internal bool exists() { return b(); }
+
+		internal long length() { return c(); }
+
+		// Creates an empty file with a new name in a folder (the temporary
+		// folder when none is given).
+		internal static ibp41f a(string folder) {
+			string name = Path.Combine(folder == null || folder.Length == 0 ? Path.GetTempPath() : folder, Path.GetRandomFileName());
+			using (new FileStream(name, FileMode.CreateNew, FileAccess.Write)) { }
+			return new ibp41f(name);
+		}
 	}
 }
