@@ -247,6 +247,10 @@ namespace nsoftware.core
         protected internal void dh() {
             ThrowPendingErrors();
         }
+        // Keeps an error to be thrown by the next dh().
+        protected internal void g(ibp41gl error) {
+            deferredError = error;
+        }
         public string bj(string setting) {
             return Config(setting);
         }

@@ -14,6 +14,9 @@ namespace nsoftware.core.j2cs
 
 		internal string GetPath() { return path; }
 
+		// Path of the file.
+		internal string d() { return path; }
+
 		// Whether the file exists.
 		internal bool b() { return File.Exists(path); }
 
