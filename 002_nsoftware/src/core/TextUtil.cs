@@ -622,7 +622,7 @@ namespace nsoftware.core {
         internal static long b(string text) { return ParseHexLong(text); }
         internal static long c(string text) { return ParseHexInt(text); }
         internal static bool c(byte[] data) { return IsBinary(data); }
-        internal static byte[] c(byte[] data, string label) { return PemDecode(data, label); }
+        internal static byte[] c(byte[] data, string label) { return PemEncode(data, label); }
         internal static byte[] f(byte[] data, int offset, int length) { return Copy(data, offset, length); }
         internal static byte[] h(byte[] data, int offset, int length) { return Copy(data, offset, length); }
         internal static byte[] h(byte[] data) { return Copy(data); }
