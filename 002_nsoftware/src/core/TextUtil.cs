@@ -623,7 +623,7 @@ namespace nsoftware.core {
         internal static long c(string text) { return ParseHexInt(text); }
         internal static bool c(byte[] data) { return IsBinary(data); }
         internal static byte[] c(byte[] data, string label) { return PemEncode(data, label); }
-        internal static byte[] f(byte[] data, int offset, int length) { return Copy(data, offset, length); }
+        internal static byte[] f(byte[] data, int offset, int length) { return Base64Encode(data, offset, length); }
         internal static byte[] h(byte[] data, int offset, int length) { return Copy(data, offset, length); }
         internal static byte[] h(byte[] data) { return Copy(data); }
         internal static byte[] g(byte[] data) { return Base64Decode(data); }
