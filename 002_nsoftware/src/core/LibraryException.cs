@@ -1,5 +1,6 @@
 using System;
 using System.Net.Sockets;
+using LibraryException = nsoftware.core.ibp41gl;
 
 namespace nsoftware.core {
     // LibraryException: the library's error (code + description); ibp41li derives from it.
@@ -12,8 +13,8 @@ namespace nsoftware.core {
 
 
         private static int GetCode(Exception error) {
-            if (error is ibp41gl) {
-                return ((ibp41gl)error).Code();
+            if (error is LibraryException) {
+                return ((LibraryException)error).Code();
             }
             else if (error is SocketException) {
                 return ((SocketException)error).ErrorCode;
@@ -22,8 +23,8 @@ namespace nsoftware.core {
         }
 
         private static String GetDescription(Exception error) {
-            if (error is ibp41gl) {
-                return ((ibp41gl)error).Description();
+            if (error is LibraryException) {
+                return ((LibraryException)error).Description();
             }
             else return "System error: " + GetMessage(error);
         }
