@@ -7,6 +7,9 @@ using System.Threading;
 using nsoftware.core;
 using ISSLEventSink = nsoftware.core.ibp41ci;
 using IEcheckEventSink = nsoftware.core.ibp41ep;
+using CoreException = nsoftware.core.ibp41gl;
+using CoreBase = nsoftware.core.ibp41d4;
+using CoreUtils = nsoftware.core.ibp41gj;
 
 namespace nsoftware.IBizPay {
     /// <summary>
@@ -237,7 +240,7 @@ namespace nsoftware.IBizPay {
                     CoreException exception = new CoreException(le, -1, "External application error: " + le.Message);
                     if (OnError != null) {
                         EcheckErrorEventArgs err = new EcheckErrorEventArgs();
-                        err._ErrorCode = exception.Code; err._Description = exception.Message;
+                        err._ErrorCode = exception.Code(); err._Description = exception.Message;
                         OnError(this, err);
                     }
                     obj.RaiseError(exception);
@@ -263,7 +266,7 @@ namespace nsoftware.IBizPay {
                     CoreException exception = new CoreException(le, -1, "External application error: " + le.Message);
                     if (OnError != null) {
                         EcheckErrorEventArgs err = new EcheckErrorEventArgs();
-                        err._ErrorCode = exception.Code; err._Description = exception.Message;
+                        err._ErrorCode = exception.Code(); err._Description = exception.Message;
                         OnError(this, err);
                     }
                     obj.RaiseError(exception);

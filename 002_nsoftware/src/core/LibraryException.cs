@@ -1,8 +1,10 @@
 using System;
 using System.Net.Sockets;
+using LibraryException = nsoftware.core.ibp41gl;
 
 namespace nsoftware.core {
-    class LibraryException : Exception {
+    // LibraryException: the library's error (code + description); ibp41li derives from it.
+    class ibp41gl : Exception {
         public static string GetMessage(Exception error) {
             return error.Message;
         }
@@ -27,16 +29,16 @@ namespace nsoftware.core {
             else return "System error: " + GetMessage(error);
         }
 
-        public LibraryException(int code, string message)
+        public ibp41gl(int code, string message)
             : this((Exception)null, code, message) {
         }
 
-        public LibraryException(Exception error)
+        public ibp41gl(Exception error)
             : this(error, GetCode(error), GetDescription(error)) {
         }
 
         int code = 0;
-        public LibraryException(System.Exception inner, int code, String message) : base(message, inner) {
+        public ibp41gl(System.Exception inner, int code, String message) : base(message, inner) {
             this.code = code;
         }
 
@@ -46,6 +48,18 @@ namespace nsoftware.core {
 
         public virtual String Description() {
             return Message;
+        }
+
+        public string a() {
+            return Description();
+        }
+
+        public int b() {
+            return Code();
+        }
+
+        public static string c(Exception error) {
+            return GetMessage(error);
         }
 
 
