@@ -2,7 +2,7 @@ namespace nsoftware.Sys.Internal.Private {
 using System;
 using nsoftware.Sys.Internal.Public;
 
-internal class SspiHelper {
+internal partial class SspiHelper {
 
   // Internal methods
 

@@ -5,7 +5,7 @@ using nsoftware.Sys.Internal.Private;
 namespace nsoftware.Sys.Internal.Public
 {
 	[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
-	internal class CertificateApi
+	internal partial class CertificateApi
 	{
 		public delegate bool ReleaseFunction(nint handle, uint flags);
 		public delegate bool ImportFunction(nint handle, byte[] data, int length, nint key, uint flags, ref nint result);
