@@ -150,7 +150,7 @@ namespace nsoftware.core {
 				if (!reuseCredentials || credentials == null) {
 					try {
 						credentials = ibp41l.a(credentialKind, isClient, authenticatePeer, credentialFlag, credentialOptions, credentialName, credentialSource, certificateProvider == null ? IntPtr.Zero : certificateProvider.h(), credentials);
-					} catch (ibp41f ex) {
+					} catch (Sys.Internal.Public.ibp41f ex) {
 						throw new ibp41gl(ex, 273, ex.Message);
 					}
 				}
@@ -233,7 +233,7 @@ namespace nsoftware.core {
 
 						try {
 							encrypted = ibp41k.a(sendBuffer, headerSize, trailerSize, chunk, context);
-						} catch (ibp41f ex) {
+						} catch (Sys.Internal.Public.ibp41f ex) {
 							throw new ibp41gl(ex, 283, ex.Message);
 						}
 						channel.cq(sendBuffer, 0, encrypted, 1, chunk);
@@ -411,14 +411,14 @@ namespace nsoftware.core {
 
 			try {
 				try {
-					chain = ibp41ab.a(certificate, chainOptions);
-				} catch (ibp41f exi) {
+					chain = Sys.Internal.Public.ibp41ab.a(certificate, chainOptions);
+				} catch (Sys.Internal.Public.ibp41f exi) {
 					result = 274;
 					Fail(new ibp41gl(exi));
 					return result;
 				}
 
-				ibp41d chainStatus = new ibp41d();
+				Sys.Internal.Public.ibp41d chainStatus = new Sys.Internal.Public.ibp41d();
 				bool verified = ibp41k.a(target, chain, role, chainFlags, ref chainStatus);
 				if (!verified) {
 					result = 275;
@@ -492,7 +492,7 @@ namespace nsoftware.core {
 			return result;
 		}
 		private void ReadStreamSizes() {
-			ibp41s sizes = new ibp41s();
+			Sys.Internal.Public.ibp41s sizes = new Sys.Internal.Public.ibp41s();
 			int status = ibp41k.a(context, ref sizes);
 			if (status != 0) {
 				Fail(new SystemException("Could not retreive needed SSL parameters from the system."));
@@ -577,7 +577,7 @@ namespace nsoftware.core {
 			}
 		}
 		private string DescribeConnection() {
-			ibp41b info = new ibp41b();
+			Sys.Internal.Public.ibp41b info = new Sys.Internal.Public.ibp41b();
 			string text, result;
 			if (ibp41k.a(context, ref info) != 0) {
 				result = "Connection info not available.";

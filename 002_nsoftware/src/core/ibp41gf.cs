@@ -33,7 +33,7 @@ namespace nsoftware.core
 		private static byte[] wildcardHash;
 		private ibp41i1 eventRelay = null;
 		private bool fireStatusFromMainThread = false;
-		private ibp41p dataSink = null;
+		private j2cs.ibp41p dataSink = null;
 		protected internal bool z = true;
 		private bool pauseOnModeFlag = true;
 		protected ibp41km kh = null;
@@ -46,7 +46,7 @@ namespace nsoftware.core
 		internal int ak = 0;
 		internal int al = 0;
 		internal string am = ibp41d4.hx;
-		private ibp41a sessionHandle = null;
+		private Sys.Internal.Public.ibp41a sessionHandle = null;
 		private bool useManagedSsl = false;
 		private object sslSessionData = null;
 		private ibp41gb sslOptions = null;
@@ -1018,7 +1018,7 @@ namespace nsoftware.core
 			{
 				return;
 			}
-			ibp41r entries = new ibp41r(ibp41h1.b(), ";");
+			j2cs.ibp41r entries = new j2cs.ibp41r(ibp41h1.b(), ";");
 			string host = ibp41d4.hx;
 			int port = -1;
 
@@ -1333,7 +1333,7 @@ namespace nsoftware.core
 
 		private byte[] encodeSocksAddress(string host)
 		{
-			ibp41r parser = new ibp41r(host, ".");
+			j2cs.ibp41r parser = new j2cs.ibp41r(host, ".");
 			//initial payload assumes an IPv4 address; it is replaced below if the host is not one
 			byte[] address = new byte[5];
 			address[0] = 0x01;
