@@ -49,7 +49,7 @@ namespace nsoftware.Sys.Internal.Public
 	[StructLayout(LayoutKind.Sequential)]
 	internal struct ibp41w
 	{
-		public AlgorithmIdentifier Algorithm;
+		public CryptAlgorithm Algorithm;
 		public BitBlob PublicKey;
 	}
 

@@ -8,7 +8,7 @@ namespace nsoftware.Sys.Internal.Signatures
 
 	// CRYPT_ALGORITHM_IDENTIFIER
 	[StructLayout(LayoutKind.Sequential)]
-	internal struct AlgorithmIdentifier
+	internal struct CryptAlgorithm
 	{
 		public IntPtr ObjectId;   // pszObjId
 		public ibp41h Parameters;
@@ -29,7 +29,7 @@ namespace nsoftware.Sys.Internal.Signatures
 	{
 		public int Version;
 		public ibp41h SerialNumber;
-		public AlgorithmIdentifier SignatureAlgorithm;
+		public CryptAlgorithm SignatureAlgorithm;
 		public ibp41h Issuer;
 		public ibp41n NotBefore;
 		public ibp41n NotAfter;
