@@ -3,19 +3,6 @@ using System.Runtime.InteropServices;
 
 namespace nsoftware.Sys.Internal.Private
 {
-	// CRYPT_KEY_PROV_INFO (CERT_KEY_PROV_INFO_PROP_ID)
-	[StructLayout(LayoutKind.Sequential)]
-	internal unsafe struct ibp41n
-	{
-		public char* a;  // pwszContainerName
-		public char* b;  // pwszProvName
-		public uint c;   // dwProvType
-		public uint d;   // dwFlags
-		public int e;    // cProvParam
-		public IntPtr f; // rgProvParam
-		public uint g;   // dwKeySpec
-	}
-
 	// CERT_CHAIN_CONTEXT
 	[StructLayout(LayoutKind.Sequential)]
 	internal struct ibp41g

@@ -8,31 +8,32 @@ namespace nsoftware.Sys.Internal.Private
 #pragma warning disable CS1591
 
 	[StructLayout(LayoutKind.Sequential, Size = 512)]
-	internal unsafe struct NativeEntry
+	internal unsafe struct ibp41n // CRYPT_KEY_PROV_INFO
 	{
-		public char* Name;
-		public char* Value;
-		public uint Flags;
-		public uint Kind;
-		public uint Length;
-		public void* Context;
-		public uint Index;
+		public char* a; // pwszContainerName
+		public char* b; // pwszProvName
+		public uint c; // dwProvType
+		public uint d; // dwFlags
+		public uint e; // cProvParam
+		public void* f; // rgProvParam
+		public uint g; // dwKeySpec
 	}
 
 	internal unsafe struct IndexedBlob
 	{
 		public uint Index;
-		public Public.DataBlob Data;
+		public Public.ibp41h Data;
 	}
 
+	// CERT_CHAIN_ELEMENT
 	internal unsafe struct NativeKeyParams
 	{
 		public int Origin;
-		public Public.NativeOption* Option;
-		public Public.NativeObjectId ObjectId;
+		public Public.ibp41x* Option;
+		public Public.ibp41y ObjectId;
 		public IntPtr Handle;
-		public Public.DataBlob* Input;
-		public Public.DataBlob* Output;
+		public Public.ibp41h* Input;
+		public Public.ibp41h* Output;
 		public char* Label;
 	}
 

@@ -9,65 +9,68 @@ namespace nsoftware.Sys.Internal.Public
 {
 #pragma warning disable CS1591
 
+	// CRYPT_ALGORITHM_IDENTIFIER
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
 	internal struct ByteDataBlob {
 		public unsafe byte* Bytes;
-		public Public.DataBlob Data;
+		public Public.ibp41h Data;
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeRecordHeader {
-		public uint First;
-		public ushort FirstFlags;
-		public uint Second;
-		public ushort SecondFlags;
-		public uint Third;
-		public ushort ThirdFlags;
-		public uint Fourth;
+	internal struct ibp41b { // SecPkgContext_ConnectionInfo
+		public uint a; // dwProtocol
+		public ushort b; // aiCipher
+		public uint c; // dwCipherStrength
+		public ushort d; // aiHash
+		public uint e; // dwHashStrength
+		public ushort f; // aiExch
+		public uint g; // dwExchStrength
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeStringList {
-		public uint Count;
-		public uint Flags;
-		public unsafe Public.NativeStringEntry* Entries;
+	internal struct ibp41c { // SecBufferDesc
+		public uint a; // ulVersion
+		public uint b; // cBuffers
+		public unsafe Public.ibp41r* c; // pBuffers
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeBufferInfo {
-		public int Status;
-		public uint Size;
-		public uint Capacity;
-		public uint Flags;
-		public unsafe void* Buffer;
+	internal struct ibp41d { // CERT_CHAIN_POLICY_STATUS
+		public int a; // cbSize
+		public uint b; // dwError
+		public uint c; // lChainIndex
+		public uint d; // lElementIndex
+		public unsafe void* e; // pvExtraPolicyStatus
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct DataBlob {
-		public int Length;
-		public IntPtr Pointer;
+	internal struct ibp41h { // DATA_BLOB
+		public int a; // cbData
+		public IntPtr b; // pbData
 	}
 
+	// CERT_EXTENSION
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
 	internal struct NativeProperty {
 		public unsafe byte* Name;
 		public bool IsSet;
-		public Public.DataBlob Value;
+		public Public.ibp41h Value;
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeTimestamp {
+	internal struct ibp41n { // FILETIME
 		public uint LowPart;
 		public uint HighPart;
 	}
 
+	// CRYPT_BIT_BLOB
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
 	internal struct NativeBstr {
@@ -78,33 +81,34 @@ namespace nsoftware.Sys.Internal.Public
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeStringEntry {
-		public int Length;
-		public uint Flags;
-		public unsafe byte* Text;
+	internal struct ibp41r { // SecBuffer
+		public int a; // cbBuffer
+		public uint b; // BufferType
+		public unsafe byte* c; // pvBuffer
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeIntFields {
-		public int Field1;
-		public int Field2;
-		public int Field3;
-		public int Field4;
-		public int Field5;
+	internal struct ibp41s { // SecPkgContext_StreamSizes
+		public int a; // cbHeader
+		public int b; // cbTrailer
+		public int c; // cbMaximumMessage
+		public int d; // cBuffers
+		public int e; // cbBlockSize
 	}
 
+	// CERT_INFO
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
 	internal struct NativePropertySet {
 		public uint Version;
-		public Public.DataBlob Id;
+		public Public.ibp41h Id;
 		public Public.ByteDataBlob Content;
-		public Public.DataBlob Extra;
-		public Public.NativeTimestamp ValidFrom;
-		public Public.NativeTimestamp ValidTo;
-		public Public.DataBlob Signature;
-		public Public.NativeBase Base;
+		public Public.ibp41h Extra;
+		public Public.ibp41n ValidFrom;
+		public Public.ibp41n ValidTo;
+		public Public.ibp41h Signature;
+		public Public.ibp41w Base;
 		public Public.NativeBstr Name;
 		public Public.NativeBstr Description;
 		public uint PropertyCount;
@@ -113,13 +117,13 @@ namespace nsoftware.Sys.Internal.Public
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeBase {
+	internal struct ibp41w { // CERT_PUBLIC_KEY_INFO
 		public Public.ByteDataBlob Data;
 		public Public.NativeBstr Name;
 	}
 
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal unsafe struct NativeOption {
+	internal unsafe struct ibp41x { // CERT_CONTEXT
 		public int Origin;
 		public unsafe byte* Name;
 		public uint PropertySetCount;
@@ -128,22 +132,22 @@ namespace nsoftware.Sys.Internal.Public
 	}
 
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeObjectId {
-		public int High;
-		public int Low;
+	internal struct ibp41y { // CERT_TRUST_STATUS
+		public int a; // dwErrorStatus
+		public int b; // dwInfoStatus
 	}
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
-	internal struct NativeSystemTime {
-		public short Year;
-		public short Month;
-		public short DayOfWeek;
-		public short Day;
-		public short Hour;
-		public short Minute;
-		public short Second;
-		public short Milliseconds;
+	internal struct ibp41z { // SYSTEMTIME
+		public short a; // wYear
+		public short b; // wMonth
+		public short c; // wDayOfWeek
+		public short d; // wDay
+		public short e; // wHour
+		public short f; // wMinute
+		public short g; // wSecond
+		public short h; // wMilliseconds
 	}
 
 #pragma warning restore CS1591

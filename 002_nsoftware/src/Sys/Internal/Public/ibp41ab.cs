@@ -16,7 +16,7 @@ namespace nsoftware.Sys.Internal.Public
 			parameters.Size = sizeof(CertChainParameters);
 			ibp41x* certificate = (ibp41x*)context;
 			Private.ibp41g* chain = null;
-			if (CryptoNativeMethods.CertGetCertificateChain(IntPtr.Zero, certificate, IntPtr.Zero, (void*)certificate->Store, &parameters, flags, IntPtr.Zero, ref chain) == 0)
+			if (CryptoNativeMethods.CertGetCertificateChain(IntPtr.Zero, certificate, IntPtr.Zero, certificate->Context, &parameters, flags, IntPtr.Zero, ref chain) == 0)
 			{
 				throw new ibp41f("Cannot build the certificate chain: " + ibp41v.b());
 			}
@@ -60,7 +60,7 @@ namespace nsoftware.Sys.Internal.Public
 
 		internal static unsafe IntPtr c(IntPtr item)
 		{
-			return (*(CertChainElement**)item)->CertContext;
+			return (IntPtr)(*(NativeKeyParams**)item)->Option; // CERT_CHAIN_ELEMENT.pCertContext
 		}
 
 		internal static IntPtr b(IntPtr item)

@@ -44,9 +44,9 @@ namespace nsoftware.Sys.Internal.Public
 			return credentials;
 		}
 
-		private static CertInfo* Info(IntPtr context)
+		private static NativePropertySet* Info(IntPtr context) // CERT_INFO
 		{
-			return ((ibp41x*)context)->Info;
+			return ((ibp41x*)context)->PropertySets;
 		}
 
 		private static byte[] Bytes(IntPtr data, int length)
@@ -71,25 +71,25 @@ namespace nsoftware.Sys.Internal.Public
 		// subject
 		internal static string c(IntPtr context)
 		{
-			return NameToString(Info(context)->Subject);
+			return NameToString(Info(context)->Signature); // Subject
 		}
 
 		// issuer
 		internal static string i(IntPtr context)
 		{
-			return NameToString(Info(context)->Issuer);
+			return NameToString(Info(context)->Extra); // Issuer
 		}
 
 		// distinguished name of the issuer
 		internal static string h(IntPtr context)
 		{
-			return NameToString(Info(context)->Issuer);
+			return NameToString(Info(context)->Extra); // Issuer
 		}
 
 		// serial number (hexadecimal, most significant byte first)
 		internal static string d(IntPtr context)
 		{
-			byte[] serial = Bytes(Info(context)->SerialNumber.b, Info(context)->SerialNumber.a);
+			byte[] serial = Bytes(Info(context)->Id.b, Info(context)->Id.a); // SerialNumber
 			Array.Reverse(serial);
 			return BitConverter.ToString(serial).Replace("-", "");
 		}
@@ -98,7 +98,7 @@ namespace nsoftware.Sys.Internal.Public
 		internal static byte[] o(IntPtr context)
 		{
 			ibp41x* certificate = (ibp41x*)context;
-			return Bytes((IntPtr)certificate->Encoded, certificate->EncodedLength);
+			return Bytes((IntPtr)certificate->Name, (int)certificate->PropertySetCount); // pbCertEncoded, cbCertEncoded
 		}
 
 		private const string DateFormat = "{0:00}-{1}-{2:0000} {3:00}:{4:00}:{5:00}"; // dd-MMM-yyyy HH:mm:ss
@@ -106,19 +106,19 @@ namespace nsoftware.Sys.Internal.Public
 		// effective date
 		internal static string n(IntPtr context)
 		{
-			return Win32Native.FormatFileTime(Info(context)->NotBefore, DateFormat);
+			return Win32Native.FormatFileTime(Info(context)->ValidFrom, DateFormat);
 		}
 
 		// expiration date
 		internal static string m(IntPtr context)
 		{
-			return Win32Native.FormatFileTime(Info(context)->NotAfter, DateFormat);
+			return Win32Native.FormatFileTime(Info(context)->ValidTo, DateFormat);
 		}
 
 		// public key algorithm
 		internal static string f(IntPtr context)
 		{
-			string oid = Marshal.PtrToStringAnsi(Info(context)->SubjectPublicKeyInfo.Algorithm.ObjectId);
+			string oid = Marshal.PtrToStringAnsi((IntPtr)Info(context)->Base.Data.Bytes); // SubjectPublicKeyInfo.Algorithm.pszObjId
 			if (oid == "1.2.840.113549.1.1.1") return "RSA_RSA";
 			if (oid == "1.2.840.10040.4.1") return "X957_DSA";
 			return oid;
@@ -127,14 +127,14 @@ namespace nsoftware.Sys.Internal.Public
 		// public key length in bits
 		internal static int g(IntPtr context)
 		{
-			int bits = CryptoNativeMethods.CertGetPublicKeyLength(EncodingTypes, (IntPtr)(&Info(context)->SubjectPublicKeyInfo));
+			int bits = CryptoNativeMethods.CertGetPublicKeyLength(EncodingTypes, (IntPtr)(&Info(context)->Base));
 			return (bits + 7) / 8 * 8;
 		}
 
 		// signature algorithm (its CryptoAPI name when there is one)
 		internal static string e(IntPtr context)
 		{
-			IntPtr oid = Info(context)->SignatureAlgorithm.ObjectId;
+			IntPtr oid = (IntPtr)Info(context)->Content.Bytes; // SignatureAlgorithm.pszObjId
 			IntPtr info = CryptFindOIDInfo(1, oid, 0); // CRYPT_OID_INFO_OID_KEY
 			if (info != IntPtr.Zero)
 			{
@@ -158,44 +158,44 @@ namespace nsoftware.Sys.Internal.Public
 
 		internal static ibp41w b(IntPtr context)
 		{
-			return Info(context)->SubjectPublicKeyInfo;
+			return Info(context)->Base;
 		}
 
 		// public key
 		internal static byte[] a(ibp41w keyInfo)
 		{
-			return Bytes(keyInfo.PublicKey.Data, keyInfo.PublicKey.Length);
+			return Bytes((IntPtr)keyInfo.Name.Text, keyInfo.Name.Length); // PublicKey
 		}
 
 		// public key algorithm parameters
 		internal static byte[] b(ibp41w keyInfo)
 		{
-			return Bytes(keyInfo.Algorithm.Parameters.b, keyInfo.Algorithm.Parameters.a);
+			return Bytes(keyInfo.Data.Data.b, keyInfo.Data.Data.a); // Algorithm.Parameters
 		}
 
 		// extension count
 		internal static int l(IntPtr context)
 		{
-			return Info(context)->ExtensionCount;
+			return (int)Info(context)->PropertyCount;
 		}
 
 		// the extension after the given one (the first one for IntPtr.Zero)
 		internal static IntPtr a(IntPtr context, IntPtr extension)
 		{
-			if (extension == IntPtr.Zero) return Info(context)->Extensions;
-			return (IntPtr)((long)extension + sizeof(CertExtension));
+			if (extension == IntPtr.Zero) return (IntPtr)Info(context)->Properties;
+			return (IntPtr)((long)extension + sizeof(NativeProperty));
 		}
 
 		// extension OID
 		internal static string k(IntPtr extension)
 		{
-			return Marshal.PtrToStringAnsi(((CertExtension*)extension)->ObjectId);
+			return Marshal.PtrToStringAnsi((IntPtr)((NativeProperty*)extension)->Name);
 		}
 
 		// extension value
 		internal static byte[] j(IntPtr extension)
 		{
-			CertExtension* value = (CertExtension*)extension;
+			NativeProperty* value = (NativeProperty*)extension;
 			return Bytes(value->Value.b, value->Value.a);
 		}
 
