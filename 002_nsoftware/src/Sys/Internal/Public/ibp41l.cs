@@ -24,8 +24,8 @@ namespace nsoftware.Sys.Internal.Public
 			credential.Version = 4; // SCHANNEL_CRED_VERSION
 			credential.EnabledProtocols = protocols;
 			credential.MinimumCipherStrength = cipherStrength;
-			// SCH_CRED_USE_DEFAULT_CREDS or SCH_CRED_NO_DEFAULT_CREDS; SCH_CRED_MANUAL_CRED_VALIDATION: the caller verifies the peer.
-			credential.Flags = (useDefaultCredentials ? 0x40 : 0x10) | 0x8;
+			// client: SCH_CRED_USE_DEFAULT_CREDS or SCH_CRED_NO_DEFAULT_CREDS; SCH_CRED_MANUAL_CRED_VALIDATION: the caller verifies the peer.
+			if (client) credential.Flags = (useDefaultCredentials ? 0x40 : 0x10) | 0x8;
 			IntPtr* certificates = stackalloc IntPtr[1];
 			certificates[0] = certificate;
 			if (certificate != IntPtr.Zero)
