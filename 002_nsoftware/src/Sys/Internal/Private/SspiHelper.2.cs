@@ -33,7 +33,7 @@ internal partial class SspiHelper {
   internal static unsafe void CopyDecryptedData(byte[] data, Public.ibp41r[] buffers, ref int plainLength, ref int bufferLength) {
     int extraLength = 0;
     fixed(byte* pdata = data) {
-      for (int i = 1; i < buffers.Length; i++) {
+      for (int i = 0; i < buffers.Length; i++) {
         if ((buffers[i].b == 1) && (buffers[i].a > 0)) {
           Array.Copy(data, (int)(buffers[i].c - pdata), data, plainLength, buffers[i].a);
           plainLength += buffers[i].a;
