@@ -28,5 +28,41 @@ internal class GatewayConfig {
 	public string[] ApprovedCodes;
 	/// <summary><p>Values sent for test mode off and on.</p></summary>
 	public string[] TestModeValues;
+
+	/// <summary><p>The same fields under the names the core (ibp41b6) and the compiled gateway classes use.</p></summary>
+	internal int a { get { return ApiType; } set { ApiType = value; } }
+	internal string b { get { return Url; } set { Url = value; } }
+	internal string[] c { get { return RequestFields; } set { RequestFields = value; } }
+	internal string[] d { get { return ResponseFields; } set { ResponseFields = value; } }
+	internal string[] e { get { return FixedFields; } set { FixedFields = value; } }
+	internal int f { get { return FixedFieldCount; } set { FixedFieldCount = value; } }
+	internal string[] g { get { return Operations; } set { Operations = value; } }
+	internal string[] h { get { return AccountTypes; } set { AccountTypes = value; } }
+	internal string[] i { get { return ApprovedCodes; } set { ApprovedCodes = value; } }
+	internal string[] j { get { return TestModeValues; } set { TestModeValues = value; } }
+
+	/// <summary><p>The same fields under the names the MerchantPaymentProtocol gateway classes use.</p></summary>
+	internal int localtypes { get { return ApiType; } set { ApiType = value; } }
+	internal string definition { get { return Url; } set { Url = value; } }
+	internal string[] requestproperties { get { return RequestFields; } set { RequestFields = value; } }
+	internal string[] responseproperties { get { return ResponseFields; } set { ResponseFields = value; } }
+	internal string[] idelements { get { return FixedFields; } set { FixedFields = value; } }
+	internal int idindex { get { return FixedFieldCount; } set { FixedFieldCount = value; } }
+	internal string[] allowedvalues { get { return Operations; } set { Operations = value; } }
+	internal string[] typelist { get { return AccountTypes; } set { AccountTypes = value; } }
+	internal string[] allowedcharacters { get { return ApprovedCodes; } set { ApprovedCodes = value; } }
+	internal string[] ibizpay { get { return TestModeValues; } set { TestModeValues = value; } }
+
+	/// <summary><p>The same fields under the names the GatewayDefinition gateway classes use.</p></summary>
+	internal int _index { get { return ApiType; } set { ApiType = value; } }
+	internal string _name { get { return Url; } set { Url = value; } }
+	internal string[] _requiredFields { get { return RequestFields; } set { RequestFields = value; } }
+	internal string[] _fields { get { return ResponseFields; } set { ResponseFields = value; } }
+	internal string[] _extraFields { get { return FixedFields; } set { FixedFields = value; } }
+	internal int _extraFieldCount { get { return FixedFieldCount; } set { FixedFieldCount = value; } }
+	internal string[] _types { get { return Operations; } set { Operations = value; } }
+	internal string[] _actions { get { return AccountTypes; } set { AccountTypes = value; } }
+	internal string[] _reportFields { get { return ApprovedCodes; } set { ApprovedCodes = value; } }
+	internal string[] _testModeValues { get { return TestModeValues; } set { TestModeValues = value; } }
 }
 }

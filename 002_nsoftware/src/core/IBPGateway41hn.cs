@@ -1,3 +1,4 @@
+using GatewayDefinition = nsoftware.core.GatewayConfig;
 using nsoftware.IBizPay;
 
 namespace nsoftware.core { 

@@ -1,6 +1,7 @@
 using System.Windows.Forms;
 using nsoftware.core;
 using nsoftware.IBizPay;
+using ibp41bb = nsoftware.core.GatewayConfig;
 
 
 namespace nsoftware.core {

@@ -1,3 +1,4 @@
+using ibp41dp = nsoftware.core.GatewayConfigs;
 using System;
 using nsoftware.core.j2cs;
 

@@ -1,3 +1,4 @@
+using GatewayBase = nsoftware.core.ibp41kt;
 namespace nsoftware.core {
 	class GoEMerchantGateway : GatewayBase {
 		public GoEMerchantGateway() {
@@ -57,8 +58,8 @@ namespace nsoftware.core {
 		}
 	}
 
-	class LinkPointGateway : GatewayBase {
-		public LinkPointGateway() {
+	class LinkPointGateway2 : GatewayBase {
+		public LinkPointGateway2() {
         // initialize field values for this gateway
         // LinkPoint
 			this.GatewayId = 51; // LinkPoint
@@ -75,8 +76,8 @@ namespace nsoftware.core {
 		}
 	}
 
-	class PsiGateGateway : GatewayBase {
-		public PsiGateGateway() {
+	class PsiGateXmlGateway : GatewayBase {
+		public PsiGateXmlGateway() {
         // initialize field values for this gateway
         // general
         // psigate

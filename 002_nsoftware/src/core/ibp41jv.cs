@@ -1,3 +1,4 @@
+using ibp41bb = nsoftware.core.GatewayConfig;
 namespace nsoftware.core {
   internal class ibp41jv : ibp41bb {
     public ibp41jv() 
