@@ -5,6 +5,13 @@ using System.Windows.Forms;
 using System.Text;
 using System.Threading;
 using nsoftware.core;
+using EcheckCore = nsoftware.core.ibp41b6;
+using BankData = nsoftware.core.ibp41ab;
+using CustomerData = nsoftware.core.ibp41ki;
+using ProxyData = nsoftware.core.ibp41h1;
+using ResponseData = nsoftware.core.ibp41bw;
+using CertificateData = nsoftware.core.ibp41km;
+using IEcheckEventSink = nsoftware.core.ibp41ep;
 
 namespace nsoftware.IBizPay {
     /// <summary>
@@ -188,6 +195,10 @@ namespace nsoftware.IBizPay {
         }
         
         
+        void IEcheckEventSink.a(int errorCode, string description) {
+            fireError(errorCode, description);
+        }
+
         private void fireError(int errorCode, string description) {
             if (OnError != null) {
                 EcheckErrorEventArgs e = new EcheckErrorEventArgs();

@@ -1,4 +1,5 @@
 using ibp41dp = nsoftware.core.GatewayConfigs;
+using ibp41bu = nsoftware.core.ibp41ep;
 using System;
 using nsoftware.core.j2cs;
 
@@ -931,5 +932,56 @@ namespace nsoftware.core
 		private int gateway = 0;
 		private string gatewayUrl = "";
 		private bool testMode = false;
+
+		// The same members under the names the Echeck component calls them by.
+		public string get_CheckNumber() { return g(); }
+		public void set_CheckNumber(string value) { c(value); }
+		public int get_Gateway() { return n(); }
+		public void set_Gateway(int value) { d(value); }
+		public string get_GatewayURL() { return bl(); }
+		public void set_GatewayURL(string value) { m(value); }
+		public string get_InvoiceNumber() { return f(); }
+		public void set_InvoiceNumber(string value) { e(value); }
+		public string get_LicenseDOB() { return i(); }
+		public void set_LicenseDOB(string value) { a(value); }
+		public string get_LicenseNumber() { return w(); }
+		public void set_LicenseNumber(string value) { k(value); }
+		public string get_LicenseState() { return v(); }
+		public void set_LicenseState(string value) { b(value); }
+		public string get_MerchantLogin() { return d(); }
+		public void set_MerchantLogin(string value) { d(value); }
+		public string get_MerchantPassword() { return j(); }
+		public void set_MerchantPassword(string value) { h(value); }
+		public string get_SSN() { return m(); }
+		public void set_SSN(string value) { l(value); }
+		public bool get_TestMode() { return q(); }
+		public void set_TestMode(bool value) { a(value); }
+		public int get_Timeout() { return c4(); }
+		public void set_Timeout(int value) { a7(value); }
+		public string get_TransactionAmount() { return t(); }
+		public void set_TransactionAmount(string value) { j(value); }
+		public string get_TransactionDesc() { return o(); }
+		public void set_TransactionDesc(string value) { f(value); }
+		public ibp41ab get_AccountInfoField() { return l(); }
+		public void set_AccountInfoField(ibp41ab value) { a(value); }
+		public ibp41ki get_CustomerField() { return al(); }
+		public void set_CustomerField(ibp41ki value) { a(value); }
+		public ibp41h1 get_ProxyField() { return by(); }
+		public void set_ProxyField(ibp41h1 value) { a(value); }
+		public ibp41bw get_ResponseField() { return ao(); }
+		public System.Collections.IList get_SpecialFields() { return an(); }
+		public ibp41km get_SSLAcceptServerCertField() { return cz(); }
+		public void set_SSLAcceptServerCertField(ibp41km value) { a(value); }
+		public ibp41km get_SSLCertField() { return av(); }
+		public void set_SSLCertField(ibp41km value) { aw(value); }
+		public ibp41km get_SSLServerCertField() { return cp(); }
+		public void AddSpecialField(string name, string value) { d(name, value); }
+		public void Authorize() { e(); }
+		public void Credit(string transactionId, string amount) { b(transactionId, amount); }
+		public string GetResponseVar(string name) { return r(name); }
+		public void Interrupt() { ar(); }
+		public void Reset() { u(); }
+		public void ResetSpecialFields() { p(); }
+		public void RaiseError(Exception error) { d(error); }
 	}
 }

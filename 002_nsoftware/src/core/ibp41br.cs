@@ -249,6 +249,14 @@ namespace nsoftware.core
 			}
 		}
 
+		/* Appends <name>value</name> to a request under construction. */
+		internal void b(j2cs.ibp41a request, string name, string value)
+		{
+			request.a("<" + name + ">");
+			request.a(System.Security.SecurityElement.Escape(value));
+			request.a("</" + name + ">");
+		}
+
 		/* Replaces every occurrence of a text. */
 		internal string a(string text, string find, string replacement)
 		{
