@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using ComponentModel = System.ComponentModel;
 
 using nsoftware.core;
+using ibp41kl = nsoftware.core.CardDataHolder;
 
 namespace nsoftware.IBizPay {
   [ComponentModel.DefaultEvent("OnError"),

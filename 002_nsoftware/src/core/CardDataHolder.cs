@@ -34,6 +34,23 @@ internal class CardDataHolder : ibp41hm {
 	public void SetIntValueB(int value) { card.a(value); }
 	public void SetStringValueB(string value) { card.e(value); }
 	
+	// The card members under the names the Cardvalidator component calls them by.
+	public void k() { Reset(); }
+	public void d() { card.Validate(); }
+	public int e() { return card.GetExpMonth(); }
+	public void b(int value) { card.SetExpMonth(value); }
+	public int a() { return card.GetExpYear(); }
+	public void a(int value) { card.SetExpYear(value); }
+	public string h() { return card.GetCardNumber(); }
+	public void b(string value) { card.SetCardNumber(value); }
+	public int f() { return card.GetCardType(); }
+	public string b() { return card.GetCardTypeDescription(); }
+	public bool j() { return card.GetDateCheckPassed(); }
+	public bool c() { return card.GetDigitCheckPassed(); }
+	public string g() { return card.GetTrackData(); }
+	public void a(string value) { card.SetTrackData(value); }
+	public int i() { return card.GetTrackType(); }
+
 	protected internal override string cw(ibp41w field) {
 		if (field.a("NameOnCard")) {
 			if (field.a()) return card.d();
