@@ -249,12 +249,19 @@ namespace nsoftware.core
 			}
 		}
 
-		/* Appends <name>value</name> to a request under construction. */
+		/* Appends <name>value</name> to a request under construction; an empty value only when writeEmpty. */
+		internal void a(j2cs.ibp41a request, string name, string value, bool writeEmpty)
+		{
+			if (!writeEmpty && (value == null || value.Length == 0))
+				return;
+			request.a("<" + name + ">");
+			request.a(value);
+			request.a("</" + name + ">");
+		}
+
 		internal void b(j2cs.ibp41a request, string name, string value)
 		{
-			request.a("<" + name + ">");
-			request.a(System.Security.SecurityElement.Escape(value));
-			request.a("</" + name + ">");
+			a(request, name, value, false);
 		}
 
 		/* Replaces every occurrence of a text. */
