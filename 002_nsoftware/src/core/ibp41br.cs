@@ -7,7 +7,6 @@ namespace nsoftware.core
 	// plus the customer, the special fields and the gateway response with its parsers.
 	internal class ibp41br : ibp41gm
 	{
-		protected internal bool kt = false;
 		protected internal ibp41ki agc = new ibp41ki();
 		protected internal j2cs.ibp41d agd = new j2cs.ibp41d();
 		protected internal byte[] age = ibp41d4.b;
