@@ -222,7 +222,7 @@ namespace nsoftware.IBizPay {
         }
     
         
-        void ISSLEventSink.FireSSLServerAuthentication(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
+        void ibp41ci.ba(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
             if (OnSSLServerAuthentication != null) {
                 EcheckSSLServerAuthenticationEventArgs e = new EcheckSSLServerAuthenticationEventArgs();
                 e._CertEncodedB = certEncoded;
@@ -252,7 +252,7 @@ namespace nsoftware.IBizPay {
                 accept[0] = e._Accept;
             }
         }
-        void ISSLEventSink.FireSSLStatus(string message) {
+        void ibp41ci.a9(string message) {
             if (OnSSLStatus != null) {
                 EcheckSSLStatusEventArgs e = new EcheckSSLStatusEventArgs();
                 e._Message = message;

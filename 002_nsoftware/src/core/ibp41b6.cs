@@ -983,5 +983,8 @@ namespace nsoftware.core
 		public void Reset() { u(); }
 		public void ResetSpecialFields() { p(); }
 		public void RaiseError(Exception error) { d(error); }
+		public string Config(string setting) { return bj(setting); }
+		public object GetSyncRoot() { return dd(); }
+		public void SetSyncRoot(object value) { e(value); }
 	}
 }
