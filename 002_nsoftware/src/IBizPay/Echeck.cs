@@ -195,7 +195,7 @@ namespace nsoftware.IBizPay {
         }
         
         
-        void IEcheckEventSink.a(int errorCode, string description) {
+        void ibp41ep.a(int errorCode, string description) {
             fireError(errorCode, description);
         }
 
