@@ -10,6 +10,12 @@ using IEcheckEventSink = nsoftware.core.ibp41ep;
 using CoreException = nsoftware.core.ibp41gl;
 using CoreBase = nsoftware.core.ibp41d4;
 using CoreUtils = nsoftware.core.ibp41gj;
+using EcheckCore = nsoftware.core.ibp41b6;
+using BankData = nsoftware.core.ibp41ab;
+using CustomerData = nsoftware.core.ibp41ki;
+using ProxyData = nsoftware.core.ibp41h1;
+using ResponseData = nsoftware.core.ibp41bw;
+using CertificateData = nsoftware.core.ibp41km;
 
 namespace nsoftware.IBizPay {
     /// <summary>
