@@ -11,19 +11,19 @@ namespace nsoftware.core
 
 	delegate Object ObjectHandler(Object param);
 
-	interface IDataReceiver {
-		int Read(byte[] buffer, int offset, int count);
-		void Write(byte[] buffer, int offset, int count, int flags, int position);
-		void Write(byte[] data);
-		void SetListener(ibp41gl listener);
-		void Begin();
-		void End();
-		void Abort();
+	interface ibp41b7 {
+		int cp(byte[] buffer, int offset, int count);
+		void cq(byte[] buffer, int offset, int count, int flags, int position);
+		void cr(byte[] data);
+		void cs(ibp41gl listener);
+		void ct();
+		void cu();
+		void cv();
 	}
 
-	interface IResultCallback {
-		void Notify(int code);
-		void Notify(int code, string text, byte[] data);
+	interface ibp41bd {
+		void a(int code);
+		void a(int code, string text, byte[] data);
 	}
 
 	interface ICompositeValueSource : IValueGroupSource, ibp41j6 {
@@ -48,18 +48,18 @@ namespace nsoftware.core
 		void SetHandle(IntPtr handle);
 	}
 
-	interface IClientEvents {
-		void OnMessage(int code, string text);
-		void OnMessage(string name, int code, string text);
-		void OnWarning(int code, string text);
-		void OnCode(int code);
-		void OnStatus(int code, string text);
-		void OnPair(string name, string value);
-		void OnQuery(String name, Boolean[] result);
-		void OnRecord(string first, string second, string third, string fourth, string fifth, bool flag);
-		void OnWarning(string name, int code, string text);
-		void OnComplete(int code);
-		void OnTransfer(int direction, long total, int percent, byte[] data);
+	interface ibp41ch {
+		void a(int code, string text);
+		void a(string name, int code, string text);
+		void b(int code, string text);
+		void a(int code);
+		void c(int code, string text);
+		void a(string name, string value);
+		void a(String name, Boolean[] result);
+		void a(string first, string second, string third, string fourth, string fifth, bool flag);
+		void b(string name, int code, string text);
+		void b(int code);
+		void a(int direction, long total, int percent, byte[] data);
 	}
 
 	interface ISecureEvents {
@@ -92,18 +92,18 @@ namespace nsoftware.core
 		ibp41fs GetEntryValue();
 	} // IEntryValueSource
 
-	interface ISessionEvents {
+	interface ibp41ei {
 
-		void OnMessage(int code, string text);
-		void OnMessage(string name, int code, string text);
-		void OnWarning(int code, string text);
-		void OnPair(string name, string value);
-		void OnQuery(string name, bool[] result);
-		void OnRecord(string first, string second, string third, string fourth, string fifth, bool flag);
-		void OnCode(int code);
-		void OnTransfer(int direction, long total, int percent, byte[] data);
-		void OnComplete(int code);
-		void OnStatus(int code, string text);
+		void a(int code, string text);
+		void a(string name, int code, string text);
+		void b(int code, string text);
+		void a(string name, string value);
+		void a(string name, bool[] result);
+		void a(string first, string second, string third, string fourth, string fifth, bool flag);
+		void a(int code);
+		void a(int direction, long total, int percent, byte[] data);
+		void b(int code);
+		void c(int code, string text);
 	}
 
 	interface IMessageSecureEvents : ISecureEvents {
@@ -133,21 +133,21 @@ namespace nsoftware.core
 		byte[] GetBytes();
 	}
 
-	interface IRequestChannel {
+	interface ibp41go {
 
-		void Write(byte[] buffer, int offset, int count);
-		void Write(byte[] buffer, int offset, int count, int flags);
-		Object GetState();
-		void SetDataReceiver(IDataReceiver pfuncAddData);
-		void SetAddress(string address);
-		void SetOption(string option);
-		void SetEnabled(bool enabled);
-		void SetItem(ibp41km item);
-		void SetState(Object state);
-		void SetTimeout(int timeout);
-		void SetHttpCallback(ibp41gb httpCallback);
-		void SetSecureCallback(ISecureEvents sastCallback);
-		void Reset();
+		void p(byte[] buffer, int offset, int count);
+		void q(byte[] buffer, int offset, int count, int flags);
+		Object j();
+		void o(ibp41b7 pfuncAddData);
+		void g(string address);
+		void f(string option);
+		void h(bool enabled);
+		void i(ibp41km item);
+		void k(Object state);
+		void l(int timeout);
+		void m(ibp41gb httpCallback);
+		void n(ibp41ci sastCallback);
+		void r();
 	}
 
 	interface IStreamControl {
@@ -170,13 +170,13 @@ namespace nsoftware.core
 		ibp41fs GetKeyedValue();
 	} // IKeyedValueSource
 
-	interface IDataEvents {
-		void OnMessage(int code, string text);
-		void OnMessage(string name, int code, string text);
-		void OnData(byte[] data, bool last);
-		void OnWarning(int code, string text);
-		void OnStatus(int code, string text);
-		void OnReset();
+	interface ibp41j5 {
+		void a(int code, string text);
+		void a(string name, int code, string text);
+		void a(byte[] data, bool last);
+		void b(int code, string text);
+		void c(int code, string text);
+		void a();
 	}
 	
 	interface IExtendedValueSource : IEntryValueSource {
