@@ -3,7 +3,7 @@ namespace nsoftware.core {
 	using System.Net;
 	using IBizPay;
 	
-	internal class FirewallSettings : ibp41j0 {
+	internal class ibp41ar : ibp41j0 {
 		private bool connected = false;
 		private String authorization = "";
 		private String host = "";
@@ -13,7 +13,7 @@ namespace nsoftware.core {
 		private String user = "";
 		private bool autoDetect = false;
 
-		public FirewallSettings() {		
+		public ibp41ar() {		
 		}
 		public String f() {
 			return authorization;

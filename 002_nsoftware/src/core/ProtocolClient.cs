@@ -3,11 +3,11 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class ProtocolClient : ibp41gf
+internal class ibp41e5 : ibp41gf
 {
     protected internal int mode;
 
-    internal ProtocolClient(object callback, Object outputStream)
+    internal ibp41e5(object callback, Object outputStream)
         : this(callback, null, outputStream)
     {
     }
@@ -27,14 +27,14 @@ internal class ProtocolClient : ibp41gf
     private ibp41k4 m_ntlm = null;
     internal int filterIndex = 0;
 
-    internal ProtocolClient(object callback, System.Net.Sockets.Socket socket, Object outputStream)
+    internal ibp41e5(object callback, System.Net.Sockets.Socket socket, Object outputStream)
         : base(callback, socket, outputStream)
     {
-        setTimeout(60);
-        ((ibp41hm)this).setAutoFlush(true);
+        a7(60);
+        kb.AssignAutoflush(true);
     }
 
-    protected internal override String config(ibp41w nd)
+    protected internal override String cw(ibp41w nd)
     {
         if (nd.NameEquals("Domain"))
         {
@@ -49,7 +49,7 @@ internal class ProtocolClient : ibp41gf
         }
         else
         {
-            return base.config(nd);
+            return base.cw(nd);
         }
         return ibp41d4.CR;
     }
@@ -76,21 +76,21 @@ internal class ProtocolClient : ibp41gf
         return ret.Replace(ibp41d4.LF, ibp41d4.CR);      
     }
 
-    internal override void loadTimeout()
+    internal override void aq()
     {
-        timeout = getTimeout();
-        if (timeout == 0)
+        kl = cs();
+        if (kl == 0)
         {
-            timeout = (getConnection() == filterIndex) ? 2 : 1;
+            kl = (cv() == filterIndex) ? 2 : 1;
         }
     }
 
-    public String getLocalFile()
+    public String b7()
     {
         return localFile;
     }
 
-    public void setLocalFile(String newVal)
+    public void bb(String newVal)
     {
         localFile = ibp41i.rtrim(newVal);
         if (localFile.Length != 0)
@@ -101,13 +101,13 @@ internal class ProtocolClient : ibp41gf
 
     internal void addLine()
     {
-        base.addLine();
+        base.m(true);
         lineType = 1;
     }
 
     internal void writeData(String data, int curFilter)
     {
-        writeData(encoder.encode(data), curFilter);
+        writeData(ibp41i.f(data), curFilter);
     }
 
     internal void writeData(byte[] data)
@@ -137,38 +137,38 @@ internal class ProtocolClient : ibp41gf
         }
         else
         {
-            base.writeFilteredData(data, offset, len, curFilter);
+            base.a(data, offset, len, curFilter);
         }
     }
 
     internal void fwAbort()
     {
-        lock(syncLock)
+        lock(x)
         {
-            if (connected())
+            if (co())
             {
                 return;
             }
-            fwNotifications(false);
+            q(false);
             lineBuffer.clear();
-            base.fwAbort(true, true);
+            base.a(true, true);
         }
     }
 
     internal void fwReadAll()
     {
-        lock(syncLock)
+        lock(x)
         {
-            fwNotifications(true);
+            q(true);
             do
             {
-                attemptGetLine();
+                c5();
             }
-            while (connected());
+            while (co());
         }
     }
 
-    protected internal static String fixupInput(String lines)
+    protected internal static String a(String lines)
     {
         String ret;
 
@@ -183,12 +183,12 @@ internal class ProtocolClient : ibp41gf
         return ibp41i.Substring(ret, 0, headersEnd + 2);
     }
 
-    protected internal bool readToLocal()
+    protected internal bool b9()
     {
         return outputStreamV != null || localFile.Length != 0;
     }
 
-    protected internal long tryRead()
+    protected internal long b6()
     {
         if (inputStream != null)
         {
@@ -222,7 +222,7 @@ internal class ProtocolClient : ibp41gf
         return 0;
     }
 
-    protected internal virtual void createLocalFile(long offset)
+    protected internal virtual void b(long offset)
     {
         ibp41gl e;
         try
@@ -243,7 +243,7 @@ internal class ProtocolClient : ibp41gf
                 case 0:
                     throw e;
                 case 1:
-                    filterException(e);
+                    ((ibp41d4)this).d(e);
                     break;
             }
         }
@@ -287,7 +287,7 @@ internal class ProtocolClient : ibp41gf
 
     protected internal void cleanupLocal()
     {
-        if (outputStreamV != null && fullDuplex())
+        if (outputStreamV != null && z)
         {
             try
             {
@@ -322,7 +322,7 @@ internal class ProtocolClient : ibp41gf
     {
         int read = -1;
         int NLSize = 0;
-        byte[] NLBytes = getNL();
+        byte[] NLBytes = cn();
 
 
         if (NLBytes.Length > 0)
@@ -341,9 +341,9 @@ internal class ProtocolClient : ibp41gf
         return (read != -1);
     }
 
-    internal virtual void readData()
+    internal virtual void b3()
     {
-        abortNotifications();
+        ((ibp41hm)this).ai();
         line = null;
 
         if (lineBuffer.length() > 0 && readLine())
@@ -351,17 +351,17 @@ internal class ProtocolClient : ibp41gf
             return;
         }
 
-        fwNotifications(true);
-        updateTimeout(0);
+        q(true);
+        v(0);
 
         while (line == null)
         {
-            if (!connected())
+            if (!co())
             {
-                throw (realThrow == null) ?
-                    new ibp41gl(32000, "Connection closed.") : realThrow;
+                throw (u == null) ?
+                    new ibp41gl(32000, "Connection closed.") : u;
             }
-            attemptGetLine();
+            c5();
         }
     }
 
@@ -370,7 +370,7 @@ internal class ProtocolClient : ibp41gf
         return ibp41i.decode(inBuf, start, end);
     }
     
-    public override void handleLine(byte[] line, bool useNL)
+    public override void bq(byte[] line, bool useNL)
     {
         if (lineBuffer.length() == 0 && useNL)
         {
@@ -379,32 +379,54 @@ internal class ProtocolClient : ibp41gf
         else
         {
             lineBuffer.append(line);
-            if (useNL) lineBuffer.appendTerminator(ibp41i.rtrim(getNL()));
+            if (useNL) lineBuffer.appendTerminator(ibp41i.rtrim(cn()));
 
             if (!readLine())
             {
                 return;
             }
         }
-        fwNotifications(false);
+        q(false);
     }   
 
-    public override void fireOnTransfer(int len, byte[] transferredData)
+    public override void bv(int len, byte[] transferredData)
     {
-        if (realThrow == null)
+        if (u == null)
         {
             queryLen += len;
-            fireOnTransfer(0, queryLen, transferredData);
+            co(0, queryLen, transferredData);
         }
     }
 
-    public override void fireOnError(int errorCode, String description)
+    public override void br(int errorCode, String description)
     {
     }
 
-    public virtual void fireOnSend(int offset) {}
-    public virtual void fireOnTransfer(int offset, long totalSize, byte[] transferredData) {}
-    public virtual void fireOnStartTransfer(int offset) {}
+    public virtual void bw(int offset) {}
+    public virtual void co(int offset, long totalSize, byte[] transferredData) {}
+    public virtual void bu(int offset) {}
+
+    protected internal int lineType = 0;
+
+    // Names the protocol clients (ibp41hu and the components on it) use.
+    protected internal String d { get { return line; } set { line = value; } }
+    protected internal String g { get { return localFile; } set { localFile = value; } }
+    protected internal int l { get { return mode; } set { mode = value; } }
+    protected internal long m { get { return queryLen; } set { queryLen = value; } }
+    protected internal ibp41i3[] n { get { return lineBuffers; } }
+    protected internal int p { get { return filterIndex; } set { filterIndex = value; } }
+    protected internal ibp41p nw { get { return inputStream; } set { inputStream = value; } }
+    protected internal String nx { get { return inputFile; } set { inputFile = value; } }
+
+    internal void b4()
+    {
+        cleanupLocal();
+    }
+
+    internal void ca()
+    {
+        j(true);
+    }
 
     protected internal static byte[] OPT_SEPARATOR = ibp41i.encode(" ");
     protected internal static byte[] KNIGHT_ON_NARROW_EDGE_1 = ibp41i.encode("-");

@@ -6,7 +6,7 @@ namespace nsoftware.core {
 	
 	using IBizPay;
 	
-	internal class TimedComponent : ibp41d4, ibp41hr {
+	internal class ibp41hm : ibp41d4, ibp41hr {
 		protected internal ibp41jq transport = null;
 		protected internal int timeout = 0;
 		protected internal long timeoutStart = 0;
@@ -21,7 +21,7 @@ namespace nsoftware.core {
 		private j2cs.ibp41j recorder = null;
 		private static bool defaultGuiAvailable = true;
 
-		internal TimedComponent(Object owner) : base(owner) {
+		internal ibp41hm(Object owner) : base(owner) {
 			try {
 				bp(defaultGuiAvailable);
 			} catch (ibp41gl) {
@@ -50,7 +50,7 @@ namespace nsoftware.core {
 				currentThread = thread;
 			}
 		}
-		internal void PopThread() {
+		internal void b5() {
 			if (threadStack.c() > 0) {
 				currentThread = (Thread) threadStack.b(threadStack.c()-1);
 				threadStack.a(threadStack.c() - 1);
@@ -115,7 +115,7 @@ namespace nsoftware.core {
 		public int c4() {
 			return timeout;
 		}
-		internal void BeginOperation() {
+		internal void ai() {
 			lock (x) {
 				if (synchronizeEvents) {
 					SyncToMasterThread();
@@ -132,7 +132,7 @@ namespace nsoftware.core {
 		}
 		virtual internal void Interrupt() {
 			lock (x) {
-				d(new ibp41gl(301, "Interrupted."));
+				base.d(new ibp41gl(301, "Interrupted."));
 				ibp41gj.a(x);
 			}
 		}
@@ -165,11 +165,11 @@ namespace nsoftware.core {
 				RestartTimer();
 			}
 		}
-		internal void Wait() {
+		internal void c5() {
 			int t = (timeoutStart == 0 ? 100 : (int) (timeoutStart + (timeout * timeoutUnit) - j2cs.ibp41o.a()));
-			WaitFor(t);
+			@as(t);
 		}
-		virtual internal void WaitFor(int remaining) {
+		virtual internal void @as(int remaining) {
 			lock (x) {
 				if (remaining < 0) {
 					throw new ibp41gl(201, "Timeout.");
@@ -186,7 +186,7 @@ namespace nsoftware.core {
 				dh();
 			}
 		}
-		internal void OpenRecorder() {
+		internal void c0() {
 			if (recorder != null) {
 				try {
 					recorder.cl();
@@ -202,7 +202,7 @@ namespace nsoftware.core {
 				}
 			}
 		}
-		internal void CloseRecorder() {
+		internal void c2() {
 			if (recorder != null) {
 				try {
 					recorder.cl();
@@ -210,7 +210,7 @@ namespace nsoftware.core {
 				}
 			}
 		}
-		internal void Record(int direction, byte[] data, int offset, int count) {
+		internal void a(int direction, byte[] data, int offset, int count) {
 			if (count > 0) {
 				Record(direction, ibp41i.d(data, offset, count), "");
 			}
@@ -252,6 +252,25 @@ namespace nsoftware.core {
 			} catch (IOException) {
 				throw new ibp41gl(304, "Error writing recorded data to file.");
 			}
+		}
+		internal void c1() {
+			Interrupt();
+		}
+		internal bool da() {
+			return GetUseMasterThread();
+		}
+		protected internal int d {
+			get { return timeout; }
+		}
+		protected internal long e {
+			get { return timeoutStart; }
+			set { timeoutStart = value; }
+		}
+		protected internal Thread h {
+			get { return currentThread; }
+		}
+		protected internal bool j {
+			get { return synchronizeEvents; }
 		}
 		static internal String[] RecordSourceNames = new String[]{"CLIENT", "SERVER", "INFO"};
 	}

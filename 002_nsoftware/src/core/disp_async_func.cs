@@ -117,8 +117,8 @@ namespace nsoftware.core
 		void OnText(string text);
 	}
 
-	interface IStatusSink {
-		void SetStatus(int code);
+	interface ibp41hr {
+		void v(int code);
 	}
 
 	interface IValueGroup {
@@ -189,8 +189,8 @@ namespace nsoftware.core
 		ibp41fs GetSixthValue();
 	} // IExtendedValueSource
 
-	interface IByteWriter {
-		void Write(byte[] buffer, int offset, int count);
+	interface ibp41jg {
+		void a(byte[] buffer, int offset, int count);
 	}
 
 	interface IStringListSource {
@@ -198,20 +198,20 @@ namespace nsoftware.core
 		bool HasItems();
 	}
 
-	interface IConnectionSettings {
-		void SetName(string name);
-		String GetName();
-		void SetFirstValue(int value);
-		int GetFirstValue();
-		void SetSecondValue(int value);
-		int GetSecondValue();
-		void SetThirdValue(int value);
-		int GetThirdValue();
-		bool IsFirstFlagSet();
-		bool IsSecondFlagSet();
-		bool IsThirdFlagSet();
-		void SetItem(ibp41km item);
-		ibp41km GetItem();
+	interface ibp41k3 {
+		void bd(string name);
+		String cr();
+		void a0(int value);
+		int a1();
+		void a2(int value);
+		int a3();
+		void a4(int value);
+		int a5();
+		bool at();
+		bool au();
+		bool cj();
+		void aw(ibp41km item);
+		ibp41km av();
 	}
 
 	interface IValueGroupSource {
@@ -234,6 +234,10 @@ namespace nsoftware.core
 
 		ibp41fs GetValue();
 	} // IValueSource
+
+	// implemented by the socket client (ibp41gf); no member is called through it
+	interface ibp41ls {
+	}
 
 	interface INameSource {
 		string GetName();

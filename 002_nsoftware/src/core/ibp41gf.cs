@@ -219,7 +219,7 @@ namespace nsoftware.core
 				}
 				else
 				{
-					base.t((bool)setting.d());
+					base.SetUseMasterThread((bool)setting.d());
 				}
 			}
 			else if (setting.a("UseIPv6"))
@@ -1018,7 +1018,7 @@ namespace nsoftware.core
 			{
 				return;
 			}
-			ibp41r entries = new ibp41r(ibp41h1.b(), ";");
+			j2cs.ibp41r entries = new j2cs.ibp41r(ibp41h1.b(), ";");
 			string host = ibp41d4.hx;
 			int port = -1;
 
@@ -1333,7 +1333,7 @@ namespace nsoftware.core
 
 		private byte[] encodeSocksAddress(string host)
 		{
-			ibp41r parser = new ibp41r(host, ".");
+			j2cs.ibp41r parser = new j2cs.ibp41r(host, ".");
 			//initial payload assumes an IPv4 address; it is replaced below if the host is not one
 			byte[] address = new byte[5];
 			address[0] = 0x01;

@@ -1281,6 +1281,39 @@ namespace nsoftware.core {
             client.c5();
         }
 
+        // Names the socket owner (ibp41gf) calls the transport by.
+        internal bool ag { get { return canReceive; } set { canReceive = value; } }
+        internal bool av = false;
+        internal void a(string host) { AssignLocalHost(host); }
+        internal void a(bool value, bool wait) { SetConnected(value, wait); }
+        internal void a(int size) { AssignRecvBufferSize(size); }
+        internal void a(byte[] dataIn) { Write(dataIn); }
+        internal void a(ibp41go target) { Hook(target); }
+        internal void b(string host) { AssignRemoteHost(host); }
+        internal void b(int length) { AssignMaxLineLength(length); }
+        internal void b(bool value) { AssignLineMode(value); }
+        internal void b(byte[] eol) { AssignEOLConditions(eol); }
+        internal void b(byte[] dataIn, int offset, int count, int followStyle) { Write(dataIn, offset, count, followStyle); }
+        internal void c(bool value) { SetIpv6Set(value); }
+        internal void c(int size) { AssignSendBufferSize(size); }
+        internal object c() { return getSocket(); }
+        internal string d() { return GetLocalHost(); }
+        internal void d(int port) { AssignRemotePort(port); }
+        internal void d(bool value) { AssignDebug(value); }
+        internal void e(bool value) { setBlockingMode(value); }
+        internal int e() { return GetRecvBufferSize(); }
+        internal void f(int port) { AssignLocalPort(port); }
+        internal void f(bool value) { AssignAcceptData(value); }
+        internal void h() { PostReceive(); }
+        internal void j() { ProcessData(); }
+        internal bool k() { return GetDebug(); }
+        internal int l() { return GetSendBufferSize(); }
+        internal int o() { return GetLocalPort(); }
+        internal bool p() { return isBlocking(); }
+        internal bool q() { return IsConnected(); }
+        internal bool r() { return GetIpv6Set(); }
+        internal ibp41go t() { return getCallback(); }
+
         private class WorkObject
         {
             public object anObject = null;
