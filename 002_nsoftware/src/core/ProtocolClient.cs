@@ -54,7 +54,7 @@ internal class ibp41e5 : ibp41gf
         return ibp41d4.CR;
     }
 
-    internal String doNTLM(String domain, String user, String pass, String hostname, String inBuf)
+    internal String a(String domain, String user, String pass, String hostname, String inBuf)
     {
         String ret;
         byte[] inB;
@@ -105,7 +105,7 @@ internal class ibp41e5 : ibp41gf
         lineType = 1;
     }
 
-    internal void writeData(String data, int curFilter)
+    internal void e(String data, int curFilter)
     {
         writeData(ibp41i.f(data), curFilter);
     }
@@ -128,7 +128,7 @@ internal class ibp41e5 : ibp41gf
             {
                 istream.write(data, offset, len);
                 if (curFilter != 1)
-                    fireOnTransfer(len, data);
+                    bv(len, data);
             }
             catch (System.IO.IOException e)
             {
@@ -249,7 +249,7 @@ internal class ibp41e5 : ibp41gf
         }
     }
 
-    protected internal void writeToLocal(byte[] inBuf, int start, int end, byte[] extraBuf)
+    protected internal void a(byte[] inBuf, int start, int end, byte[] extraBuf)
     {
         if (outputStreamV != null)
         {
@@ -358,8 +358,8 @@ internal class ibp41e5 : ibp41gf
         {
             if (!co())
             {
-                throw (u == null) ?
-                    new ibp41gl(32000, "Connection closed.") : u;
+                throw (((ibp41d4)this).u == null) ?
+                    new ibp41gl(32000, "Connection closed.") : ((ibp41d4)this).u;
             }
             c5();
         }
@@ -391,7 +391,7 @@ internal class ibp41e5 : ibp41gf
 
     public override void bv(int len, byte[] transferredData)
     {
-        if (u == null)
+        if (((ibp41d4)this).u == null)
         {
             queryLen += len;
             co(0, queryLen, transferredData);

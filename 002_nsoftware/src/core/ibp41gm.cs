@@ -193,7 +193,7 @@ namespace nsoftware.core {
 		public override void  co(int direction, long bytes, byte[] text) {
 			if (direction == 1)
 				if (events != null)
-					events.a(direction, bytes, n[direction].a(bytes), text);
+					events.a(direction, bytes, ((ibp41e5)this).n[direction].a(bytes), text);
 		}
 		
 		public override void  bw(int direction) {

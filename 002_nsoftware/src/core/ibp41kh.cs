@@ -1287,6 +1287,7 @@ namespace nsoftware.core {
         internal void a(string host) { AssignLocalHost(host); }
         internal void a(bool value, bool wait) { SetConnected(value, wait); }
         internal void a(int size) { AssignRecvBufferSize(size); }
+        internal void a(bool value) { AssignAutoflush(value); }
         internal void a(byte[] dataIn) { Write(dataIn); }
         internal void a(ibp41go target) { Hook(target); }
         internal void b(string host) { AssignRemoteHost(host); }
@@ -1302,6 +1303,7 @@ namespace nsoftware.core {
         internal void d(bool value) { AssignDebug(value); }
         internal void e(bool value) { setBlockingMode(value); }
         internal int e() { return GetRecvBufferSize(); }
+        internal void e(int size) { AssignMaxChunkSize(size); }
         internal void f(int port) { AssignLocalPort(port); }
         internal void f(bool value) { AssignAcceptData(value); }
         internal void h() { PostReceive(); }
