@@ -1,16 +1,16 @@
 namespace nsoftware.core
 {
     // Packet that reads and writes integers with the alternate byte order.
-    internal class AlternateOrderPacket : Packet {
+    internal class ibp41lo : ibp41iy {
         // Constructors...
-        internal AlternateOrderPacket() : base() {
+        internal ibp41lo() : base() {
 
         }
         // Creates a packet from a copy of part of an existing array.
-        internal AlternateOrderPacket(byte[] source, int offset, int count) : this() {
+        internal ibp41lo(byte[] source, int offset, int count) : this() {
             SetData(source, offset, count);
         }
-        internal AlternateOrderPacket(byte[] source) : this(source, 0, source.Length) {
+        internal ibp41lo(byte[] source) : this(source, 0, source.Length) {
         }
 
         // Protected...

@@ -1,7 +1,7 @@
 using nsoftware.Sys.Internal.Public;
 
 namespace nsoftware.core {
-    class CipherState {        
+    class ibp41fo {        
         public ibp41cf cipher;
 
         private int kind = 0;
@@ -52,5 +52,16 @@ namespace nsoftware.core {
         public void SetKeyAndIv(byte[] key, byte[] iv) {
             cipher.a(key, iv);
         }
+            // Names the TLS engine and the handshake parameters use.
+        public ibp41cf abf { get { return cipher; } set { cipher = value; } }
+        public void a(ibp41cf value) { cipher = value; }
+        public void b(int type) { CreateCipher(type); }
+        public void a(int value) { SetKind(value); }
+        public int d() { return GetKind(); }
+        public void c() { Start(); }
+        public bool b() { return IsActive(); }
+        public long a() { return NextSequence(); }
+        public void a(byte[] key) { SetKey(key); }
+        public void a(byte[] key, byte[] iv) { SetKeyAndIv(key, iv); }
     }
 }

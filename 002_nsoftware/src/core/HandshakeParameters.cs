@@ -5,7 +5,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
-internal class HandshakeParameters
+internal class ibp41ea
 {
   public short Version;
   public short CipherSuiteCode;
@@ -131,15 +131,15 @@ internal class HandshakeParameters
     {
       if (IsSsl3())
       {
-        return IsClient ? TlsUtil.ClientSender : TlsUtil.ServerSender;
+        return IsClient ? ibp41is.ClientSender : ibp41is.ServerSender;
       }
-      else return IsClient ? TlsUtil.ClientFinishedLabel : TlsUtil.ServerFinishedLabel;
+      else return IsClient ? ibp41is.ClientFinishedLabel : ibp41is.ServerFinishedLabel;
     }
     if (IsSsl3())
     {
-      return IsClient ? TlsUtil.ServerSender : TlsUtil.ClientSender;
+      return IsClient ? ibp41is.ServerSender : ibp41is.ClientSender;
     }
-    else return IsClient ? TlsUtil.ServerFinishedLabel : TlsUtil.ClientFinishedLabel;
+    else return IsClient ? ibp41is.ServerFinishedLabel : ibp41is.ClientFinishedLabel;
   }
   
   public ibp41gd CreateSessionInfo()
@@ -147,7 +147,7 @@ internal class HandshakeParameters
     return new ibp41gd(ClientRandom, ServerRandom);
   }
   
-  public void CopyFrom(HandshakeParameters other)
+  public void CopyFrom(ibp41ea other)
   {
     SessionId = other.SessionId;
     CipherSuiteCode = other.CipherSuiteCode;
@@ -207,7 +207,7 @@ internal class HandshakeParameters
     byte[] labelAndSeed = seed;
     if (label.Length > 0)
     {
-      labelAndSeed = TlsUtil.Concat(ibp41i.e(label), seed);
+      labelAndSeed = ibp41is.Concat(ibp41i.e(label), seed);
     }
     if (IsSsl3())
     {
@@ -355,7 +355,7 @@ internal class HandshakeParameters
     }
     ibp41de decoder = new ibp41de(signature);
     decoder.q();
-    byte[] rawSignature = TlsUtil.Concat(ToBytes
+    byte[] rawSignature = ibp41is.Concat(ToBytes
 (decoder.c()), ToBytes(decoder.c()));
     return ibp41jc.a(this.GetDsaPublicKey(certificate), rawSignature, data, "SHA1", ibp41d4.r);
   }
@@ -515,5 +515,59 @@ certificate.b();
     }
     else return value.l();
   }
+  // Names the TLS engine (ibp41c7) uses.  The engine hands keys over in
+  // client/server order and reads through n, writes through o.
+  public bool aao { get { return IsClient; } set { IsClient = value; } }
+  public bool aap { get { return IsResumed; } set { IsResumed = value; } }
+  public short aaq { get { return Version; } set { Version = value; } }
+  public short aar { get { return CipherSuiteCode; } set { CipherSuiteCode = value; } }
+  public byte[] aas { get { return SessionId; } set { SessionId = value; } }
+  public byte[] aat { get { return MasterSecret; } set { MasterSecret = value; } }
+  public byte[] aau { get { return ClientRandom; } set { ClientRandom = value; } }
+  public byte[] aav { get { return ServerRandom; } set { ServerRandom = value; } }
+  public ibp41d aaw { get { return PeerCertificates; } set { PeerCertificates = value; } }
+  public ibp41km aax { get { return LocalCertificate; } set { LocalCertificate = value; } }
+  public ibp41gr m { get { return ExchangeKey; } set { ExchangeKey = value; } }
+  public ibp41fo n
+  {
+    get { return IsClient ? ServerState : ClientState; }
+    set { if (IsClient) ServerState = value; else ClientState = value; }
+  }
+  public ibp41fo o
+  {
+    get { return IsClient ? ClientState : ServerState; }
+    set { if (IsClient) ClientState = value; else ServerState = value; }
+  }
+  public static byte[] a(byte[] data) { return StripLeadingZero(data); }
+  public static RSAParameters a() { return GetTemporaryRsaKey(); }
+  public void a(ibp41ea other) { CopyFrom(other); }
+  public void a(RSAParameters parameters) { SetRsaParameters(parameters); }
+  public string a(bool local) { return GetFinishedLabel(local); }
+  public void a(byte[] preMaster, ibp41iy writer) { WriteEncryptedPreMaster(preMaster, writer); }
+  public byte[] a(byte[] secret, string label, byte[] seed, int length) { return Prf(secret, label, seed, length); }
+  public void a(byte[] key, byte[] iv)
+  {
+    if (IsClient) SetLocalCipherKeys(key, iv); else SetRemoteCipherKeys(key, iv);
+  }
+  public void c(byte[] key, byte[] iv)
+  {
+    if (IsClient) SetRemoteCipherKeys(key, iv); else SetLocalCipherKeys(key, iv);
+  }
+  public void d(byte[] clientSecret, byte[] serverSecret)
+  {
+    if (IsClient) SetMacSecrets(clientSecret, serverSecret); else SetMacSecrets(serverSecret, clientSecret);
+  }
+  public int b() { return GetKeySize(); }
+  public byte[] b(byte[] encrypted) { return DecryptPreMaster(encrypted); }
+  public bool b(byte[] data, byte[] signature) { return VerifyPeerSignature(data, signature); }
+  public ibp41km c() { return GetPeerCertificate(); }
+  public byte[] c(byte[] data) { return Sign(data); }
+  public bool d() { return IsClient ? ClientCipherActive() : ServerCipherActive(); }
+  public bool g() { return IsClient ? ServerCipherActive() : ClientCipherActive(); }
+  public bool e() { return IsSsl3(); }
+  public bool f() { return IsTls(); }
+  public bool h() { return IsTls12(); }
+  public ibp41gd i() { return CreateSessionInfo(); }
+  public bool j() { return UsesTemporaryRsaKey(); }
 }
 }

@@ -4,10 +4,10 @@ using System.Security.Cryptography;
 namespace nsoftware.core
 {
     // Represents a packet of data that is written and read sequentially.
-    internal class Packet {
+    internal class ibp41iy {
         protected internal static RandomNumberGenerator random;
 
-        static Packet() {
+        static ibp41iy() {
             random = null;
             try {
                 // get a cryptographic random number generator
@@ -27,16 +27,16 @@ namespace nsoftware.core
         protected internal int position = 0;
 
         // Initializes an empty Packet.
-        internal Packet() {
+        internal ibp41iy() {
             codec = CreateCodec();
         }
         // Creates a packet from a copy of part of an existing array.
-        internal Packet(byte[] source, int offset, int count) : this() {
+        internal ibp41iy(byte[] source, int offset, int count) : this() {
             SetData(source, offset, count);
         }
-        internal Packet(byte[] source) : this(source, 0, source.Length) {
+        internal ibp41iy(byte[] source) : this(source, 0, source.Length) {
         }
-        internal Packet(int capacity) : this(new byte[capacity]) {
+        internal ibp41iy(int capacity) : this(new byte[capacity]) {
             length = 0;
         }
         protected internal virtual IntegerCodec CreateCodec() {
@@ -277,5 +277,37 @@ namespace nsoftware.core
         public virtual byte[] ReadBitLengthPrefixedBytes() {
             return ReadBytes((ReadInt32() + 7) / 8);
         }
+            // Names the TLS engine, the NTLM messages and the key readers use.
+        public byte[] a() { return GetBuffer(); }
+        public void a(byte value) { WriteByte(value); }
+        public void a(short value) { WriteInt16(value); }
+        public void a(long value) { WriteInt64(value); }
+        public void a(string value) { WriteString(value); }
+        public void a(byte[] source) { Write(source); }
+        public void a(byte[] source, int offset, int count) { Write(source, offset, count); }
+        public void a(int index, int value) { SetInt24At(index, value); }
+        public void a(int index, long value) { SetInt16At(index, value); }
+        public byte b() { return ReadByte(); }
+        public void b(int value) { WriteInt24(value); }
+        public void b(long value) { WriteUInt32(value); }
+        public byte[] b(int offset, int count) { return GetBytes(offset, count); }
+        public void b(int index, long value) { SetInt32At(index, value); }
+        public string c() { return ReadString(); }
+        public int d() { return ReadInt24(); }
+        public void d(int value) { WriteInt32(value); }
+        public int e() { return GetPosition(); }
+        public byte[] e(int count) { return ReadBytes(count); }
+        public short f() { return ReadInt16(); }
+        public void f(int value) { WriteUInt16(value); }
+        public byte g(int index) { return GetByte(index); }
+        public int h() { return ReadInt32(); }
+        public byte[] i() { return ReadLengthPrefixedBytes(); }
+        public byte[] i(int offset) { return GetBytesFrom(offset); }
+        public int j() { return GetLength(); }
+        public void j(int value) { WriteUInt8(value); }
+        public byte[] k() { return ToArray(); }
+        public int k(int index) { return GetInt16At(index); }
+        public string l() { return ReadCString(); }
+        public void l(int count) { WriteRandom(count); }
     }
 }

@@ -4,7 +4,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
-internal class TlsUtil
+internal class ibp41is
 {
   internal static byte[] Concat(byte[] first, byte[] second)
   {
@@ -124,5 +124,18 @@ internal class TlsUtil
   public static uint NoError = 0U;
   public static uint CertExpired = 2148204801U;
   public static uint CertUntrustedRoot = 2148204809U;
+  // Names the TLS engine uses.
+  internal static byte[] a(byte[] first, byte[] second) { return Concat(first, second); }
+  internal static byte[] a(byte[] first, byte[] second, byte[] third) { return Concat(first, second, third); }
+  internal static string a(int alert) { return GetAlertName(alert); }
+  internal static bool a(byte contentType) { return IsKnownContentType(contentType); }
+  public static string aan { get { return MasterSecretLabel; } }
+  public static string d { get { return KeyExpansionLabel; } }
+  public static string e { get { return ClientWriteKeyLabel; } }
+  public static string f { get { return ServerWriteKeyLabel; } }
+  public static string g { get { return IvBlockLabel; } }
+  public static uint j { get { return NoError; } }
+  public static uint k { get { return CertExpired; } }
+  public static uint l { get { return CertUntrustedRoot; } }
 }
 }

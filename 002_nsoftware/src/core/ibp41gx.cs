@@ -3,14 +3,14 @@ using System.Collections;
 using nsoftware.Sys.Internal.Public;
 
 namespace nsoftware.core {
-    class SessionEntry {
+    class ibp41gd {
 
         private byte[] sessionId;
         private byte[] key;
         private long createdAt;
         private String owner;
 
-        public SessionEntry(byte[] sessionId, byte[] key) {
+        public ibp41gd(byte[] sessionId, byte[] key) {
             this.sessionId = sessionId;
             this.key = key;
             createdAt = nsoftware.core.j2cs.ibp41o.a();
@@ -51,7 +51,7 @@ namespace nsoftware.core {
         }
 
 
-        public bool IsOlderThan(SessionEntry other) {
+        public bool IsOlderThan(ibp41gd other) {
             if (other == null) {
                 return true;
             }
@@ -75,10 +75,18 @@ namespace nsoftware.core {
         }
 
         public static long Lifetime = 36000000;
+
+        // Names the TLS engine and the handshake parameters use.
+        public bool a() { return IsValid(); }
+        public bool a(String value) { return IsOwner(value); }
+        public void b(String value) { SetOwner(value); }
+        public byte[] b() { return GetSessionId(); }
+        public bool b(byte[] id) { return MatchesSessionId(id); }
+        public byte[] d() { return GetKey(); }
     }
 
 
-    class SessionCache {
+    class ibp41gb {
 
         private Hashtable sessions = new Hashtable(); // map from session id to session entry
 
@@ -86,7 +94,7 @@ namespace nsoftware.core {
         int maxSize;
 
         
-        public void Add(SessionEntry entry) {
+        public void Add(ibp41gd entry) {
             lock (lockObject) {
                 ibp41gj.a(sessions, entry.GetCacheKey(), entry);
                 if (ibp41gj.a(sessions) > maxSize)
@@ -97,10 +105,10 @@ namespace nsoftware.core {
 
 
         // This gets the session corresponding to the session Id. If the session is not found or is expired, return null. 
-        public SessionEntry Get(byte[] sessionId) {
+        public ibp41gd Get(byte[] sessionId) {
             lock (lockObject) {
-                String key = SessionEntry.ToCacheKey(sessionId);
-                SessionEntry entry = (SessionEntry)ibp41gj.a(sessions, key);
+                String key = ibp41gd.ToCacheKey(sessionId);
+                ibp41gd entry = (ibp41gd)ibp41gj.a(sessions, key);
                 if (entry != null) {
                     if (!entry.IsValid()) {
                         ibp41gj.a(sessions, key, null);
@@ -111,15 +119,18 @@ namespace nsoftware.core {
             }
         }
 
-                   
+        // Names the TLS engine uses.
+        public void a(ibp41gd entry) { Add(entry); }
+        public ibp41gd a(byte[] sessionId) { return Get(sessionId); }
+
         private void Purge() {
             nsoftware.core.j2cs.ibp41d expired = new nsoftware.core.j2cs.ibp41d();
-            SessionEntry oldest = null; // cache entry to be removed (the oldest one)
+            ibp41gd oldest = null; // cache entry to be removed (the oldest one)
 
             IEnumerator keys = ibp41gj.b(sessions);
             while (keys.MoveNext()) {
                 String key = (String)keys.Current;
-                SessionEntry entry = (SessionEntry)ibp41gj.a(sessions, key);
+                ibp41gd entry = (ibp41gd)ibp41gj.a(sessions, key);
                 if (!entry.IsValid()) {
                     expired.Add(key);
                 }
