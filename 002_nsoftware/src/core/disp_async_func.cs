@@ -152,11 +152,11 @@ namespace nsoftware.core
 
 	interface IStreamControl {
 
-		void SetActive(bool active);
-		void Send(byte[] buffer, int offset, int count);
-		void SetLimit(int limit);
-		void Open();
-		void Close();
+		void dq(bool value);
+		void dr(byte[] buffer, int offset, int count);
+		void ds(int value);
+		void dt();
+		void du();
 	}
 
 	interface IBufferedSink {

@@ -5,7 +5,7 @@ using nsoftware.core.j2cs;
 namespace nsoftware.core {
   internal class ibp41h0 : nsoftware.core.j2cs.ibp41p {
   protected internal ibp41j3 qf = null;
-  protected internal ibp41h qg = null;
+  protected internal IStreamControl qg = null;
     public ibp41h0() {
       qg = null;
       qf = null;

@@ -6,7 +6,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
   internal class ibp41j3 {
-    public ibp41j3(ibp41h output) {
+    public ibp41j3(IStreamControl output) {
       d = output;
       outputBuffer = new byte[4096];
       qe = new ibp41a2();
@@ -70,7 +70,7 @@ namespace nsoftware.core {
     protected internal ibp41gi qc = null;
     private byte[] outputBuffer = null;
     protected internal ibp41a2 qe = null;
-    protected internal ibp41h d = null;
+    protected internal IStreamControl d = null;
     protected internal void c(int value) {
       d.ds((byte) value);
       d.ds((byte) (value >> 8));

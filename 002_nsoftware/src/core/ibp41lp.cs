@@ -2,7 +2,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class ibp41lp : ibp41h
+internal class ibp41lp : IStreamControl
 {
 	public void dq(bool value)
 	{
