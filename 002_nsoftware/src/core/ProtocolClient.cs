@@ -19,7 +19,7 @@ internal class ibp41e5 : ibp41gf
     protected internal String localFile = "";
     protected internal int errorMode = 0;
     protected internal ibp41p outputStreamV = null;
-    private ibp41m outputStream = null;
+    private RandomAccessFile outputStream = null;
     protected internal String DomainName = ibp41d4.CR;
     internal long queryLen = 0;
     protected internal ibp41i3[] lineBuffers =
@@ -126,7 +126,7 @@ internal class ibp41e5 : ibp41gf
         {
             try
             {
-                istream.write(data, offset, len);
+                istream.cj(data, offset, len);
                 if (curFilter != 1)
                     bv(len, data);
             }
@@ -202,7 +202,7 @@ internal class ibp41e5 : ibp41gf
                 catch (System.IO.IOException)
                 {
                 }
-                return inputStream.available();
+                return inputStream.Available();
             }
             catch (Exception)
             {
@@ -230,7 +230,7 @@ internal class ibp41e5 : ibp41gf
             if (offset == 0 && System.IO.File.Exists(localFile))
                 System.IO.File.Delete(localFile);
 
-            outputStream = new ibp41m(localFile, "w");
+            outputStream = new RandomAccessFile(localFile, "w");
             outputStream.seek(offset);
             if (offset > 0)
                 outputStream.setLength(offset);
@@ -255,10 +255,10 @@ internal class ibp41e5 : ibp41gf
         {
             try
             {
-                outputStreamV.write(inBuf, start, end);
+                outputStreamV.cj(inBuf, start, end);
                 if (extraBuf.Length > 0)
                 {
-                    outputStreamV.write(extraBuf);
+                    outputStreamV.ci(extraBuf);
                 }
             }
             catch (System.IO.IOException)
@@ -291,7 +291,7 @@ internal class ibp41e5 : ibp41gf
         {
             try
             {
-                outputStreamV.close();
+                outputStreamV.cl();
             }
             catch (System.IO.IOException)
             {

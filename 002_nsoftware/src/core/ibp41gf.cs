@@ -33,7 +33,7 @@ namespace nsoftware.core
 		private static byte[] wildcardHash;
 		private ibp41i1 eventRelay = null;
 		private bool fireStatusFromMainThread = false;
-		private ibp41p dataSink = null;
+		private j2cs.ibp41p dataSink = null;
 		protected internal bool z = true;
 		private bool pauseOnModeFlag = true;
 		protected ibp41km kh = null;
@@ -46,7 +46,7 @@ namespace nsoftware.core
 		internal int ak = 0;
 		internal int al = 0;
 		internal string am = ibp41d4.hx;
-		private ibp41a sessionHandle = null;
+		private nsoftware.Sys.Internal.Public.ibp41a sessionHandle = null;
 		private bool useManagedSsl = false;
 		private object sslSessionData = null;
 		private ibp41gb sslOptions = null;
