@@ -132,7 +132,7 @@ namespace nsoftware.core {
 		}
 		virtual internal void Interrupt() {
 			lock (x) {
-				base.d(new ibp41gl(301, "Interrupted."));
+				d(new ibp41gl(301, "Interrupted."));
 				ibp41gj.a(x);
 			}
 		}

@@ -159,10 +159,10 @@ namespace nsoftware.core
 		void du();
 	}
 
-	interface IBufferedSink {
-		void Append(byte[] buffer, int offset, int count);
-		byte[] ToArray();
-		long GetLength();
+	interface ibp41hq {
+		void t(byte[] buffer, int offset, int count);
+		byte[] v();
+		long u();
 	}
 
 	interface IKeyedValueSource : ibp41lg, IValueSource {
