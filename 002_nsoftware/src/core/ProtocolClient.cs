@@ -65,9 +65,9 @@ internal class ibp41e5 : ibp41gf
         }
         try
         {
-            inB = ibp41i.base64Decode(ibp41i.encode(inBuf));
-            outB = m_ntlm.GenerateResponse(domain, user, DomainName, pass, hostname, inB);
-            ret = ibp41i.decode(ibp41i.base64Encode(outB));
+            inB = ibp41i.Base64Decode(ibp41i.DefaultBytes(inBuf));
+            outB = m_ntlm.a(domain, user, DomainName, pass, hostname, inB);
+            ret = ibp41i.DefaultString(ibp41i.Base64Encode(outB));
         }
         catch (Exception e)
         {
@@ -92,7 +92,7 @@ internal class ibp41e5 : ibp41gf
 
     public void bb(String newVal)
     {
-        localFile = ibp41i.rtrim(newVal);
+        localFile = (newVal == null) ? "" : newVal.TrimEnd();
         if (localFile.Length != 0)
         {
             outputStreamV = null;
@@ -107,7 +107,7 @@ internal class ibp41e5 : ibp41gf
 
     internal void e(String data, int curFilter)
     {
-        writeData(ibp41i.f(data), curFilter);
+        writeData(ibp41i.DefaultBytes(data), curFilter);
     }
 
     internal void writeData(byte[] data)
@@ -150,7 +150,7 @@ internal class ibp41e5 : ibp41gf
                 return;
             }
             q(false);
-            lineBuffer.clear();
+            lineBuffer.Reset();
             base.a(true, true);
         }
     }
@@ -327,15 +327,15 @@ internal class ibp41e5 : ibp41gf
 
         if (NLBytes.Length > 0)
         {
-            read = lineBuffer.find(NLBytes);
+            read = lineBuffer.IndexOf(NLBytes);
             NLSize = NLBytes.Length;
         }
 
         if (read != -1 && useNL)
         {
-            byte[] temp = lineBuffer.getBuffer();
+            byte[] temp = lineBuffer.GetBuffer();
             line = this.decode(temp, 0, read);
-            lineBuffer.remove(0, read + NLSize);
+            lineBuffer.Remove(0, read + NLSize);
         }
 
         return (read != -1);
@@ -346,7 +346,7 @@ internal class ibp41e5 : ibp41gf
         ((ibp41hm)this).ai();
         line = null;
 
-        if (lineBuffer.length() > 0 && readLine())
+        if (lineBuffer.GetLength() > 0 && readLine())
         {
             return;
         }
@@ -367,19 +367,19 @@ internal class ibp41e5 : ibp41gf
 
     protected internal virtual String decode(byte[] inBuf, int start, int end)
     {
-        return ibp41i.decode(inBuf, start, end);
+        return ibp41i.DefaultString(inBuf, start, end);
     }
     
     public override void bq(byte[] line, bool useNL)
     {
-        if (lineBuffer.length() == 0 && useNL)
+        if (lineBuffer.GetLength() == 0 && useNL)
         {
             this.line = decode(line, 0, line.Length);
         }
         else
         {
-            lineBuffer.append(line);
-            if (useNL) lineBuffer.appendTerminator(ibp41i.rtrim(cn()));
+            lineBuffer.Append(line);
+            if (useNL) lineBuffer.Append(cn());
 
             if (!readLine())
             {
@@ -428,7 +428,7 @@ internal class ibp41e5 : ibp41gf
         j(true);
     }
 
-    protected internal static byte[] OPT_SEPARATOR = ibp41i.encode(" ");
-    protected internal static byte[] KNIGHT_ON_NARROW_EDGE_1 = ibp41i.encode("-");
+    protected internal static byte[] OPT_SEPARATOR = ibp41i.DefaultBytes(" ");
+    protected internal static byte[] KNIGHT_ON_NARROW_EDGE_1 = ibp41i.DefaultBytes("-");
 }
 }
