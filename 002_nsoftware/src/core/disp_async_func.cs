@@ -12,19 +12,19 @@ namespace nsoftware.core
 
 	delegate Object ibp41al(Object param);
 
-	interface IDataReceiver {
-		int Read(byte[] buffer, int offset, int count);
-		void Write(byte[] buffer, int offset, int count, int flags, int position);
-		void Write(byte[] data);
-		void SetListener(ibp41gl listener);
-		void Begin();
-		void End();
-		void Abort();
+	interface ibp41b7 {
+		int cp(byte[] buffer, int offset, int count);
+		void cq(byte[] buffer, int offset, int count, int flags, int position);
+		void cr(byte[] data);
+		void cs(ibp41gl listener);
+		void ct();
+		void cu();
+		void cv();
 	}
 
-	interface IResultCallback {
-		void Notify(int code);
-		void Notify(int code, string text, byte[] data);
+	interface ibp41bd {
+		void a(int code);
+		void a(int code, string text, byte[] data);
 	}
 
 	interface ICompositeValueSource : IValueGroupSource, ibp41j6 {
@@ -49,18 +49,18 @@ namespace nsoftware.core
 		void SetHandle(IntPtr handle);
 	}
 
-	interface IClientEvents {
-		void OnMessage(int code, string text);
-		void OnMessage(string name, int code, string text);
-		void OnWarning(int code, string text);
-		void OnCode(int code);
-		void OnStatus(int code, string text);
-		void OnPair(string name, string value);
-		void OnQuery(String name, Boolean[] result);
-		void OnRecord(string first, string second, string third, string fourth, string fifth, bool flag);
-		void OnWarning(string name, int code, string text);
-		void OnComplete(int code);
-		void OnTransfer(int direction, long total, int percent, byte[] data);
+	interface ibp41ch {
+		void a(int code, string text);
+		void a(string name, int code, string text);
+		void b(int code, string text);
+		void a(int code);
+		void c(int code, string text);
+		void a(string name, string value);
+		void a(String name, Boolean[] result);
+		void a(string first, string second, string third, string fourth, string fifth, bool flag);
+		void b(string name, int code, string text);
+		void b(int code);
+		void a(int direction, long total, int percent, byte[] data);
 	}
 
 	interface ibp41ci {
@@ -93,18 +93,18 @@ namespace nsoftware.core
 		ibp41fs bj(); // private exponent
 	} // IEntryValueSource
 
-	interface ISessionEvents {
+	interface ibp41ei {
 
-		void OnMessage(int code, string text);
-		void OnMessage(string name, int code, string text);
-		void OnWarning(int code, string text);
-		void OnPair(string name, string value);
-		void OnQuery(string name, bool[] result);
-		void OnRecord(string first, string second, string third, string fourth, string fifth, bool flag);
-		void OnCode(int code);
-		void OnTransfer(int direction, long total, int percent, byte[] data);
-		void OnComplete(int code);
-		void OnStatus(int code, string text);
+		void a(int code, string text);
+		void a(string name, int code, string text);
+		void b(int code, string text);
+		void a(string name, string value);
+		void a(string name, bool[] result);
+		void a(string first, string second, string third, string fourth, string fifth, bool flag);
+		void a(int code);
+		void a(int direction, long total, int percent, byte[] data);
+		void b(int code);
+		void c(int code, string text);
 	}
 
 	interface ibp41ep : ibp41ci {
@@ -118,8 +118,8 @@ namespace nsoftware.core
 		void OnText(string text);
 	}
 
-	interface IStatusSink {
-		void SetStatus(int code);
+	interface ibp41hr {
+		void v(int code);
 	}
 
 	interface IValueGroup {
@@ -134,36 +134,36 @@ namespace nsoftware.core
 		byte[] c2(); // encoded key
 	}
 
-	interface IRequestChannel {
+	interface ibp41go {
 
-		void Write(byte[] buffer, int offset, int count);
-		void Write(byte[] buffer, int offset, int count, int flags);
-		Object GetState();
-		void SetDataReceiver(IDataReceiver pfuncAddData);
-		void SetAddress(string address);
-		void SetOption(string option);
-		void SetEnabled(bool enabled);
-		void SetItem(ibp41km item);
-		void SetState(Object state);
-		void SetTimeout(int timeout);
-		void SetHttpCallback(ibp41gb httpCallback);
-		void SetSecureCallback(ISecureEvents sastCallback);
-		void Reset();
+		void p(byte[] buffer, int offset, int count);
+		void q(byte[] buffer, int offset, int count, int flags);
+		Object j();
+		void o(ibp41b7 pfuncAddData);
+		void g(string address);
+		void f(string option);
+		void h(bool enabled);
+		void i(ibp41km item);
+		void k(Object state);
+		void l(int timeout);
+		void m(ibp41gb httpCallback);
+		void n(ibp41ci sastCallback);
+		void r();
 	}
 
 	interface IStreamControl {
 
-		void SetActive(bool active);
-		void Send(byte[] buffer, int offset, int count);
-		void SetLimit(int limit);
-		void Open();
-		void Close();
+		void dq(bool value);
+		void dr(byte[] buffer, int offset, int count);
+		void ds(int value);
+		void dt();
+		void du();
 	}
 
-	interface IBufferedSink {
-		void Append(byte[] buffer, int offset, int count);
-		byte[] ToArray();
-		long GetLength();
+	interface ibp41hq {
+		void t(byte[] buffer, int offset, int count);
+		byte[] v();
+		long u();
 	}
 
 	interface IKeyedValueSource : ibp41lg, IValueSource {
@@ -171,13 +171,13 @@ namespace nsoftware.core
 		ibp41fs a(); // public exponent
 	} // IKeyedValueSource
 
-	interface IDataEvents {
-		void OnMessage(int code, string text);
-		void OnMessage(string name, int code, string text);
-		void OnData(byte[] data, bool last);
-		void OnWarning(int code, string text);
-		void OnStatus(int code, string text);
-		void OnReset();
+	interface ibp41j5 {
+		void a(int code, string text);
+		void a(string name, int code, string text);
+		void a(byte[] data, bool last);
+		void b(int code, string text);
+		void c(int code, string text);
+		void a();
 	}
 	
 	interface IExtendedValueSource : IEntryValueSource {
@@ -190,8 +190,8 @@ namespace nsoftware.core
 		ibp41fs bi(); // CRT coefficient
 	} // IExtendedValueSource
 
-	interface IByteWriter {
-		void Write(byte[] buffer, int offset, int count);
+	interface ibp41jg {
+		void a(byte[] buffer, int offset, int count);
 	}
 
 	interface ibp41jx {
@@ -199,20 +199,20 @@ namespace nsoftware.core
 		bool b();
 	}
 
-	interface IConnectionSettings {
-		void SetName(string name);
-		String GetName();
-		void SetFirstValue(int value);
-		int GetFirstValue();
-		void SetSecondValue(int value);
-		int GetSecondValue();
-		void SetThirdValue(int value);
-		int GetThirdValue();
-		bool IsFirstFlagSet();
-		bool IsSecondFlagSet();
-		bool IsThirdFlagSet();
-		void SetItem(ibp41km item);
-		ibp41km GetItem();
+	interface ibp41k3 {
+		void bd(string name);
+		String cr();
+		void a0(int value);
+		int a1();
+		void a2(int value);
+		int a3();
+		void a4(int value);
+		int a5();
+		bool at();
+		bool au();
+		bool cj();
+		void aw(ibp41km item);
+		ibp41km av();
 	}
 
 	interface IValueGroupSource {
@@ -235,6 +235,10 @@ namespace nsoftware.core
 
 		ibp41fs bk(); // modulus
 	} // IValueSource
+
+	// implemented by the socket client (ibp41gf); no member is called through it
+	interface ibp41ls {
+	}
 
 	interface INameSource {
 		string GetName();

@@ -222,7 +222,7 @@ namespace nsoftware.core
 				}
 				else
 				{
-					base.t((bool)setting.d());
+					base.SetUseMasterThread((bool)setting.d());
 				}
 			}
 			else if (setting.a("UseIPv6"))
