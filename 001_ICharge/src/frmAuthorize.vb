@@ -63,8 +63,8 @@ Public Class frmAuthorize
     Dim INIGatewayNo As String
     Dim INIGatewayURL As String
     Dim INITestMode As String
-    Dim INITransKey As String
-    Dim INIMerchLogin As String
+    Friend INITransKey As String
+    Friend INIMerchLogin As String
     Dim INIMerchPasswd As String
     Dim INIRecordLine As String
     Dim INIValidateParam As String
@@ -1489,8 +1489,8 @@ Public Class frmAuthorize
         End Try
 
         Me.Text = "Belnorex's Credit Card Proccessing"
-        INITransKey = "<TRANSACTION_KEY>"
-        INIMerchLogin = "<API_LOGIN_ID>"
+        INITransKey = System.Configuration.ConfigurationManager.AppSettings("TransactionKey")
+        INIMerchLogin = System.Configuration.ConfigurationManager.AppSettings("ApiLoginId")
         INIMerchPasswd = Nothing
 
 
