@@ -5,6 +5,11 @@
 <TestFixture, NonParallelizable>
 Public Class JobTests
 
+    <TearDown>
+    Public Sub CleanUp()
+        ProgramRun.CleanUp()
+    End Sub
+
     ''' <summary>A pre-auth through the Pre Auth button; returns the run.</summary>
     Private Shared Function PreAuthorised(Optional configText As String = Nothing, Optional cvv As String = "123") As ProgramRun
         Dim run As ProgramRun = ProgramRun.Start(ProgramRun.Param(), configText)
@@ -33,6 +38,9 @@ Public Class JobTests
         missingConfig.Finish()
 
         ' Each closes by itself after its message; the log opens only once the parameters are read.
+        For Each run As ProgramRun In {noArgument, missingTag, emptyResultName, missingConfig}
+            Assert.AreEqual(0, run.ExitCode, run.Errors.ToString())
+        Next
         Assert.IsNull(noArgument.Log)
         Assert.IsNull(missingTag.Log)
         Assert.IsNull(emptyResultName.Log)

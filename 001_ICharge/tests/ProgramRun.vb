@@ -45,7 +45,9 @@ Friend Class ProgramRun
     Friend Result As String
     Friend Log As String
     Friend Errors As New StringBuilder()
+    Friend ExitCode As Integer
     Private program As Process
+    Private Shared started As New List(Of ProgramRun)
 
     ''' <summary>The config file's text; apiurl points at the stand-in.</summary>
     Friend Shared Function Config(Optional validateparam As String = "N", Optional processpreauth As String = "Y",
@@ -109,6 +111,7 @@ Friend Class ProgramRun
         AddHandler run.program.OutputDataReceived, Sub(s, e) run.Errors.AppendLine(e.Data)
         run.program.BeginErrorReadLine()
         run.program.BeginOutputReadLine()
+        started.Add(run)
         Return run
     End Function
 
@@ -181,9 +184,22 @@ Friend Class ProgramRun
             Next
         End While
         program.WaitForExit()
+        ExitCode = program.ExitCode
         Dim resultFile As String = Path.Combine(Folder, "R.TXT")
         If File.Exists(resultFile) Then Result = File.ReadAllText(resultFile)
         If File.Exists(resultFile & ".LOG") Then Log = File.ReadAllText(resultFile & ".LOG")
+    End Sub
+
+    ''' <summary>Ends the programs a test left open and removes their folders.</summary>
+    Friend Shared Sub CleanUp()
+        For Each run As ProgramRun In started
+            If Not run.program.HasExited Then
+                run.program.Kill()
+                run.program.WaitForExit()
+            End If
+            Directory.Delete(run.Folder, True)
+        Next
+        started.Clear()
     End Sub
 
     ''' <summary>The value of KEY=value in the result file.</summary>
