@@ -23,8 +23,14 @@ Public Class StandIn
         Port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         gateway = ProgramRun.Launch("Gateway.exe", Port.ToString(), TestContext.CurrentContext.TestDirectory)
-        ' It writes one line once it listens.
+        ' It writes one line once it listens, then one per request, which are drained.
         gateway.StandardOutput.ReadLine()
+        Dim drain As New Thread(Sub()
+                                    While gateway.StandardOutput.ReadLine() IsNot Nothing
+                                    End While
+                                End Sub)
+        drain.IsBackground = True
+        drain.Start()
     End Sub
 
     <OneTimeTearDown>
