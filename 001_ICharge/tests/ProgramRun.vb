@@ -26,8 +26,12 @@ Public Class StandIn
         ' It writes one line once it listens, then one per request, which are drained.
         gateway.StandardOutput.ReadLine()
         Dim drain As New Thread(Sub()
-                                    While gateway.StandardOutput.ReadLine() IsNot Nothing
-                                    End While
+                                    Try
+                                        While gateway.StandardOutput.ReadLine() IsNot Nothing
+                                        End While
+                                    Catch stopped As Exception
+                                        ' The stand-in was stopped at the end of the tests.
+                                    End Try
                                 End Sub)
         drain.IsBackground = True
         drain.Start()
