@@ -254,5 +254,21 @@ namespace nsoftware.core
         public string bj(string setting) {
             return Config(setting);
         }
+        public int bl(string text) {
+            return StringLength(text);
+        }
+        public int i(string first, string second) {
+            return CompareStrings(first, second);
+        }
+        public int a(string first, string second, int count) {
+            return ComparePrefix(first, second, count);
+        }
+        public int bk(string text) {
+            return ParseInt(text);
+        }
+        public void bi(string charset) {
+            SetCharset(charset);
+        }
+        protected static bool ib { get { return runningOnMono; } }
     }
 }

@@ -515,6 +515,11 @@ certificate.b();
     }
     else return value.l();
   }
+  // The content octets of an ASN.1 INTEGER, through the integer type.
+  private byte[] ToBytes(byte[] value)
+  {
+    return value == null ? null : ToBytes(new ibp41fs(1, value));
+  }
   // Names the TLS engine (ibp41c7) uses.  The engine hands keys over in
   // client/server order and reads through n, writes through o.
   public bool aao { get { return IsClient; } set { IsClient = value; } }

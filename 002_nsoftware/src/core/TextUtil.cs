@@ -598,6 +598,7 @@ namespace nsoftware.core {
         internal static string b(byte[] data) { return Latin1String(data); }
         internal static string d(byte[] data, int offset, int length) { return Latin1String(data, offset, length); }
         internal static byte[] d(string text) { return Utf8Bytes(text); }
+        internal static byte[] d(byte[] data) { return NotNull(data); }
         internal static byte[] e(string text) { return Latin1Bytes(text); }
         internal static byte[] f(string text) { return DefaultBytes(text); }
         internal static long a(byte[] data, int offset, int length) { return ReadLongLittleEndian(data, offset, length); }

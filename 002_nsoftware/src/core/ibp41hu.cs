@@ -1904,6 +1904,11 @@ namespace nsoftware.core
     {
       followRedirects = value;
     }
+    // TransferredDataLimit: the most response bytes kept; 0 keeps the whole response.
+    public void a(long value)
+    {
+      transferredDataLimit = value;
+    }
     public j2cs.ibp41d b0()
     {
       return cookies;

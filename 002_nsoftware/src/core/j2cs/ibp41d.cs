@@ -27,6 +27,17 @@ namespace nsoftware.core.j2cs
 
 		internal object b(int index) { return this[index]; }
 
+		// Inserts an item at an index.
+		internal void b(object item, int index) { Insert(index, item); }
+
+		// Removes the first item equal to the given one.
+		internal bool b(object item) {
+			int index = IndexOf(item);
+			if (index < 0) return false;
+			RemoveAt(index);
+			return true;
+		}
+
 		internal object d(int index) { return this[index]; }
 
 		internal object Get(int index) { return this[index]; }
