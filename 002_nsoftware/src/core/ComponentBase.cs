@@ -247,9 +247,9 @@ namespace nsoftware.core
         protected internal void dh() {
             ThrowPendingErrors();
         }
-        // Keeps an error to be thrown by the next dh().
+        // Fires the error event for an error that does not stop the work.
         protected internal void g(ibp41gl error) {
-            deferredError = error;
+            ReportError(error);
         }
         public string bj(string setting) {
             return Config(setting);
