@@ -247,12 +247,28 @@ namespace nsoftware.core
         protected internal void dh() {
             ThrowPendingErrors();
         }
-        // Keeps an error to be thrown by the next dh().
+        // Fires the error event for an error that does not stop the work.
         protected internal void g(ibp41gl error) {
-            deferredError = error;
+            ReportError(error);
         }
         public string bj(string setting) {
             return Config(setting);
         }
+        public int bl(string text) {
+            return StringLength(text);
+        }
+        public int i(string first, string second) {
+            return CompareStrings(first, second);
+        }
+        public int a(string first, string second, int count) {
+            return ComparePrefix(first, second, count);
+        }
+        public int bk(string text) {
+            return ParseInt(text);
+        }
+        public void bi(string charset) {
+            SetCharset(charset);
+        }
+        protected static bool ib { get { return runningOnMono; } }
     }
 }
