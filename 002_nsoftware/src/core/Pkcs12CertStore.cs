@@ -8,13 +8,13 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-	internal class Pkcs12CertStore : ibp41kq
+	internal class ibp41a7 : ibp41kq
 	{
 		private String keyAlgorithm = ibp41d4.hx;
 		private String password = ibp41d4.hx;
 		private j2cs.ibp41d keyEntries = new j2cs.ibp41d();
 
-		protected internal Pkcs12CertStore() : base()
+		protected internal ibp41a7() : base()
 		{
 		}
 

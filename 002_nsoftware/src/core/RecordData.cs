@@ -4,7 +4,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core 
 {
-internal class RecordData {
+internal class ibp41k7 {
 	private byte[] data = ibp41d4.b;
 	private int number = 0;
 	private String text1 = ibp41d4.hx;
@@ -18,7 +18,7 @@ internal class RecordData {
 	private String text9 = ibp41d4.hx;
 	private j2cs.ibp41d items = new j2cs.ibp41d();
 
-	internal RecordData() {
+	internal ibp41k7() {
 	}
 
 	public byte[] GetData() {
@@ -116,5 +116,33 @@ internal class RecordData {
 	public void SetText9(String value) {
 		text9 = value;
 	}
+
+	// Names the certificate and its stores use: text1 issuer, text2 valid-from date, text3 key algorithm,
+	// text4 subject, text5 version, text6 certificate id, text7 serial number, text8 valid-to date,
+	// text9 signature algorithm; data the encoding, number the key length, items the extensions.
+	public String a() { return GetText1(); }
+	public String b() { return GetText2(); }
+	public String c() { return GetText3(); }
+	public byte[] d() { return GetData(); }
+	public String e() { return GetText4(); }
+	public String f() { return GetText5(); }
+	public String g() { return GetText6(); }
+	public String h() { return GetText7(); }
+	public String i() { return GetText8(); }
+	public int j() { return GetNumber(); }
+	public j2cs.ibp41d k() { return GetItems(); }
+	public String l() { return GetText9(); }
+	public void a(byte[] value) { SetData(value); }
+	public void a(int value) { SetNumber(value); }
+	public void a(j2cs.ibp41d value) { SetItems(value); }
+	public void i(String value) { SetText1(value); }
+	public void e(String value) { SetText2(value); }
+	public void f(String value) { SetText3(value); }
+	public void b(String value) { SetText4(value); }
+	public void g(String value) { SetText5(value); }
+	public void d(String value) { SetText6(value); }
+	public void c(String value) { SetText7(value); }
+	public void a(String value) { SetText8(value); }
+	public void h(String value) { SetText9(value); }
 }
 }

@@ -32,21 +32,21 @@ namespace nsoftware.core
 		ibp41fs cn(); // private value x
 	} // ICompositeValueSource
 
-	interface IItemStore {
+	interface ibp41bf {
 
-		ibp41km[] ListItems();
-		ibp41k7 OpenItem(string name, byte[] data);
-		ibp41km[] FindItems(string filter);
-		IntPtr GetHandle();
-		string GetValue(string name, string defaultValue);
-		bool Contains(string name);
-		string Resolve(string name);
-		ibp41j6 CreateEntry(string name, string value);
-		string Describe(string name, byte[] data);
-		ibp41lg CreateFromData(string name, byte[] data);
-		void Import(int format, byte[] data, string options);
-		int GetCount();
-		void SetHandle(IntPtr handle);
+		ibp41km[] di(); // ListItems
+		ibp41k7 c9(string name, byte[] data); // OpenItem
+		ibp41km[] dh(string filter); // FindItems
+		IntPtr dj(); // GetHandle
+		string dd(string name, string defaultValue); // GetValue
+		bool de(string name); // Contains
+		string df(string name); // Resolve
+		ibp41j6 da(string name, string value); // CreateEntry
+		string dc(string name, byte[] data); // Describe
+		ibp41lg db(string name, byte[] data); // CreateFromData
+		void c8(int format, byte[] data, string options); // Import
+		int dg(); // GetCount
+		void dk(IntPtr handle); // SetHandle
 	}
 
 	interface ibp41ch {
@@ -111,11 +111,11 @@ namespace nsoftware.core
 		void a(int code, string text);
 	}
 
-	interface ITransferEvents {
-		void OnBlock(byte[] data, string first, string second, string third, int start, int end);
-		void OnItem(byte[] data, string first, string second, string third, bool flag);
-		void OnMessage(int code, string text);
-		void OnText(string text);
+	interface ibp41f5 {
+		void b0(byte[] data, string first, string second, string third, int start, int end); // OnBlock
+		void b1(byte[] data, string first, string second, string third, bool flag); // OnItem
+		void b2(int code, string text); // OnMessage
+		void b3(string text); // OnText
 	}
 
 	interface ibp41hr {

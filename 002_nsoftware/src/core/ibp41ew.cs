@@ -25,5 +25,10 @@ class ibp41ew : System.ICloneable {
 	public object Clone() {
 		return MemberwiseClone();
 	}
+
+	// Names the certificate uses.
+	public string b() { return getName(); }
+	public byte[] a() { return getValue(); }
+	public void a(byte[] value) { setValue(value); }
 }
 }

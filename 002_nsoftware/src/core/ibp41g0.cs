@@ -161,5 +161,16 @@ internal class ibp41g0 : ibp41d4 {
 			return (mString.IndexOf(chars) >= 0);
 		}
 	}
+
+	// Names the certificate stores use.
+	public static string f = HEADER_RE;
+	public static string g = HEADER_LINE_RE;
+	public static string h = OPENSSH_CERTIFIER_RE;
+	public static byte[] a(string filename) { return readFile(filename); }
+	public static byte[] a(byte[] bytes) { return readB64(bytes); }
+	public static byte[] c(byte[] b) { return stripPemArmor(b); }
+	public static IntPtr b(byte[] data) { return parseClientCert(data); }
+	public static string b(string oid) { return oidToOpenSSLSymbol(oid); }
+	public static byte[] a(byte[] cipherText, string password, string cipher, byte[] iv, bool zeroIv) { return decryptCert(cipherText, password, cipher, iv, zeroIv); }
 }
 }

@@ -87,5 +87,10 @@ internal class ibp41hp {
 	public string Format(string format) {
 		return Format(getTime(), format);
 	}
+
+	// Names the certificate and its stores use.
+	internal static DateTime a(string source) { return Parse(source); }
+	public static string b(string format) { return FormatNow(format); }
+	internal static string a(DateTime time, string format) { return Format(time, format); }
 }
 }

@@ -1,3 +1,4 @@
+using ibp41in = nsoftware.core.RsaPublicKeyFileReader;
 using System;
 using System.Collections;
 using System.Security.Cryptography;

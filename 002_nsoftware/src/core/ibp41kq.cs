@@ -1,4 +1,12 @@
 using ibp41o = nsoftware.core.RegexMatcher;
+using ibp41e = nsoftware.core.Ssh2RsaPrivateKeyReader;
+using ibp41hf = nsoftware.core.Ssh2DsaPrivateKeyReader;
+using ibp41jk = nsoftware.core.RsaPrivateKeyFileReader;
+using ibp41dm = nsoftware.core.DsaPrivateKeyFileReader;
+using ibp41in = nsoftware.core.RsaPublicKeyFileReader;
+using ibp41fv = nsoftware.core.DsaPublicKeyFileReader;
+using ibp41g = nsoftware.core.SshRsaPublicKeyReader;
+using ibp41ef = nsoftware.core.SshDsaPublicKeyReader;
 using System;
 namespace nsoftware.core
 {
