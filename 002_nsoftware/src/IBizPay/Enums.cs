@@ -19,7 +19,10 @@ namespace nsoftware.IBizPay {
 	}
 
 	public enum CertStoreTypes {
-		cstUser = 0
+		cstUser = 0,
+		cstLocalMachine = 1,
+		cstPFXFile = 2,
+		cstPFXBlob = 3
 	}
 
 	public enum AccountTypes {

@@ -30,7 +30,8 @@ internal class TbsCertificate : ibp41g2
 	public override void dv(ibp41de output)
 	{
 		ibp41de body = new ibp41de();
-		version.dv(body);
+		if (version.b())
+			version.dv(body);
 		serialNumber.dv(body);
 		signature.dv(body);
 		issuer.dv(body);

@@ -43,6 +43,9 @@ internal class ibp41hp {
 
 	internal static DateTime Parse(string source) {
 		DateTime dt;
+		// UTCTime of a certificate (yyMMddHHmmssZ): years 50-99 are 19xx, 00-49 are 20xx (RFC 5280)
+		if (source != null && source.Length == 13 && source.EndsWith("Z"))
+			source = (string.CompareOrdinal(source, "50") < 0 ? "20" : "19") + source;
 		try {
 			dt = DateTime.ParseExact(source, Formats, formatProvider, DateTimeStyles.AllowWhiteSpaces);
 			try {

@@ -18,11 +18,16 @@ namespace nsoftware.core
 		public override void c8(int type, byte[] data, string storePassword)
 		{
 			string name = ibp41i.b(data);
-			X509Store store = new X509Store(name == null || name.Length == 0 ? "MY" : name, type == 1 ? StoreLocation.LocalMachine : StoreLocation.CurrentUser);
+			StoreLocation location = type == 1 ? StoreLocation.LocalMachine : StoreLocation.CurrentUser;
+			StoreName known;
+			if (name == null || name.Length == 0)
+				name = "MY";
+			// the system store names ("MY", "ROOT", "CA"...) in the framework's spelling
+			X509Store store = Enum.TryParse<StoreName>(name, true, out known) && Enum.IsDefined(typeof(StoreName), known) ? new X509Store(known, location) : new X509Store(name, location);
 			try
 			{
 				store.Open(OpenFlags.ReadOnly | OpenFlags.OpenExistingOnly);
-				certificates = store.Certificates;
+				certificates = new X509Certificate2Collection(store.Certificates);
 			}
 			catch (Exception ex)
 			{
