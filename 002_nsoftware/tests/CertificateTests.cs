@@ -90,6 +90,20 @@ namespace nsoftware.Tests
 			Assert.Throws<IBizPayException>(() => new Certificate(CertStoreTypes.cstPFXFile, Data("leaf.pfx"), "wrong", "Test Leaf"));
 		}
 
+		// data/leaf.key.pem: openssl rsa -in leaf.key -traditional -des3 -passout pass:test; data/leaf.ssh.pub: ssh-keygen -y
+		[Test]
+		public void KeyFiles()
+		{
+			byte[] pem = File.ReadAllBytes(Data("leaf.pem"));
+			byte[] key = File.ReadAllBytes(Data("leaf.key.pem"));
+			byte[] both = new byte[pem.Length + key.Length];
+			pem.CopyTo(both, 0);
+			key.CopyTo(both, pem.Length);
+			AssertLeaf(new Certificate((CertStoreTypes)7, both, "test", "*"), true);   // PEM key blob
+			Certificate ssh = new Certificate((CertStoreTypes)10, File.ReadAllBytes(Data("leaf.ssh.pub")), "", "*");
+			StringAssert.StartsWith("MIGfMA0GCSqGSIb3DQEBAQUAA4GNADCBiQKBgQC8ie/1HWHX7pu2QSM6yZ25A7c+", PemBody(ssh.PublicKey, "RSA PUBLIC KEY"));
+		}
+
 		[Test]
 		public void UserStore()
 		{

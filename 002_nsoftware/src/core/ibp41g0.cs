@@ -39,7 +39,7 @@ internal class ibp41g0 : ibp41d4 {
 		"(.*):(?:" + LWSP_RE + "((?:[^\\\\\\r\\n]*(?:\\\\" + EOL_RE + ")*)))?" + EOL_RE;
 
 	public static string OPENSSH_CERTIFIER_RE =
-			"ssh-(rsa|dsa) (" + BASE64_RE + ")(?: (.*))?";
+			"ssh-(rsa|dss|dsa) (" + BASE64_RE + ")(?: (.*))?";
 
 	// Mapping of OIDs to X500Symbols
 	protected internal static Hashtable DN_X500_STYLE = new Hashtable();
