@@ -22,7 +22,7 @@ namespace nsoftware.core
 			StoreName known;
 			if (name == null || name.Length == 0)
 				name = "MY";
-			// the system store names ("MY", "ROOT", "CA"...) in the framework's spelling
+			// the system store names ("MY", "ROOT"...) in the framework's spelling
 			X509Store store = Enum.TryParse<StoreName>(name, true, out known) && Enum.IsDefined(typeof(StoreName), known) ? new X509Store(known, location) : new X509Store(name, location);
 			try
 			{
@@ -78,10 +78,16 @@ namespace nsoftware.core
 
 		public override string dd(string thumbprint, string keyPassword)
 		{
-			ibp41j6 key = da(thumbprint, keyPassword);
-			if (key == null)
-				return null;
-			return ibp41i.b(ibp41i.c(key.c2(), key is IExtendedValueSource ? "RSA PRIVATE KEY" : "DSA PRIVATE KEY"));
+			try
+			{
+				ibp41j6 key = da(thumbprint, keyPassword);
+				if (key != null)
+					return ibp41i.b(ibp41i.c(key.c2(), key is IExtendedValueSource ? "RSA PRIVATE KEY" : "DSA PRIVATE KEY"));
+			}
+			catch (Exception)
+			{
+			}
+			return null;
 		}
 
 		public override bool de(string thumbprint)
