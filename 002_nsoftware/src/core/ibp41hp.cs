@@ -43,6 +43,9 @@ internal class ibp41hp {
 
 	internal static DateTime Parse(string source) {
 		DateTime dt;
+		// UTCTime of a certificate (yyMMddHHmmssZ): years 50-99 are 19xx, 00-49 are 20xx (RFC 5280)
+		if (source != null && source.Length == 13 && source.EndsWith("Z"))
+			source = (string.CompareOrdinal(source, "50") < 0 ? "20" : "19") + source;
 		try {
 			dt = DateTime.ParseExact(source, Formats, formatProvider, DateTimeStyles.AllowWhiteSpaces);
 			try {
@@ -87,5 +90,10 @@ internal class ibp41hp {
 	public string Format(string format) {
 		return Format(getTime(), format);
 	}
+
+	// Names the certificate and its stores use.
+	internal static DateTime a(string source) { return Parse(source); }
+	public static string b(string format) { return FormatNow(format); }
+	internal static string a(DateTime time, string format) { return Format(time, format); }
 }
 }
