@@ -90,6 +90,29 @@ namespace nsoftware.Tests
 			Assert.Throws<IBizPayException>(() => new Certificate(CertStoreTypes.cstPFXFile, Data("leaf.pfx"), "wrong", "Test Leaf"));
 		}
 
+		// A store holding several certificates (leaf.pfx: the leaf, then the CA) gives the one its
+		// subject or encoded form names: a whole subject in any case, else the first that holds the text.
+		[Test]
+		public void SubjectSelectsTheStoreCertificate()
+		{
+			byte[] pfx = File.ReadAllBytes(Data("leaf.pfx"));
+			Certificate ca = new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "o=ibizpay tests, cn=test ca");
+			Assert.AreEqual("O=IBizPay Tests, CN=Test CA", ca.Subject);
+			Assert.IsFalse(ca.PrivateKeyAvailable);
+			Assert.AreEqual("O=IBizPay Tests, CN=Test CA", new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "test ca").Subject);
+			AssertLeaf(new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "IBizPay Tests"), true);
+			Assert.AreEqual("O=IBizPay Tests, CN=Test CA", new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", ca.EncodedB).Subject);
+			AssertLeaf(new Certificate(CertStoreTypes.cstPFXFile, Data("leaf.pfx"), "test", File.ReadAllBytes(Data("leaf.pem"))), true);
+			Assert.AreEqual("", new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "No Such Name").Subject);
+		}
+
+		[Test]
+		public void MissingFileAndUnknownStoreType()
+		{
+			Assert.AreEqual(303, Assert.Throws<IBizPayException>(() => new Certificate(Data("missing.pem"))).Code);
+			Assert.AreEqual(271, Assert.Throws<IBizPayException>(() => new Certificate((CertStoreTypes)5, "MY", "", "*")).Code);
+		}
+
 		// data/leaf.key.pem: openssl rsa -in leaf.key -traditional -des3 -passout pass:test; data/leaf.ssh.pub: ssh-keygen -y
 		[Test]
 		public void KeyFiles()

@@ -165,7 +165,7 @@ namespace nsoftware.core
 				{
 					found = entry;
 				}
-				else if (f(entry.b).IndexOf(name) > -1)
+				else if (found == null && f(entry.b).IndexOf(name) > -1)
 				{
 					found = entry;
 				}
@@ -446,7 +446,7 @@ namespace nsoftware.core
 				{
 					found = entry;
 				}
-				else if (f(entry.b).IndexOf(name) > -1)
+				else if (found == null && f(entry.b).IndexOf(name) > -1)
 				{
 					found = entry;
 				}

@@ -114,7 +114,7 @@ namespace nsoftware.core
 
 	  private void UpdateAuthorization()
 	  {
-		if (user.Length == 0 || password.Length == 0) authorization = empty;
+		if (user.Length == 0 || password.Length == 0) { authorization = empty; return; }
 		switch (authScheme)
 		{
 		case 0: 
