@@ -281,21 +281,6 @@ namespace nsoftware.core {
 		internal ByteBuffer append(int value) {
 			return AppendByte((byte)value);
 		}
-		internal ByteBuffer appendTerminator(string text) {
-			return Append(text);
-		}
-		internal void clear() {
-			Reset();
-		}
-		internal int find(byte[] pattern) {
-			return IndexOf(pattern);
-		}
-		internal byte[] getBuffer() {
-			return GetBuffer();
-		}
-		internal ByteBuffer remove(int start, int end) {
-			return Remove(start, end);
-		}
 		internal ByteBuffer setSourceCharset(string encodingName) {
 			return SetEncoding(encodingName);
 		}

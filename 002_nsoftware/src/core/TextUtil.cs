@@ -630,12 +630,7 @@ namespace nsoftware.core {
         internal static byte[] g(byte[] data) { return Base64Decode(data); }
         internal static string g(string text) { return Capitalize(text); }
         internal static string h(string text) { return NotNull(text); }
-        internal static byte[] base64Decode(byte[] data) { return Base64Decode(data); }
-        internal static byte[] base64Encode(byte[] data) { return Base64Encode(data); }
         internal static byte[] encode(string text) { return DefaultBytes(text); }
-        internal static string decode(byte[] data) { return DefaultString(data); }
-        internal static string decode(byte[] data, int offset, int length) { return DefaultString(data, offset, length); }
-        internal static string rtrim(string text) { return text == null ? null : text.TrimEnd(); }
         internal static bool equals(string first, string second) { return EqualsIgnoreCase(first, second); }
     }
 }
