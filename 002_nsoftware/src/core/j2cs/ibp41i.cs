@@ -1,16 +1,14 @@
 using System;
-using System.Text;
 
 namespace nsoftware.core.j2cs
 {
 /// <summary>
 /// Write-only System.IO.Stream over a compressing output stream (ibp41h0),
-/// and the string and byte helpers the socket client uses: text and bytes
-/// map one to one (ISO-8859-1).
+/// and the string and byte helpers the socket client uses, served by the text
+/// helpers (nsoftware.core.ibp41i): text and bytes map one to one (ISO-8859-1).
 /// </summary>
 internal class ibp41i : System.IO.Stream
 {
-	private static Encoding latin1 = Encoding.GetEncoding(28591);
 	private nsoftware.core.ibp41h0 target;
 	private long position = 0;
 
@@ -64,23 +62,23 @@ internal class ibp41i : System.IO.Stream
 	// substring from start to end (exclusive)
 	public static string a(string text, int start, int end)
 	{
-		return text.Substring(start, end - start);
+		return nsoftware.core.ibp41i.Substring(text, start, end);
 	}
 
 	// substring from start to the end of the text
 	public static string a(string text, int start)
 	{
-		return text.Substring(start);
+		return nsoftware.core.ibp41i.Substring(text, start);
 	}
 
 	public static string b(byte[] data)
 	{
-		return (data == null) ? "" : latin1.GetString(data);
+		return nsoftware.core.ibp41i.Latin1String(nsoftware.core.ibp41i.NotNull(data));
 	}
 
 	public static string c(byte[] data, int offset, int count)
 	{
-		return latin1.GetString(data, offset, count);
+		return nsoftware.core.ibp41i.Latin1String(data, offset, count);
 	}
 
 	// decimal text of the number
@@ -92,38 +90,24 @@ internal class ibp41i : System.IO.Stream
 	// hex text of the bytes, for binary replies in messages
 	public static string e(byte[] data)
 	{
-		StringBuilder text = new StringBuilder();
-		if (data != null)
-		{
-			foreach (byte b in data)
-			{
-				text.Append(b.ToString("X2"));
-			}
-		}
-		return text.ToString();
+		return nsoftware.core.ibp41i.ToHexString(data, "");
 	}
 
 	public static byte[] f(string text)
 	{
-		return (text == null) ? new byte[0] : latin1.GetBytes(text);
+		return nsoftware.core.ibp41i.Latin1Bytes(nsoftware.core.ibp41i.NotNull(text));
 	}
 
 	// copy of the bytes (an empty array for null)
 	public static byte[] h(byte[] data)
 	{
-		if (data == null)
-		{
-			return new byte[0];
-		}
-		byte[] copy = new byte[data.Length];
-		Array.Copy(data, copy, data.Length);
-		return copy;
+		return nsoftware.core.ibp41i.Copy(data);
 	}
 
 	// the text, or an empty one for null
 	public static string h(string text)
 	{
-		return (text == null) ? "" : text;
+		return nsoftware.core.ibp41i.NotNull(text);
 	}
 }
 }
