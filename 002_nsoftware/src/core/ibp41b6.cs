@@ -979,12 +979,8 @@ namespace nsoftware.core
 		public void Authorize() { e(); }
 		public void Credit(string transactionId, string amount) { b(transactionId, amount); }
 		public string GetResponseVar(string name) { return r(name); }
-		public void Interrupt() { ar(); }
 		public void Reset() { u(); }
 		public void ResetSpecialFields() { p(); }
 		public void RaiseError(Exception error) { d(error); }
-		public string Config(string setting) { return bj(setting); }
-		public object GetSyncRoot() { return dd(); }
-		public void SetSyncRoot(object value) { e(value); }
 	}
 }
