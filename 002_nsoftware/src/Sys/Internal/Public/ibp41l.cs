@@ -83,7 +83,7 @@ namespace nsoftware.Sys.Internal.Public
 		// distinguished name of the issuer
 		internal static string h(IntPtr context)
 		{
-			return NameToString(Info(context)->Extra); // Issuer
+			return i(context);
 		}
 
 		// serial number (hexadecimal, most significant byte first)
