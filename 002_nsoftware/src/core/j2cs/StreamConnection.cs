@@ -104,18 +104,6 @@ internal class ibp41p
 	public virtual void ck() {
 	  Flush(); }
 
-	public long available() {
-	  return b(); }
-
-	public void write(byte[] buffer, int offset, int length) {
-	  cj(buffer, offset, length); }
-
-	public void write(byte[] buffer) {
-	  ci(buffer); }
-
-	public void close() {
-	  cl(); }
-
 	public virtual void Flush() {
 	  stream.Flush (); }}
 }
