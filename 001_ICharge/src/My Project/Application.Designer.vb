@@ -3,9 +3,6 @@
 ' form, so Program and the form share that one instance.
 '------------------------------------------------------------------------------
 
-Option Strict On
-Option Explicit On
-
 Namespace My
 
     Partial Friend Class MyApplication
