@@ -1,8 +1,7 @@
 namespace nsoftware.core.j2cs
 {
   // Byte array <-> string, one char per byte (ISO-8859-1), for the components' string views of binary values.
-  // Partial: the same class is also the output sink base of the zip writer (ibp41lp, ibp41j3), written apart.
-  internal partial class ibp41h
+  internal class ibp41h
   {
     public static string a(byte[] data)
     {
