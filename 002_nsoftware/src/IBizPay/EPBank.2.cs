@@ -89,7 +89,7 @@ public sealed class EPBankList : ICloneable, IList<EPBank>, IList {
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();
-		for (int i = 0; i < Count; i++) l.Add(this[i].Clone());
+		for (int i = 0; i < Count; i++) l.Add(UnwrapHelper(this[i].Clone()));
 		return new EPBankList(l, readOnly);
 	}
 }
