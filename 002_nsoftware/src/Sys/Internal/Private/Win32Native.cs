@@ -29,6 +29,15 @@ internal class Win32Native {
   private static extern int FormatMessageNt(int flags, IntPtr source, int messageId, int languageId, ref string buffer, int size, IntPtr arguments);
   [DllImport("coredll.dll", EntryPoint="FormatMessage", CharSet=CharSet.Auto)]
   private static extern int FormatMessageCe(int flags, IntPtr source, int messageId, int languageId, ref string buffer, int size, IntPtr arguments);
+  [DllImport("kernel32.dll", EntryPoint="FormatMessage", CharSet=CharSet.Auto)]
+  private static extern int FormatMessageNt(int flags, IntPtr source, int messageId, int languageId, ref IntPtr buffer, int size, IntPtr arguments);
+  [DllImport("coredll.dll", EntryPoint="FormatMessage", CharSet=CharSet.Auto)]
+  private static extern int FormatMessageCe(int flags, IntPtr source, int messageId, int languageId, ref IntPtr buffer, int size, IntPtr arguments);
+
+  [DllImport("kernel32.dll", EntryPoint="LocalFree")]
+  private static extern IntPtr LocalFreeNt(IntPtr mem);
+  [DllImport("coredll.dll", EntryPoint="LocalFree")]
+  private static extern IntPtr LocalFreeCe(IntPtr mem);
 
   internal static unsafe string FormatFileTime(Public.ibp41n fileTime, string format) {
     Public.ibp41z st;
@@ -117,9 +126,15 @@ internal class Win32Native {
 
   internal static string GetLastErrorMessage() {
     int flags = 0x1000 | 0x0200 | 0x0100; // from system, ignore inserts, allocate buffer
-    string buffer = "";
-    int count = Win32Native.FormatMessage(flags, IntPtr.Zero, Win32Native.GetLastError(), 0, ref buffer, 0, IntPtr.Zero);
-    return buffer;
+    int error = Win32Native.GetLastError();
+    bool ce = Environment.OSVersion.Platform == PlatformID.WinCE;
+    IntPtr buffer = IntPtr.Zero;
+    int count = ce ? FormatMessageCe(flags, IntPtr.Zero, error, 0, ref buffer, 0, IntPtr.Zero)
+                   : FormatMessageNt(flags, IntPtr.Zero, error, 0, ref buffer, 0, IntPtr.Zero);
+    if (buffer == IntPtr.Zero) return "";
+    string result = Marshal.PtrToStringUni(buffer, count);
+    if (ce) LocalFreeCe(buffer); else LocalFreeNt(buffer);
+    return result;
   }
   private static string[] MonthNames = {"", "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul",
     "Aug", "Sep", "Oct", "Nov", "Dec"};
