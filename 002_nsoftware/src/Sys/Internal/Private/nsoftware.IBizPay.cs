@@ -212,6 +212,7 @@ namespace nsoftware.Sys.Internal.Private {
 	internal class DataBlobBuffer {
 		ibp41h data;
 		byte[] buffer = new byte[0];
+		GCHandle pin;
 
 		internal DataBlobBuffer() {
 			data = new ibp41h();
@@ -220,11 +221,14 @@ namespace nsoftware.Sys.Internal.Private {
 		}
 
 		internal unsafe void init(int byteSize) {
+			if (pin.IsAllocated) pin.Free();
 			buffer = new byte[byteSize];
-			fixed (byte* dataPtr = buffer) {
-				data.b = (IntPtr)dataPtr;
-				data.a = byteSize;
-			}
+			pin = GCHandle.Alloc(buffer, GCHandleType.Pinned);
+			data.b = pin.AddrOfPinnedObject();
+			data.a = byteSize;
+		}
+		~DataBlobBuffer() {
+			if (pin.IsAllocated) pin.Free();
 		}
 		internal ibp41h getStruct() {
 			return data;
