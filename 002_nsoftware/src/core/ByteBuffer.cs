@@ -42,7 +42,7 @@ namespace nsoftware.core {
 			return (length == 0) ? this.Set(data) : Append(data);
 		}
 		internal ByteBuffer SetOrAppend(byte[] data, int start, int end) {
-			return (length == 0) ? this.Set(data, start, end) : this.Append(data, start, end);
+			return (length == 0) ? this.Set(data, start, end - start) : this.Append(data, start, end);
 		}
 		internal ByteBuffer Append(String text) {
 			return Append(ibp41i.a(text, encoding));
