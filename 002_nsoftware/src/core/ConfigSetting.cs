@@ -20,7 +20,7 @@ namespace nsoftware.core
                 value = separator < text.Length - 1 ? ibp41i.a(text, separator + 1).Trim() : "";
                 start = value.IndexOf("\"") + 1;
                 end = value.LastIndexOf("\"");
-                if (start > 0 && end < 0) end = value.Length;
+                if (start > 0 && end < start) end = value.Length;
                 if (start < 0) start = 0;
                 if (end < 0) end = value.Length;
                 value = ibp41i.a(value, start, end);
