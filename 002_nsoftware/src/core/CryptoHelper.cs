@@ -198,7 +198,7 @@ namespace nsoftware.core {
 				RSA l_Key = (RSA)CreateAsymmetricAlgorithm(l_Type, A_2);
 				l_Key.ImportParameters((RSAParameters)A_0);
 				if (l_Key is RSACryptoServiceProvider) {
-					return ((RSACryptoServiceProvider)l_Key).EncryptValue(A_1);
+					return ((RSACryptoServiceProvider)l_Key).Encrypt(A_1, false);
 				} else {
 					return ((ibp41bs)l_Key).EncryptValue(A_1);
 				}
