@@ -194,6 +194,7 @@ namespace nsoftware.core {
                         encoded.a(ibp41x.j);
                     }
                     catch (System.Exception) {
+                        throw;
                     }
                 }
             }
@@ -240,7 +241,7 @@ namespace nsoftware.core {
                     required = CharsetFor(ch);
 
                     if (!required.Equals(candidate)) {
-                        if (!required.Equals(current)) {
+                        if (required.Equals(current)) {
                             candidate = required;
                         }
                         else if (!current.Equals(charset) && charset.Length > 0) {
