@@ -57,7 +57,7 @@ internal class Oids {
 	public static String UserId = "0.9.2342.19200300.100.1.1";
 	public static String Mail = "0.9.2342.19200300.100.1.3";
 	public static String EmailAddress = "1.2.840.113549.1.9.1";
-	public static String DomainComponent = "0.9.2342.19200300.100.1.2.25";
+	public static String DomainComponent = "0.9.2342.19200300.100.1.25";
 	public static String KeyUsage = "2.5.29.15";
 	public static String SubjectAltName = "2.5.29.17";
 	public static String BasicConstraints = "2.5.29.19";
