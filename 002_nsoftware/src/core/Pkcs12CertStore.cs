@@ -176,6 +176,11 @@ namespace nsoftware.core
 				}
 			}
 
+			if (found == null)
+			{
+				return ibp41d4.hx;
+			}
+
 			return (ibp41kq.a(found.b));
 		}
 
