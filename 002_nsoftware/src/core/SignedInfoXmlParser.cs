@@ -84,6 +84,7 @@ namespace nsoftware.core {
 				if ((ch > '~') || (ch < ' ')) {
 					escaped.d("&#");
 					escaped.c((int)ch);
+					escaped.d(";");
 				} else {
 					switch (ch) {
 						case '<': {
