@@ -223,7 +223,7 @@ namespace nsoftware.core {
         }
 
         internal static byte[] PemEncode(byte[] data, String label, int dashes, string headers) {
-            return PemEncode(data, label, dashes, 72, "");
+            return PemEncode(data, label, dashes, 72, headers);
         }
 
         internal static byte[] PemEncode(byte[] data, String label, int dashes,
@@ -397,7 +397,7 @@ namespace nsoftware.core {
             }
 
             if (start < text.Length) {
-                parts.Add(Substring(text, start));
+                parts.Add(trim ? Substring(text, start).Trim() : Substring(text, start));
             }
 
             return (string[])parts.ToArray(typeof(String));
@@ -542,7 +542,7 @@ namespace nsoftware.core {
         public static long ReadLongLittleEndian(byte[] data, int offset, int length) {
             long result = 0;
 
-            for (; length > 0 && (offset + length) < data.Length; length--) {
+            for (; length > 0 && (offset + length) <= data.Length; length--) {
                 result = (result << 8) | (data[offset + length - 1] & 0xff);
             }
 
@@ -564,7 +564,7 @@ namespace nsoftware.core {
 
         public static void WriteLongLittleEndian(long value, byte[] buffer, int offset, int length) {
 
-            for (int i = offset, last = offset + length - 1; i < last; i++, value >>= 8) {
+            for (int i = offset, last = offset + length - 1; i <= last; i++, value >>= 8) {
                 buffer[i] = (byte)(value & 0xff);
             }
         }
