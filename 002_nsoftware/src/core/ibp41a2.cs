@@ -273,7 +273,7 @@ internal class ibp41a2
 			this.rj -= shift;
 			this.rk -= shift;
 		}
-		int amount = Math.Min(65535-this.rj, this.rn-this.rm);
+		int amount = Math.Min(65535-this.rk, this.rn-this.rm);
 		ibp41o.a(this.rl, this.rm, this.ri, this.rk, amount);
 		this.rk += amount;
 		this.rm += amount;
