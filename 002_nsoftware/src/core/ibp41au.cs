@@ -35,8 +35,8 @@ namespace nsoftware.core {
             ibp41gj.a(extensionTypes, "htm", new string[] { "text/html", transferEncodings[1] });
             ibp41gj.a(extensionTypes, "txt", new string[] { "text/plain", transferEncodings[1] });
             ibp41gj.a(extensionTypes, "jpg", new string[] { "image/jpg", transferEncodings[2] });
-            ibp41gj.a(extensionTypes, "gif", new string[] { "image/gif", transferEncodings[1] });
-            ibp41gj.a(extensionTypes, "bmp", new string[] { "image/bmp", transferEncodings[1] });
+            ibp41gj.a(extensionTypes, "gif", new string[] { "image/gif", transferEncodings[2] });
+            ibp41gj.a(extensionTypes, "bmp", new string[] { "image/bmp", transferEncodings[2] });
             ibp41gj.a(extensionTypes, "pdf", new string[] { "application/pdf", transferEncodings[2] });
             ibp41gj.a(extensionTypes, "exe", new string[] { "application/stream", transferEncodings[2] });
 	    }
@@ -362,7 +362,7 @@ namespace nsoftware.core {
 	            }
 	            else if (!(header.b("MIME-Version") && !isMessage))
 	            {
-	                standard = true;
+	                standard = false;
 	            }
 	            if (standard)
 	            {
@@ -371,6 +371,7 @@ namespace nsoftware.core {
 	            else
 	            {
 	                sd.a(header);
+	                sb.Add(header);
 	            }
 	        }
 	    }
