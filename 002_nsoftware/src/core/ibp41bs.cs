@@ -352,6 +352,8 @@ namespace nsoftware.core {
             if (prefix != md5Sha1Marker) {
                 if (message[i++] != 0)
                     return false;
+                for (int j = 0; j < prefix.Length; j++)
+                    if (message[i + j] != prefix[j]) return false;
             }
             else i += 1;
             i = i + prefix.Length;
