@@ -821,7 +821,7 @@ namespace nsoftware.core
                 throw new ibp41gl(0x116, "Could not agree on a compression method");
             }
             this.pendingContext.aas = sessionId;
-            this.pendingContext.n.a(suite);
+            this.pendingContext.n.a(suite.q());
             this.pendingContext.n.a(compression);
             this.pendingContext.o.a(suite.q());
             this.pendingContext.o.a(compression);
@@ -876,8 +876,8 @@ namespace nsoftware.core
             }
             this.pendingContext.aas = sessionId;
             this.pendingContext.aau = challenge;
-            this.pendingContext.n.a(suite);
-            this.pendingContext.o.a(suite);
+            this.pendingContext.n.a(suite.q());
+            this.pendingContext.o.a(suite.q());
             this.pendingContext.n.a(0);
             this.pendingContext.o.a(0);
             this.SendServerReply(null);
@@ -1724,10 +1724,12 @@ namespace nsoftware.core
             catch (Exception ex)
             {
                 this.ReportError(280, "Error verifying certificate chain: " + ex);
+                status = ibp41is.l;
+                statusText = "The certification chain could not be verified.";
             }
             if (this.isClient)
             {
-                if (cert.w().IndexOf("CN=" + this.serverName) < 0)
+                if (!HasCommonName(cert.w(), this.serverName))
                 {
                     status = 0x113;
                     statusText = "Server name does not match server certificate";
@@ -1749,6 +1751,34 @@ namespace nsoftware.core
                 throw new ibp41gl(280, side + " certificate validation failed. Connection aborted.");
             }
             return accepted;
+        }
+
+        private static bool HasCommonName(string subject, string name)
+        {
+            if ((subject == null) || (name == null) || (name.Length == 0))
+            {
+                return false;
+            }
+            int start = 0;
+            bool quoted = false;
+            for (int i = 0; i <= subject.Length; i++)
+            {
+                if ((i < subject.Length) && (subject[i] == '"'))
+                {
+                    quoted = !quoted;
+                }
+                else if ((i == subject.Length) || ((subject[i] == ',') && !quoted))
+                {
+                    string rdn = subject.Substring(start, i - start).Trim();
+                    if (rdn.StartsWith("CN=", StringComparison.OrdinalIgnoreCase)
+                        && string.Equals(rdn.Substring(3).Trim().Trim('"'), name, StringComparison.OrdinalIgnoreCase))
+                    {
+                        return true;
+                    }
+                    start = i + 1;
+                }
+            }
+            return false;
         }
 
         private void AppendMac(byte[] content, ibp41iy output, long sequence, byte contentType)
