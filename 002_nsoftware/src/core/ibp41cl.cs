@@ -33,24 +33,13 @@ namespace nsoftware.core
 
       int len = m_q.j() / 8;
       byte[] randomSeed = new byte[len];
-      RandomNumberGenerator.Create().GetNonZeroBytes(randomSeed);
-      randomSeed[0] = 0;
-      int i = 0;
-      byte[] qBytes = m_q.l();
-      while (i < len && randomSeed[i] >= qBytes[i])
+      RandomNumberGenerator rand = RandomNumberGenerator.Create();
+      ibp41fs k;
+      do
       {
-        if (qBytes[i] == 0)
-        {
-          randomSeed[i++] = 0;
-        }
-        else
-        {
-          randomSeed[i] = (byte)(qBytes[i] - 1);
-          break;
-        }
-      }
-
-      ibp41fs k = new ibp41fs(1, randomSeed);
+        rand.GetBytes(randomSeed);
+        k = new ibp41fs(1, randomSeed);
+      } while (!((k.b(ibp41fs.hf) > 0) && (k.b(m_q) < 0)));
       ibp41fs i_rgbHash = new ibp41fs(1, rgbHash);
       ibp41fs r = m_G.b(k, m_p).c(m_q); 
       ibp41fs s = k.a(m_q);
