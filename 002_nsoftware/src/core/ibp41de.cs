@@ -378,7 +378,7 @@ internal class ibp41de {
 	}
 
 	internal void toObjectId(string oid, int type) {
-		this.encodeObjectId(stringToOid(oid), 6);
+		this.encodeObjectId(stringToOid(oid), type);
 	}
 
 	internal void toObjectId(string oid) {
