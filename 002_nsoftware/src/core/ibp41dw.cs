@@ -238,7 +238,7 @@ namespace nsoftware.core {
 						}
 						channel.cq(sendBuffer, 0, encrypted, 1, chunk);
 						if (mode == 2) {
-							byte[] copy = new byte[count];
+							byte[] copy = new byte[chunk];
 							Array.Copy(data, offset, copy, 0, chunk);
 							channel.cr(copy);
 						} else if (mode == 3) {
