@@ -495,7 +495,7 @@ namespace nsoftware.core {
 	        System.String text = t.a(headerBytes);
 	        ibp41d headers = new ibp41d();
 	        ibp41do.b(headers, text);
-	        int partIndex = parts.c() - 1;
+	        int partIndex = parts.c();
 	        if (part == message)
 	        {
 	            partIndex = - 1;
