@@ -70,7 +70,7 @@ namespace nsoftware.core
 			a(owner);
 			if (!kt)
 			{
-				sslStartMode = 0;
+				sslStartMode = 3;
 			}
 			eventRelay = new ibp41i1(this);
 			kb = new ibp41ez(this, socket, context);
