@@ -74,7 +74,7 @@ internal class ibp41hp {
 
 	internal static string Format(DateTime time, string format) {
 		try {
-			return time.ToString(format);
+			return time.ToString(format, formatProvider);
 		} catch (Exception) { }
 		throw new ibp41gl(202, "Could not understand date format string.");
 	}
