@@ -1155,6 +1155,7 @@ namespace nsoftware.core
                 try
                 {
                   a(line, 0, count, ibp41d4.b);
+                  bytesReceived += received;
                   co(1, bytesReceived, ibp41d4.b);
                 }
                 catch (ibp41gl ex)
