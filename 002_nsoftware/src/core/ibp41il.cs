@@ -756,6 +756,7 @@ class ibp41il : ibp41hm
 		}
 		///<var>Get a new list of attributes for the next node</var>
 		afr = new ibp41d();
+		afn = new ibp41d();
 		///<var>We don't need the name anymore so just clear the variable.</var>
 		tagName = "";
 	}
@@ -1340,7 +1341,7 @@ class ibp41il : ibp41hm
 					state = 8;
 					break;
 				}
-				state = ch == '=' ? 6 : 5;
+				state = ch == '=' ? 6 : 3;
 			}
 			else
 				tokenBuffer.a(ch);
