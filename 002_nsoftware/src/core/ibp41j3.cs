@@ -63,6 +63,13 @@ namespace nsoftware.core {
        }
       int finalBytesOut = qe.a(outputBuffer, 0, outputBuffer.Length);
       if (finalBytesOut > 0) {
+        if (qc != null) {
+          for (int i = 0; i < finalBytesOut; i++) {
+            byte result = (byte) (outputBuffer[i] ^ qc.a());
+            qc.a(outputBuffer[i]);
+            outputBuffer[i] = result;
+          }
+        }
         d.dr(outputBuffer, 0, finalBytesOut);
       }
       d.dt();
