@@ -91,7 +91,7 @@ namespace nsoftware.core {
 				boundaryReached = true;
 				return - 2;
 			}
-			else if (position == shiftIndex) {
+			else if (position >= shiftIndex) {
 				ShiftBuffer();
 				FindBoundary();
 				return ca();
