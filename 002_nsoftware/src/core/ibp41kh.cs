@@ -701,7 +701,7 @@ namespace nsoftware.core {
         {
             int tempmll = maxLineLength;
             if (maxChunkSize>0) tempmll = Math.Min(maxChunkSize, tempmll);
-            if (Dist(writePos,-readPos)>=tempmll)
+            if (tempmll > 0 && Dist(writePos,-readPos)>=tempmll)
             {
                 byte[] result=new Byte[tempmll];
 				CopyRawBytes(result,tempmll);
@@ -886,7 +886,7 @@ namespace nsoftware.core {
                     {
                         if (pendingMainReceive)
                         {
-                            hook.p(buffer,readPos,receivedBytes);
+                            hook.p(buffer,writePos,receivedBytes);
                             pendingMainReceive = false;
                         }
                         else hook.p(hookBuffer,0,receivedBytes);
