@@ -2169,7 +2169,7 @@ namespace nsoftware.core
 
             public static string OidEmail = "1.2.840.113549.1.9.1";
 
-            public static string OidDomainComponent = "0.9.2342.19200300.100.1.2.25";
+            public static string OidDomainComponent = "0.9.2342.19200300.100.1.25";
 
             public static string OidUnstructuredName = "1.2.840.113549.1.9.2";
 
