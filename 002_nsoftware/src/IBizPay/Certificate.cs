@@ -707,7 +707,7 @@ namespace nsoftware.IBizPay {
 		public object Clone() {
 			core.j2cs.ibp41d retCol = new core.j2cs.ibp41d();
 			for (int i = 0; i < Count; ++i) {
-				retCol.Add(this[i].Clone());
+				retCol.Add(UnwrapHelper(this[i].Clone()));
 			}
 			return new CertificateList(retCol, readOnly);
 		}

@@ -194,7 +194,7 @@ public sealed class EPCardTypeList : ICloneable, IList<EPCardType>, IList {
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();
-		for (int i = 0; i < Count; i++) l.Add(this[i].Clone());
+		for (int i = 0; i < Count; i++) l.Add(UnwrapHelper(this[i].Clone()));
 		return new EPCardTypeList(l, readOnly);
 	}
 }

@@ -137,7 +137,7 @@ namespace nsoftware.IBizPay{
           nsoftware.core.j2cs.ibp41d newColl = new nsoftware.core.j2cs.ibp41d();
           for (int i = 0; i < Count; ++i)
           {
-              newColl.Add(this[i].Clone());
+              newColl.Add(UnwrapHelper(this[i].Clone()));
           }
           return new EPResponseList(newColl, readOnly);
         }
