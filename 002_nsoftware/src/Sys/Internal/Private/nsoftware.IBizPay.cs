@@ -25,9 +25,11 @@ namespace nsoftware.Sys.Internal.Private {
 			[DllImport("Kernel32.dll", EntryPoint="SetLastError")] internal static extern void SetLastError(int errcode);
 			[DllImport("coredll.dll", EntryPoint="SetLastError")] internal static extern void SetLastErrorCE(int errcode);
 			[DllImport("Kernel32.dll", EntryPoint="FormatMessage", CharSet=CharSet.Auto)] 
-			internal static extern int FormatMessage(int flags, IntPtr source, int messageId, int languageId, ref string buffer, int size, IntPtr arguments);
+			internal static extern int FormatMessage(int flags, IntPtr source, int messageId, int languageId, ref IntPtr buffer, int size, IntPtr arguments);
 			[DllImport("coredll.dll", EntryPoint="FormatMessage", CharSet=CharSet.Auto)] 
-			internal static extern int FormatMessageCE(int flags, IntPtr source, int messageId, int languageId, ref string buffer, int size, IntPtr arguments);
+			internal static extern int FormatMessageCE(int flags, IntPtr source, int messageId, int languageId, ref IntPtr buffer, int size, IntPtr arguments);
+			[DllImport("Kernel32.dll", EntryPoint="LocalFree")] internal static extern IntPtr LocalFree(IntPtr mem);
+			[DllImport("coredll.dll", EntryPoint="LocalFree")] internal static extern IntPtr LocalFreeCE(IntPtr mem);
 		}
 		internal static int GetLastError() {
 			switch (System.Environment.OSVersion.Platform) {
@@ -56,7 +58,7 @@ namespace nsoftware.Sys.Internal.Private {
 		internal static void ResetLastError() {
 			if (GetLastError() != 0) SetLastError(0);
 		}
-		internal static int FormatMessage(int flags, IntPtr source, int messageId, int languageId, ref string buffer, int size, IntPtr arguments) {
+		internal static int FormatMessage(int flags, IntPtr source, int messageId, int languageId, ref IntPtr buffer, int size, IntPtr arguments) {
 			switch (System.Environment.OSVersion.Platform) {
 				case System.PlatformID.Win32NT:
 					return Unsafe.FormatMessage(flags, source, messageId, languageId, ref buffer, size, arguments);
@@ -76,8 +78,13 @@ namespace nsoftware.Sys.Internal.Private {
 			int FORMAT_MESSAGE_FROM_SYSTEM = 0x1000;
 
 			int flags = FORMAT_MESSAGE_ALLOCATE_BUFFER | FORMAT_MESSAGE_FROM_SYSTEM | FORMAT_MESSAGE_IGNORE_INSERTS;
-			string buffer = "";
-			int retSize = FormatMessage(flags, System.IntPtr.Zero, errorCode, 0, ref buffer, 0, System.IntPtr.Zero);
+			IntPtr allocated = IntPtr.Zero;
+			int retSize = FormatMessage(flags, System.IntPtr.Zero, errorCode, 0, ref allocated, 0, System.IntPtr.Zero);
+			string buffer = null;
+			if (allocated != IntPtr.Zero) {
+				buffer = Marshal.PtrToStringUni(allocated, retSize);
+				if (System.Environment.OSVersion.Platform == System.PlatformID.WinCE) Unsafe.LocalFreeCE(allocated); else Unsafe.LocalFree(allocated);
+			}
 
 			if (buffer != null && retSize > 0) {
 				while (buffer[retSize-1] == '\r' || buffer[retSize-1] == '\n') retSize--;
