@@ -945,6 +945,7 @@ namespace nsoftware.core
 			}
 			finally
 			{
+				System.GC.KeepAlive(pfxBlob);
 				if (memoryStore != System.IntPtr.Zero)
 				{
 					nsoftware.Sys.Internal.Public.ibp41i.a(memoryStore, 0);
