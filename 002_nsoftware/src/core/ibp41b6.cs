@@ -802,12 +802,12 @@ namespace nsoftware.core
 						else m("https://webservices.primerchants.com/CheckVerifyWS/CheckVerifyWS.asmx/ACHVerifyCredit?");
 					}
 					if (aw().IndexOf("ProcessDate") == -1) {
-						f("ProcessDate", System.DateTime.Now.ToString("MMddyy"));
+						f("ProcessDate", System.DateTime.Now.ToString("MMddyy", System.Globalization.CultureInfo.InvariantCulture));
 					}
 					break;
 				case 23:
 					if (aw().IndexOf("ec_transaction_dt") == -1) {
-						f("ec_transaction_dt", System.DateTime.Now.ToString("yyyyMMddHHmmss"));
+						f("ec_transaction_dt", System.DateTime.Now.ToString("yyyyMMddHHmmss", System.Globalization.CultureInfo.InvariantCulture));
 					}
 					break;
 				case 25:

@@ -550,7 +550,7 @@ internal class ibp41j9 : ibp41k5 {
     var recur = new ibp41fr(); var expiry = new ibp41fr(); var date = new ibp41fr(); var xid = new ibp41fr();
     expiry.a(p());
     expiry.d(ag());
-    date.a(DateTime.Now.ToString("yyyyMMdd HH:mm:ss"));
+    date.a(DateTime.Now.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture));
     if (transactionDate.e() > 0)
       date.a(transactionDate.f());
     xid.b(transactionId.f(), transactionId.e());
