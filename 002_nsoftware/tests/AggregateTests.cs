@@ -110,5 +110,21 @@ namespace nsoftware.Tests {
                 Assert.AreEqual(8080, icharge.Proxy.Port);
             }
         }
+
+        // A cloned list finds, indexes and removes its own items.
+        [Test]
+        public void ClonedListsFindTheirOwnItems() {
+            using (Icharge icharge = new Icharge()) {
+                icharge.SpecialFields.Add(new EPSpecialField("x_po_num", "1042"));
+                EPSpecialFieldList fields = (EPSpecialFieldList)icharge.SpecialFields.Clone();
+                Assert.AreEqual(0, fields.IndexOf(fields[0]));
+                Assert.IsTrue(fields.Remove(fields[0]));
+                Assert.AreEqual(0, fields.Count);
+            }
+            CardRangeList ranges = new CardRangeList(new System.Collections.ArrayList(), false);
+            ranges.Add(new CardRange());
+            CardRangeList clone = (CardRangeList)ranges.Clone();
+            Assert.IsTrue(clone.Contains(clone[0]));
+        }
     }
 }

@@ -103,7 +103,9 @@ namespace nsoftware.Tests
 			AssertLeaf(new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "IBizPay Tests"), true);
 			Assert.AreEqual("O=IBizPay Tests, CN=Test CA", new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", ca.EncodedB).Subject);
 			AssertLeaf(new Certificate(CertStoreTypes.cstPFXFile, Data("leaf.pfx"), "test", File.ReadAllBytes(Data("leaf.pem"))), true);
-			Assert.AreEqual("", new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "No Such Name").Subject);
+			Certificate none = new Certificate(CertStoreTypes.cstPFXBlob, pfx, "test", "No Such Name");
+			Assert.AreEqual("", none.Subject);
+			Assert.AreEqual("", none.PublicKey);
 		}
 
 		[Test]

@@ -1,0 +1,37 @@
+using NUnit.Framework;
+using nsoftware.core;
+
+namespace nsoftware.Tests
+{
+	[TestFixture]
+	public class TextTests
+	{
+		[Test]
+		public void ConfigValueWithOnlyAnOpeningQuoteTakesTheRest()
+		{
+			Assert.AreEqual("abc", new ibp41w("Name=\"abc").GetValue());
+			Assert.AreEqual("abc", new ibp41w("Name=\"abc\"").GetValue());
+		}
+
+		// Non-ASCII header text goes out as an encoded word; a charset that cannot encode it fails
+		// instead of looping.
+		[Test, Timeout(10000)]
+		public void HeaderEncoderEncodesNonAsciiText()
+		{
+			Assert.AreEqual("Subject: abc =?UTF-8?B?ZMOpZg==?=", new HeaderEncoder(false).EncodeHeader("Subject: ", "abc d\u00e9f", 70));
+			HeaderEncoder unknown = new HeaderEncoder(false);
+			unknown.SetCharset("no-such-charset");
+			Assert.Throws<ibp41gl>(() => unknown.EncodeHeader("Subject: ", "d\u00e9f a", 70));
+		}
+
+		// The little-endian fields of the authentication messages, up to the end of the buffer.
+		[Test]
+		public void LittleEndianValueFillsTheWholeRange()
+		{
+			byte[] buffer = new byte[4];
+			ibp41i.WriteLongLittleEndian(0x04030201L, buffer, 0, 4);
+			Assert.AreEqual(new byte[] { 1, 2, 3, 4 }, buffer);
+			Assert.AreEqual(0x04030201L, ibp41i.ReadLongLittleEndian(buffer, 0, 4));
+		}
+	}
+}
