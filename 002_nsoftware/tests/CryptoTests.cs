@@ -17,7 +17,7 @@ namespace nsoftware.Tests
 			{
 				RSAParameters key = rsa.ExportParameters(true);
 				byte[] hash = SHA1.Create().ComputeHash(new byte[] { 1, 2, 3 });
-				Assert.IsTrue(ibp41jc.VerifyHash(key, rsa.SignHash(hash, CryptoConfig.MapNameToOID("SHA1")), hash, "SHA1", false));
+				Assert.IsTrue(CryptoHelper.VerifyHash(key, rsa.SignHash(hash, CryptoConfig.MapNameToOID("SHA1")), hash, "SHA1", false));
 				byte[] block = new byte[key.Modulus.Length];
 				byte[] ripemd160Info = { 0x30, 0x21, 0x30, 0x09, 0x06, 0x05, 0x2b, 0x24, 0x03, 0x02, 0x01, 0x05, 0x00, 0x04, 0x14 };
 				block[1] = 1;
@@ -25,7 +25,7 @@ namespace nsoftware.Tests
 				ripemd160Info.CopyTo(block, block.Length - ripemd160Info.Length - hash.Length);
 				hash.CopyTo(block, block.Length - hash.Length);
 				byte[] signature = new ibp41fs(1, block).b(new ibp41fs(1, key.D), new ibp41fs(1, key.Modulus)).l();
-				Assert.IsFalse(ibp41jc.VerifyHash(key, signature, hash, "SHA1", false));
+				Assert.IsFalse(CryptoHelper.VerifyHash(key, signature, hash, "SHA1", false));
 			}
 		}
 
@@ -37,7 +37,7 @@ namespace nsoftware.Tests
 			{
 				RSAParameters key = rsa.ExportParameters(true);
 				byte[] secret = { 3, 1, 4, 1, 5, 9, 2, 6 };
-				Assert.AreEqual(secret, ibp41jc.Decrypt(key, ibp41jc.Encrypt(key, secret, true), false, false));
+				Assert.AreEqual(secret, CryptoHelper.Decrypt(key, CryptoHelper.Encrypt(key, secret, true), false, false));
 			}
 		}
 	}

@@ -21,7 +21,7 @@ namespace nsoftware.Tests
 			Assert.AreEqual("Subject: abc =?UTF-8?B?ZMOpZg==?=", new HeaderEncoder(false).EncodeHeader("Subject: ", "abc d\u00e9f", 70));
 			HeaderEncoder unknown = new HeaderEncoder(false);
 			unknown.SetCharset("no-such-charset");
-			Assert.Throws<ibp41gl>(() => unknown.EncodeHeader("Subject: ", "d\u00e9f a", 70));
+			Assert.Throws<LibraryException>(() => unknown.EncodeHeader("Subject: ", "d\u00e9f a", 70));
 		}
 
 		// The little-endian fields of the authentication messages, up to the end of the buffer.

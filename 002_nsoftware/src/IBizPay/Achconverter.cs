@@ -67,7 +67,7 @@ ComponentModel.Browsable(false)]
         obj.f("");
         obj.b("");
         obj.c(0);
-      } catch (ibp41gl) { }
+      } catch (LibraryException) { }
       // If we can use its managed license provider, do.
       if (ibp41d4.a())
       {
@@ -78,7 +78,7 @@ ComponentModel.Browsable(false)]
           // If HttpContext.Current is set, we are in an ASP.NET context, and Validate from 
           // a user thread will hang due to a lock that's held by Microsoft's CLR.
           // Use a workaround to grab a license that allows the provider to at least figure 
-          // out if we're in design-time or not, and throw ibp41gl if needed.
+          // out if we're in design-time or not, and throw LibraryException if needed.
           if (GetHttpContext() != null && LicenseManager.CurrentContext.UsageMode == LicenseUsageMode.Runtime)
           {
               lock (typeof(LicenseManager))
@@ -114,7 +114,7 @@ ComponentModel.Browsable(false)]
       }
       try {
         return obj.bj(configurationString);
-      }catch(ibp41gl ex) {
+      }catch(LibraryException ex) {
         throw new IBizPayAchconverterException(ex);
       }
     }
@@ -151,7 +151,7 @@ ComponentModel.Description("Information about the component. Click to visit the 
       }
       try {
         obj.m();
-      }catch(ibp41gl ex) {
+      }catch(LibraryException ex) {
         throw new IBizPayAchconverterException(ex);
       }
     }
@@ -162,7 +162,7 @@ ComponentModel.Description("Information about the component. Click to visit the 
       }
       try {
         obj.u();
-      }catch(ibp41gl ex) {
+      }catch(LibraryException ex) {
         throw new IBizPayAchconverterException(ex);
       }
     }
@@ -173,7 +173,7 @@ ComponentModel.Description("Information about the component. Click to visit the 
       }
       try {
         obj.x();
-      }catch(ibp41gl ex) {
+      }catch(LibraryException ex) {
         throw new IBizPayAchconverterException(ex);
       }
     }
@@ -184,7 +184,7 @@ ComponentModel.Description("Information about the component. Click to visit the 
       }
       try {
         obj.a(inputStream);
-      }catch(ibp41gl ex) {
+      }catch(LibraryException ex) {
         throw new IBizPayAchconverterException(ex);
       }
     }
@@ -195,7 +195,7 @@ ComponentModel.Description("Information about the component. Click to visit the 
       }
       try {
         obj.b(outputStream);
-      }catch(ibp41gl ex) {
+      }catch(LibraryException ex) {
         throw new IBizPayAchconverterException(ex);
       }
     }
@@ -231,12 +231,12 @@ ComponentModel.Description("Information about the component. Click to visit the 
               lock(this) {
                 System.IAsyncResult ar = invoker.BeginInvoke(OnError, new object[] {this, e});
                 while (!ar.IsCompleted)
-                  ibp41gj.a(this, 10);
+                  SystemHelper.a(this, 10);
                 invoker.EndInvoke(ar);
               }
             } else OnError(this, e);
           } catch (Exception ex) {
-		        ibp41gl iex = new ibp41gl(ex, -1, "External application error: " + ex.Message);
+		        LibraryException iex = new LibraryException(ex, -1, "External application error: " + ex.Message);
 		        obj.d(iex);
           }
 		  }
@@ -318,7 +318,7 @@ ComponentModel.Browsable(true)]
       set {
         try {
           obj.c(value);
-        } catch (ibp41gl ex) {
+        } catch (LibraryException ex) {
           throw new IBizPayAchconverterException(ex);
         }
       }
@@ -334,7 +334,7 @@ ComponentModel.Browsable(true)]
       set {
         try {
           obj.f(value);
-        } catch (ibp41gl ex) {
+        } catch (LibraryException ex) {
           throw new IBizPayAchconverterException(ex);
         }
       }
@@ -350,7 +350,7 @@ ComponentModel.Browsable(true)]
       set {
         try {
           obj.b(value);
-        } catch (ibp41gl ex) {
+        } catch (LibraryException ex) {
           throw new IBizPayAchconverterException(ex);
         }
       }
@@ -388,7 +388,7 @@ ComponentModel.Browsable(true)]
       set {
         try {
           obj.c((int) value);
-        } catch (ibp41gl ex) {
+        } catch (LibraryException ex) {
           throw new IBizPayAchconverterException(ex);
         }
       }

@@ -330,7 +330,7 @@ namespace nsoftware.IBizPay {
 		#region IEnumerable Members
 
 		IEnumerator IEnumerable.GetEnumerator() {
-			return new ibp41er(m_List.GetEnumerator(), new ibp41al(Wrap));
+			return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
 		}
 
 		#endregion

@@ -35,7 +35,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj = new ibp41km(certificateFile);
 			}
-			catch(ibp41gl ex) {
+			catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -47,7 +47,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj = new ibp41km(certificateData != null ? (byte[])certificateData.Clone() : null);
 			}
-			catch(ibp41gl ex) {
+			catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -68,7 +68,7 @@ namespace nsoftware.IBizPay {
 		try {
 			obj = new ibp41km((int)certStoreType, store != null ? (String)store : null, storePassword != null ? (String)storePassword : null, subject != null ? (String)subject : null);
 		}
-		catch(ibp41gl ex) {
+		catch(LibraryException ex) {
 			throw new IBizPayException(ex);
 		}
 	}
@@ -88,7 +88,7 @@ namespace nsoftware.IBizPay {
 		try {
 			obj = new ibp41km((int)certStoreType, store != null ? (String)store : null, storePassword != null ? (String)storePassword : null, encoded != null ? (byte[])encoded.Clone() : null);
 		}
-		catch(ibp41gl ex) {
+		catch(LibraryException ex) {
 			throw new IBizPayException(ex);
 		}
 	}
@@ -110,7 +110,7 @@ namespace nsoftware.IBizPay {
 		try {
 			obj = new ibp41km((int)certStoreType, storeBlob != null ? (byte[])storeBlob.Clone() : null, storePassword != null ? (String)storePassword : null, subject != null ? (String)subject : null);
 		}
-		catch(ibp41gl ex) {
+		catch(LibraryException ex) {
 			throw new IBizPayException(ex);
 		}
 	}
@@ -131,7 +131,7 @@ namespace nsoftware.IBizPay {
 		try {
 			obj = new ibp41km((int)certStoreType, storeBlob != null ? (byte[])storeBlob.Clone() : null, storePassword != null ? (String)storePassword : null, encoded != null ? (byte[])encoded.Clone() : null);
 		}
-		catch(ibp41gl ex) {
+		catch(LibraryException ex) {
 			throw new IBizPayException(ex);
 		}
 	}
@@ -162,7 +162,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a(value != null ? (byte[])value.Clone() : null);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -181,7 +181,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a(core.j2cs.ibp41h.a(value));
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -198,7 +198,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.a(encoded, offset, length);
 			}
-			catch(ibp41gl ex) {
+			catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -218,7 +218,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.g(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -265,7 +265,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.e(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -302,7 +302,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.b(value != null ? (byte[])value.Clone() : null);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -318,7 +318,7 @@ namespace nsoftware.IBizPay {
 				try {
                     obj.b(core.j2cs.ibp41h.a(value));
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -335,7 +335,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.b(store, offset, length);
 			}
-			catch(ibp41gl ex) {
+			catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -349,7 +349,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.d(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -365,7 +365,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.b((int)value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -380,7 +380,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.c(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -414,7 +414,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.b(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -430,7 +430,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -698,7 +698,7 @@ namespace nsoftware.IBizPay {
 		#region IEnumerable Members
 
 		IEnumerator IEnumerable.GetEnumerator() {
-			return new ibp41er(m_List.GetEnumerator(), new ibp41al(Wrap));
+			return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
 		}
 
 		#endregion

@@ -85,7 +85,7 @@ public sealed class EPBankList : ICloneable, IList<EPBank>, IList {
 		      m_List[index] = UnwrapHelper(value); }
 	}
 	IEnumerator IEnumerable.GetEnumerator() {
-		return new ibp41er(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();

@@ -73,7 +73,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.c(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -96,7 +96,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -124,7 +124,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a((int)value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -147,7 +147,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.d(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}
@@ -171,7 +171,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.b(value);
 				}
-				catch(ibp41gl ex) {
+				catch(LibraryException ex) {
 					throw new IBizPayException(ex);
 				}
 			}

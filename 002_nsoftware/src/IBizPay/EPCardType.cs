@@ -21,7 +21,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.a(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -34,7 +34,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.c((int)value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -47,7 +47,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.c(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -60,7 +60,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.b((int)value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -73,7 +73,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.a(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -86,7 +86,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.d(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -99,7 +99,7 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.b(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -190,7 +190,7 @@ public sealed class EPCardTypeList : ICloneable, IList<EPCardType>, IList {
 		      m_List[index] = UnwrapHelper(value); }
 	}
 	IEnumerator IEnumerable.GetEnumerator() {
-		return new ibp41er(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();

@@ -19,7 +19,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.k(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -32,7 +32,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.n(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -45,7 +45,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.b(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -58,7 +58,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.d(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -71,7 +71,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.g(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -84,7 +84,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.c(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -97,7 +97,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.m(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -110,7 +110,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.a(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -123,7 +123,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.l(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -136,7 +136,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.i(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -149,7 +149,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.e(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -162,7 +162,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.h(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -175,7 +175,7 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 		set {
 			try {
 				obj.j(value);
-			} catch(ibp41gl ex) {
+			} catch(LibraryException ex) {
 				throw new IBizPayException(ex);
 			}
 		}
@@ -266,7 +266,7 @@ public sealed class EPCustomerList : ICloneable, IList<EPCustomer>, IList {
 		      m_List[index] = UnwrapHelper(value); }
 	}
 	IEnumerator IEnumerable.GetEnumerator() {
-		return new ibp41er(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();

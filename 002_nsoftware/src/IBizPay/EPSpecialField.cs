@@ -30,7 +30,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.b(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -44,7 +44,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.a(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }

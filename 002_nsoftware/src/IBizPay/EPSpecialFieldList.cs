@@ -130,7 +130,7 @@ namespace nsoftware.IBizPay{
         }
                 
         IEnumerator IEnumerable.GetEnumerator() {
-          return new nsoftware.core.ibp41er(m_List.GetEnumerator(), new nsoftware.core.ibp41al(Wrap));
+          return new nsoftware.core.MappingEnumerator(m_List.GetEnumerator(), new nsoftware.core.ibp41al(Wrap));
         }
         
         public object Clone() {

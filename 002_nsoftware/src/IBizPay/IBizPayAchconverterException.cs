@@ -13,7 +13,7 @@ namespace nsoftware.IBizPay{
     override public void GetObjectData (SerializationInfo info, StreamingContext context) {
         base.GetObjectData(info, context);
     }
-    internal IBizPayAchconverterException(nsoftware.core.ibp41gl e) : base(e) {}
+    internal IBizPayAchconverterException(nsoftware.core.LibraryException e) : base(e) {}
   }
 
 }

@@ -19,7 +19,7 @@ namespace nsoftware.IBizPay {
     public override void GetObjectData(SerializationInfo info, StreamingContext context) {
       base.GetObjectData(info, context);
     }
-    internal IBizPayCardvalidatorException(ibp41gl e) : base(e) { }
+    internal IBizPayCardvalidatorException(LibraryException e) : base(e) { }
   }
 
 }

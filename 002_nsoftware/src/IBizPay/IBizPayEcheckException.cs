@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.Serialization;
 using nsoftware.core;
-using CoreException = nsoftware.core.ibp41gl;
+using CoreException = nsoftware.core.LibraryException;
 
 namespace nsoftware.IBizPay {
     /// <summary>

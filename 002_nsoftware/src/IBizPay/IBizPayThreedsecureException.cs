@@ -19,7 +19,7 @@ namespace nsoftware.IBizPay {
     public override void GetObjectData(SerializationInfo info, StreamingContext context) {
       base.GetObjectData(info, context);
     }
-    internal IBizPayThreedsecureException(ibp41gl e) : base(e) { }
+    internal IBizPayThreedsecureException(LibraryException e) : base(e) { }
   }
 
 }

@@ -25,7 +25,7 @@ namespace nsoftware.IBizPay{
 			base.GetObjectData(info, context);
 		}
 
-		internal IBizPayIchargeException(ibp41gl e) : base (e) { }
+		internal IBizPayIchargeException(LibraryException e) : base (e) { }
 
 	}
 
@@ -115,7 +115,7 @@ namespace nsoftware.IBizPay{
 				obj.o("");
 				obj.i("");
 				obj.j("");
-			} catch (ibp41gl e) { }
+			} catch (LibraryException e) { }
 
 			if (ibp41d4.a()) {
 				rtk_pass = true;
@@ -248,13 +248,13 @@ namespace nsoftware.IBizPay{
 					if (invoker != null && invoker.InvokeRequired) {
 						lock (this) {
 							IAsyncResult ar = invoker.BeginInvoke(errorHandler, new object[] {this, e});
-							while (!ar.IsCompleted) ibp41gj.a(this, 10);
+							while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					} else
 						this.errorHandler(this, e);
 				} catch (Exception fke) {
-					ibp41gl iex = new ibp41gl(fke, -1, "External application error: " + fke.Message);
+					LibraryException iex = new LibraryException(fke, -1, "External application error: " + fke.Message);
 					((ibp41d4)obj).d(iex);
 				}
 			}
@@ -272,13 +272,13 @@ namespace nsoftware.IBizPay{
 					if (invoker != null && invoker.InvokeRequired) {
 						lock (this) {
 							IAsyncResult ar = invoker.BeginInvoke(sslServerAuthenticationHandler, new object[] {this, e});
-							while (!ar.IsCompleted) ibp41gj.a(this, 10);
+							while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					} else
 						this.sslServerAuthenticationHandler(this, e);
 				} catch (Exception fke) {
-					ibp41gl iex = new ibp41gl(fke, -1, "External application error: " + fke.Message);
+					LibraryException iex = new LibraryException(fke, -1, "External application error: " + fke.Message);
 					if (errorHandler != null) {
 						IchargeErrorEventArgs ex = new IchargeErrorEventArgs();
 						ex._ErrorCode = iex.b();
@@ -299,13 +299,13 @@ namespace nsoftware.IBizPay{
 					if (invoker != null && invoker.InvokeRequired) {
 						lock (this) {
 							IAsyncResult ar = invoker.BeginInvoke(sslStatusHandler, new object[] {this, e});
-							while (!ar.IsCompleted) ibp41gj.a(this, 10);
+							while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					} else
 						this.sslStatusHandler(this, e);
 				} catch (Exception fke) {
-					ibp41gl iex = new ibp41gl(fke, -1, "External application error: " + fke.Message);
+					LibraryException iex = new LibraryException(fke, -1, "External application error: " + fke.Message);
 					if (errorHandler != null) {
 						IchargeErrorEventArgs ex = new IchargeErrorEventArgs();
 						ex._ErrorCode = iex.b();
@@ -335,7 +335,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.a((value != null) ? value.Unwrap() : null);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -360,7 +360,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.a((value != null) ? value.Unwrap() : null);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -385,7 +385,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.a((value != null) ? value.Unwrap() : null);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -438,7 +438,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.a((value != null) ? value.Unwrap() : null);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -464,7 +464,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.aw((value != null) ? value.Unwrap() : null);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -505,7 +505,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.f(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -521,7 +521,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.g((int)value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -537,7 +537,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.q(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -553,7 +553,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.n(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -569,7 +569,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.g(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -585,7 +585,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.m(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -601,7 +601,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.a(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -617,7 +617,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.a7(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -633,7 +633,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.o(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -649,7 +649,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.i(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -665,7 +665,7 @@ namespace nsoftware.IBizPay{
 			set {
 				try {
 					obj.j(value);
-				} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+				} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 			}
 		}
 
@@ -677,7 +677,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.d(name, val);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void AuthOnly() {
@@ -688,7 +688,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.p();
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void AVSOnly() {
@@ -699,7 +699,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.u();
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void Capture(string transactionId, string captureAmount) {
@@ -710,7 +710,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.b(transactionId, captureAmount);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public string Config(string configurationString) {
@@ -721,7 +721,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				return obj.bj(configurationString);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void Credit(string transactionId, string creditAmount) {
@@ -732,7 +732,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.c(transactionId, creditAmount);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void Force(string voiceAuthCode) {
@@ -743,7 +743,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.p(voiceAuthCode);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public string GetResponseVar(string name) {
@@ -754,7 +754,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				return obj.r(name);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void Interrupt() {
@@ -765,7 +765,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.ar();
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void Reset() {
@@ -776,7 +776,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.ae();
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void ResetSpecialFields() {
@@ -787,7 +787,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.r();
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void Sale() {
@@ -798,7 +798,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.ag();
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 		public void VoidTransaction(string transactionId) {
@@ -809,7 +809,7 @@ namespace nsoftware.IBizPay{
 
 			try {
 				obj.e(transactionId);
-			} catch (ibp41gl e) { throw new IBizPayIchargeException(e); }
+			} catch (LibraryException e) { throw new IBizPayIchargeException(e); }
 		}
 
 	}

@@ -33,7 +33,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.c((int)value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -47,7 +47,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.a(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -61,7 +61,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.b(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -75,7 +75,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.b(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -89,7 +89,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.a(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -103,7 +103,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.a((int)value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }
@@ -117,7 +117,7 @@ namespace nsoftware.IBizPay{
       try {
         obj.d(value);
       }
-      catch (nsoftware.core.ibp41gl exc) {
+      catch (nsoftware.core.LibraryException exc) {
         throw new IBizPayException(exc);
       }
     }

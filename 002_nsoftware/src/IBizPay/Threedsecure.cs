@@ -68,7 +68,7 @@ namespace nsoftware.IBizPay {
 				obj.v("");
 				obj.p("");
 			}
-			catch(nsoftware.core.ibp41gl) {}
+			catch(nsoftware.core.LibraryException) {}
 
 		#region Design-Time execution
 			if (ibp41d4.a())
@@ -209,7 +209,7 @@ namespace nsoftware.IBizPay {
 						lock (this) {
 							IAsyncResult ar;
 							ar = invoker.BeginInvoke(OnCardRange, new object[] {this, e});
-						    while (!ar.IsCompleted) ibp41gj.a(this, 10);
+						    while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					}
@@ -217,7 +217,7 @@ namespace nsoftware.IBizPay {
 						OnCardRange(this, e);
 				}
 				catch (Exception ex) {
-					nsoftware.core.ibp41gl _ex = new nsoftware.core.ibp41gl(ex, -1, "External application error: " + ex.Message);
+					nsoftware.core.LibraryException _ex = new nsoftware.core.LibraryException(ex, -1, "External application error: " + ex.Message);
 					if (OnError != null) {
 						ThreedsecureErrorEventArgs err = new ThreedsecureErrorEventArgs();
 						err._ErrorCode = _ex.b();
@@ -240,7 +240,7 @@ namespace nsoftware.IBizPay {
 						lock (this) {
 							IAsyncResult ar;
 							ar = invoker.BeginInvoke(OnDataPacketIn, new object[] {this, e});
-						    while (!ar.IsCompleted) ibp41gj.a(this, 10);
+						    while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					}
@@ -248,7 +248,7 @@ namespace nsoftware.IBizPay {
 						OnDataPacketIn(this, e);
 				}
 				catch (Exception ex) {
-					nsoftware.core.ibp41gl _ex = new nsoftware.core.ibp41gl(ex, -1, "External application error: " + ex.Message);
+					nsoftware.core.LibraryException _ex = new nsoftware.core.LibraryException(ex, -1, "External application error: " + ex.Message);
 					if (OnError != null) {
 						ThreedsecureErrorEventArgs err = new ThreedsecureErrorEventArgs();
 						err._ErrorCode = _ex.b();
@@ -271,7 +271,7 @@ namespace nsoftware.IBizPay {
 						lock (this) {
 							IAsyncResult ar;
 							ar = invoker.BeginInvoke(OnDataPacketOut, new object[] {this, e});
-						    while (!ar.IsCompleted) ibp41gj.a(this, 10);
+						    while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					}
@@ -279,7 +279,7 @@ namespace nsoftware.IBizPay {
 						OnDataPacketOut(this, e);
 				}
 				catch (Exception ex) {
-					nsoftware.core.ibp41gl _ex = new nsoftware.core.ibp41gl(ex, -1, "External application error: " + ex.Message);
+					nsoftware.core.LibraryException _ex = new nsoftware.core.LibraryException(ex, -1, "External application error: " + ex.Message);
 					if (OnError != null) {
 						ThreedsecureErrorEventArgs err = new ThreedsecureErrorEventArgs();
 						err._ErrorCode = _ex.b();
@@ -303,7 +303,7 @@ namespace nsoftware.IBizPay {
 						lock (this) {
 							IAsyncResult ar;
 							ar = invoker.BeginInvoke(OnError, new object[] {this, e});
-						    while (!ar.IsCompleted) ibp41gj.a(this, 10);
+						    while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					}
@@ -311,7 +311,7 @@ namespace nsoftware.IBizPay {
 						OnError(this, e);
 				}
 				catch (Exception ex) {
-					nsoftware.core.ibp41gl _ex = new nsoftware.core.ibp41gl(ex, -1, "External application error: " + ex.Message);
+					nsoftware.core.LibraryException _ex = new nsoftware.core.LibraryException(ex, -1, "External application error: " + ex.Message);
 					((nsoftware.core.ibp41d4)obj).d(_ex);
 				}
 			}
@@ -338,7 +338,7 @@ namespace nsoftware.IBizPay {
 						lock (this) {
 							IAsyncResult ar;
 							ar = invoker.BeginInvoke(OnSSLServerAuthentication, new object[] {this, e});
-						    while (!ar.IsCompleted) ibp41gj.a(this, 10);
+						    while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					}
@@ -346,7 +346,7 @@ namespace nsoftware.IBizPay {
 						OnSSLServerAuthentication(this, e);
 				}
 				catch (Exception ex) {
-					nsoftware.core.ibp41gl _ex = new nsoftware.core.ibp41gl(ex, -1, "External application error: " + ex.Message);
+					nsoftware.core.LibraryException _ex = new nsoftware.core.LibraryException(ex, -1, "External application error: " + ex.Message);
 					if (OnError != null) {
 						ThreedsecureErrorEventArgs err = new ThreedsecureErrorEventArgs();
 						err._ErrorCode = _ex.b();
@@ -370,7 +370,7 @@ namespace nsoftware.IBizPay {
 						lock (this) {
 							IAsyncResult ar;
 							ar = invoker.BeginInvoke(OnSSLStatus, new object[] {this, e});
-						    while (!ar.IsCompleted) ibp41gj.a(this, 10);
+						    while (!ar.IsCompleted) SystemHelper.a(this, 10);
 							invoker.EndInvoke(ar);
 						}
 					}
@@ -378,7 +378,7 @@ namespace nsoftware.IBizPay {
 						OnSSLStatus(this, e);
 				}
 				catch (Exception ex) {
-					nsoftware.core.ibp41gl _ex = new nsoftware.core.ibp41gl(ex, -1, "External application error: " + ex.Message);
+					nsoftware.core.LibraryException _ex = new nsoftware.core.LibraryException(ex, -1, "External application error: " + ex.Message);
 					if (OnError != null) {
 						ThreedsecureErrorEventArgs err = new ThreedsecureErrorEventArgs();
 						err._ErrorCode = _ex.b();
@@ -414,7 +414,7 @@ namespace nsoftware.IBizPay {
 				try {
 					((nsoftware.core.ibp41hu) obj).a(value != null ? (ibp41h1)value.Unwrap() : null);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -438,7 +438,7 @@ namespace nsoftware.IBizPay {
 				try {
 					((nsoftware.core.ibp41gf) obj).a(value != null ? (ibp41km)value.Unwrap() : null);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -462,7 +462,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.aw(value != null ? (ibp41km)value.Unwrap() : null);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -562,7 +562,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.ar(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -600,7 +600,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.o(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -618,7 +618,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.u(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -636,7 +636,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.ae(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -664,7 +664,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.@as(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -682,7 +682,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.an(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -700,7 +700,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.aa(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -718,7 +718,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.am(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -736,7 +736,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.w(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -764,7 +764,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.e(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -782,7 +782,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.z(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -810,7 +810,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.av(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -828,7 +828,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.m(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -846,7 +846,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.h(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -864,7 +864,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.x(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -882,7 +882,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.t(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -900,7 +900,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.s(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -918,7 +918,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.l(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -936,7 +936,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.f(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -954,7 +954,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.ai(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -972,7 +972,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.k(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -990,7 +990,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.y(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1008,7 +1008,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.ao(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1036,7 +1036,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a(value != null ? (byte[]) value.Clone() : null);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1054,7 +1054,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a(nsoftware.core.j2cs.ibp41h.a(value));
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1065,7 +1065,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.a(ibp41i.h(value, offset, length));
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1082,7 +1082,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.ak(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1100,7 +1100,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.a7(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1118,7 +1118,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.q(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1136,7 +1136,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.au(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1154,7 +1154,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.n(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1172,7 +1172,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.v(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1190,7 +1190,7 @@ namespace nsoftware.IBizPay {
 				try {
 					obj.p(value);
 				}
-				catch (ibp41gl e) {
+				catch (LibraryException e) {
 					throw new IBizPayThreedsecureException(e);
 				}
 			}
@@ -1219,7 +1219,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.d(responseData);
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1235,7 +1235,7 @@ namespace nsoftware.IBizPay {
 			try {
 				return obj.bj(configurationString);
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1251,7 +1251,7 @@ namespace nsoftware.IBizPay {
 			try {
 				return obj.k();
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1267,7 +1267,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.a8();
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1283,7 +1283,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.aj();
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1299,7 +1299,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.bb();
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}
@@ -1315,7 +1315,7 @@ namespace nsoftware.IBizPay {
 			try {
 				obj.bf();
 			}
-			catch (ibp41gl e) {
+			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);
 			}
 		}

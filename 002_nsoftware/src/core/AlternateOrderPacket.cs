@@ -1,16 +1,16 @@
 namespace nsoftware.core
 {
     // Packet that reads and writes integers with the alternate byte order.
-    internal class ibp41lo : ibp41iy {
+    internal class AlternateOrderPacket : Packet {
         // Constructors...
-        internal ibp41lo() : base() {
+        internal AlternateOrderPacket() : base() {
 
         }
         // Creates a packet from a copy of part of an existing array.
-        internal ibp41lo(byte[] source, int offset, int count) : this() {
+        internal AlternateOrderPacket(byte[] source, int offset, int count) : this() {
             SetData(source, offset, count);
         }
-        internal ibp41lo(byte[] source) : this(source, 0, source.Length) {
+        internal AlternateOrderPacket(byte[] source) : this(source, 0, source.Length) {
         }
 
         // Protected...

@@ -15,7 +15,7 @@ internal class AttributeSet : ibp41g2 {
 
 		int i = 0;
 		for (; i < attributes.c(); i++) {
-			if (!(attributes.d(i) is Pkcs9Attribute)) throw new ibp41gl(222, "Type validation error in SetOfAttributeValues.");
+			if (!(attributes.d(i) is Pkcs9Attribute)) throw new LibraryException(222, "Type validation error in SetOfAttributeValues.");
 			((Pkcs9Attribute) attributes.d(i)).dv(content);
 		}
 

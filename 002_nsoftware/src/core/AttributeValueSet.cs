@@ -15,7 +15,7 @@ internal class AttributeValueSet : ibp41g2 {
 
 		int i = 0;
 		for (; i < values.c(); i++) {
-			if (!(values.d(i) is ibp41g2)) throw new ibp41gl(222, "Type validation error in SetOfAttributeValues.");
+			if (!(values.d(i) is ibp41g2)) throw new LibraryException(222, "Type validation error in SetOfAttributeValues.");
 			((ibp41g2) values.d(i)).dv(content);
 		}
 

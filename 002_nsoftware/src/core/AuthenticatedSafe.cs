@@ -21,7 +21,7 @@ internal class AuthenticatedSafe : ibp41g2
 		while (index < contentInfos.c())
 		{			
 			if (!(contentInfos.d(index) is ContentInfo))
-				throw new ibp41gl(222, "Type validation error in ContentInfos.");
+				throw new LibraryException(222, "Type validation error in ContentInfos.");
 			
 			((ContentInfo)contentInfos.d(index)).dv(body);
 			

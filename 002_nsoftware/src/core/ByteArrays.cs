@@ -2,7 +2,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-	internal class ibp41lm
+	internal class ByteArrays
 	{
 		public static bool a(byte[] first, byte[] second) { return AreEqual(first, second); }
 

@@ -1,5 +1,3 @@
-using ByteBuffer = nsoftware.core.ibp41hy;
-
 namespace nsoftware.core {
 	using System;
 	using System.Text;
@@ -7,14 +5,14 @@ namespace nsoftware.core {
 	using Microsoft.Win32;
 	
 	
-	internal class ibp41hy {
+	internal class ByteBuffer {
 		private byte[] buffer;
 		private int length;
 		private int fixedSize;
 		private String encoding = Encoding.Default.WebName;
 		private bool collectGarbage = false;
 
-		internal ibp41hy() : base() {
+		internal ByteBuffer() : base() {
 			buffer = new byte[256];
 			fixedSize = -1;
 		}

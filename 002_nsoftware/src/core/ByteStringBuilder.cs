@@ -5,10 +5,10 @@ namespace nsoftware.core
 	internal class ByteStringBuilder
 	{
 
-		private ibp41hy buffer;
+		private ByteBuffer buffer;
 		public ByteStringBuilder()
 		{
-			buffer = new ibp41hy();
+			buffer = new ByteBuffer();
 		}
 
 		public int Append(string value)

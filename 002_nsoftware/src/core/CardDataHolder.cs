@@ -3,7 +3,7 @@ using System.Web;
 
 
 namespace nsoftware.core {
-internal class CardDataHolder : ibp41hm { 
+internal class CardDataHolder : TimedComponent { 
 	private ibp41fu owner;
 	private ibp41g8 card = new ibp41g8();
 	
@@ -15,7 +15,7 @@ internal class CardDataHolder : ibp41hm {
 
 		try {
 		   Reset();
-		} catch (ibp41gl) {}
+		} catch (LibraryException) {}
 	}
 	
 	public void Reset() { card.i(); }

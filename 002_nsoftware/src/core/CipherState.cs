@@ -1,8 +1,8 @@
 using nsoftware.Sys.Internal.Public;
 
 namespace nsoftware.core {
-    class ibp41fo {        
-        public ibp41cf cipher;
+    class CipherState {        
+        public CipherSuite cipher;
 
         private int kind = 0;
         private bool active = false;
@@ -10,10 +10,10 @@ namespace nsoftware.core {
 
 
         public void CreateCipher(int type) {
-            cipher = ibp41cf.a(type);
+            cipher = CipherSuite.a(type);
         }
 
-        public void CopyCipher(ibp41cf source) {
+        public void CopyCipher(CipherSuite source) {
             cipher = source.q();
         }
 
@@ -53,8 +53,8 @@ namespace nsoftware.core {
             cipher.a(key, iv);
         }
             // Names the TLS engine and the handshake parameters use.
-        public ibp41cf abf { get { return cipher; } set { cipher = value; } }
-        public void a(ibp41cf value) { cipher = value; }
+        public CipherSuite abf { get { return cipher; } set { cipher = value; } }
+        public void a(CipherSuite value) { cipher = value; }
         public void b(int type) { CreateCipher(type); }
         public void a(int value) { SetKind(value); }
         public int d() { return GetKind(); }

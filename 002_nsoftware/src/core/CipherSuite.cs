@@ -5,7 +5,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
-internal class ibp41cf
+internal class CipherSuite
 {
   private string name;
   private int code;
@@ -21,12 +21,12 @@ internal class ibp41cf
   private static System.Collections.Hashtable suitesByCode = new System.Collections.Hashtable
 (      );
   private static ibp41d suiteList = new ibp41d();
-  public ibp41cf(string name, int code, int keyExchange, int macAlgorithm, string cipherName, int keyBits) : 
+  public CipherSuite(string name, int code, int keyExchange, int macAlgorithm, string cipherName, int keyBits) : 
          this(name, code, keyExchange, macAlgorithm, cipherName, keyBits, true)
   {
   }
   
-  public ibp41cf(string name, int code, int keyExchange, int macAlgorithm, string cipherName, int 
+  public CipherSuite(string name, int code, int keyExchange, int macAlgorithm, string cipherName, int 
 keyBits, bool register)
   {
     this.name = name;
@@ -37,7 +37,7 @@ keyBits, bool register)
     keySize = keyBits / 8;
     if (register)
     {
-      ibp41gj.a(suitesByCode, code, this);
+      SystemHelper.a(suitesByCode, code, this);
       if ((code & 0x00ff0000) == 0)
         suiteList.Add(this);
     }
@@ -59,8 +59,8 @@ keyBits, bool register)
       throw new CryptographicException("Cipher Algorithm '" + cipherName + "' not " + 
 "supported");
     }
-    ibp41jc.a(cipher, CipherMode.CBC);
-    ibp41jc.a(cipher, PaddingMode.None);
+    CryptoHelper.a(cipher, CipherMode.CBC);
+    CryptoHelper.a(cipher, PaddingMode.None);
     hmac = CreateHmac();
   }
   
@@ -71,7 +71,7 @@ keyBits, bool register)
   
   public int GetMacSize()
   {
-    return ibp41jc.b(hmac) / 8;
+    return CryptoHelper.b(hmac) / 8;
   }
   
   public int GetBlockSizeBits()
@@ -134,13 +134,13 @@ keyBits, bool register)
   
   public void SetCipherKeys(byte[] key, byte[] iv)
   {
-    ibp41jc.b(cipher, iv);
-    ibp41jc.a(cipher, key);
+    CryptoHelper.b(cipher, iv);
+    CryptoHelper.a(cipher, key);
   }
   
   public void SetMacSecret(byte[] secret)
   {
-    ibp41jc.a(hmac, secret);
+    CryptoHelper.a(hmac, secret);
     macSecret = secret;
   }
   
@@ -258,7 +258,7 @@ keyBits, bool register)
       suites = new ibp41d();
       for (int i = 0; i < names.Length; i++)
       {
-        ibp41cf suite = FindByName(names[i]);
+        CipherSuite suite = FindByName(names[i]);
         if (suite != null)
         {
           suites.Add(suite);
@@ -268,26 +268,26 @@ keyBits, bool register)
     int[] codes = new int[suites.c()];
     for (int i = 0; i < codes.Length; i++)
     {
-      codes[i] = ((ibp41cf)suites.d(i)).code;
+      codes[i] = ((CipherSuite)suites.d(i)).code;
     }
     return codes;
   }
   
-  public static ibp41cf FromCode(int code)
+  public static CipherSuite FromCode(int code)
   {
-    ibp41cf suite = (ibp41cf)ibp41gj.a(suitesByCode, code);
+    CipherSuite suite = (CipherSuite)SystemHelper.a(suitesByCode, code);
     if (suite != null)
       return suite.CreateInstance();
     return null;
   }
   
-  public static ibp41cf Select(int[] codes, ibp41km certificate, string allowed, bool excludeAnonymous)
+  public static CipherSuite Select(int[] codes, ibp41km certificate, string allowed, bool excludeAnonymous)
   {
     bool matchAll = allowed.IndexOf("*") >= 0;
     ibp41d candidates = new ibp41d();
     for (int i = 0; i < codes.Length; i++)
     {
-      ibp41cf suite = (ibp41cf)ibp41gj.a(suitesByCode, codes[i]);
+      CipherSuite suite = (CipherSuite)SystemHelper.a(suitesByCode, codes[i]);
       if (suite == null || (!matchAll && !suite.IsListedIn(allowed)))
       {
         continue;
@@ -309,7 +309,7 @@ keyBits, bool register)
       }
     }
     if (candidates.c() > 0)
-      return (ibp41cf)candidates.d(0);
+      return (CipherSuite)candidates.d(0);
     return null;
   }
   
@@ -318,9 +318,9 @@ keyBits, bool register)
     return name;
   }
   
-  public ibp41cf CreateInstance()
+  public CipherSuite CreateInstance()
   {
-    ibp41cf suite = new ibp41cf(name, code, keyExchange, macAlgorithm, cipherName, keySize * 8, false);
+    CipherSuite suite = new CipherSuite(name, code, keyExchange, macAlgorithm, cipherName, keySize * 8, false);
     suite.Initialize();
     return suite;
   }
@@ -340,11 +340,11 @@ switch (macAlgorithm)
     }
   }
   
-  private static ibp41cf FindByName(string suiteName)
+  private static CipherSuite FindByName(string suiteName)
   {
     for (int i = 0; i < suiteList.c(); i++)
     {
-      ibp41cf suite = (ibp41cf)suiteList.d(i);
+      CipherSuite suite = (CipherSuite)suiteList.d(i);
       if (suiteName.Equals(suite.name))
         return suite;
     }
@@ -366,55 +366,55 @@ switch (macAlgorithm)
 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 
 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 
 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c, 0x5c};
-  internal static ibp41cf RsaExportRc2Md5 = new ibp41cf
+  internal static CipherSuite RsaExportRc2Md5 = new CipherSuite
 (      "TLS_RSA_EXPORT_WITH_RC2_CBC_40_MD5", 6, 2, 1, "RC2", 40);
-  internal static ibp41cf RsaExportDes40Sha = new ibp41cf
+  internal static CipherSuite RsaExportDes40Sha = new CipherSuite
 (      "TLS_RSA_EXPORT_WITH_DES40_CBC_SHA", 8, 2, 2, "DES", 40);
-  internal static ibp41cf DhAnonExportDes40Sha = new ibp41cf
+  internal static CipherSuite DhAnonExportDes40Sha = new CipherSuite
 (      "TLS_DH_anon_EXPORT_WITH_DES40_CBC_SHA", 25, 10, 2, "DES", 40);
-  internal static ibp41cf DheDssExportDes40Sha = new ibp41cf
+  internal static CipherSuite DheDssExportDes40Sha = new CipherSuite
 (      "TLS_DHE_DSS_EXPORT_WITH_DES40_CBC_SHA", 17, 6, 2, "DES", 40);
-  internal static ibp41cf DheRsaExportDes40Sha = new ibp41cf
+  internal static CipherSuite DheRsaExportDes40Sha = new CipherSuite
 (      "TLS_DHE_RSA_EXPORT_WITH_DES40_CBC_SHA", 20, 8, 2, "DES", 40);
-  internal static ibp41cf RsaDesSha = new ibp41cf
+  internal static CipherSuite RsaDesSha = new CipherSuite
 (      "TLS_RSA_WITH_DES_CBC_SHA", 9, 1, 2, "DES", 64);
-  internal static ibp41cf Rsa3DesSha = new ibp41cf
+  internal static CipherSuite Rsa3DesSha = new CipherSuite
 (      "TLS_RSA_WITH_3DES_EDE_CBC_SHA", 10, 1, 2, "3DES", 192);
-  internal static ibp41cf RsaAes128Sha = new ibp41cf
+  internal static CipherSuite RsaAes128Sha = new CipherSuite
 (      "TLS_RSA_WITH_AES_128_CBC_SHA", 47, 1, 2, "AES", 128);
-  internal static ibp41cf RsaAes256Sha = new ibp41cf
+  internal static CipherSuite RsaAes256Sha = new CipherSuite
 (      "TLS_RSA_WITH_AES_256_CBC_SHA", 53, 1, 2, "AES", 256);
-  internal static ibp41cf DheRsaDesSha = new ibp41cf
+  internal static CipherSuite DheRsaDesSha = new CipherSuite
 (      "TLS_DHE_RSA_WITH_DES_CBC_SHA", 21, 7, 2, "DES", 64);
-  internal static ibp41cf DheRsa3DesSha = new ibp41cf
+  internal static CipherSuite DheRsa3DesSha = new CipherSuite
 (      "TLS_DHE_RSA_WITH_3DES_EDE_CBC_SHA", 22, 7, 2, "3DES", 192);
-  internal static ibp41cf DheRsaAes128Sha = new ibp41cf
+  internal static CipherSuite DheRsaAes128Sha = new CipherSuite
 (      "TLS_DHE_RSA_WITH_AES_128_CBC_SHA", 51, 7, 2, "AES", 128);
-  internal static ibp41cf DheRsaAes256Sha = new ibp41cf
+  internal static CipherSuite DheRsaAes256Sha = new CipherSuite
 (      "TLS_DHE_RSA_WITH_AES_256_CBC_SHA", 57, 7, 2, "AES", 256);
-  internal static ibp41cf DheDssDesSha = new ibp41cf
+  internal static CipherSuite DheDssDesSha = new CipherSuite
 (      "TLS_DHE_DSS_WITH_DES_CBC_SHA", 18, 5, 2, "DES", 64);
-  internal static ibp41cf DheDss3DesSha = new ibp41cf
+  internal static CipherSuite DheDss3DesSha = new CipherSuite
 (      "TLS_DHE_DSS_WITH_3DES_EDE_CBC_SHA", 19, 5, 2, "3DES", 192);
-  internal static ibp41cf DheDssAes128Sha = new ibp41cf
+  internal static CipherSuite DheDssAes128Sha = new CipherSuite
 (      "TLS_DHE_DSS_WITH_AES_128_CBC_SHA", 50, 5, 2, "AES", 128);
-  internal static ibp41cf DheDssAes256Sha = new ibp41cf
+  internal static CipherSuite DheDssAes256Sha = new CipherSuite
 (      "TLS_DHE_DSS_WITH_AES_256_CBC_SHA", 56, 5, 2, "AES", 256);
-  internal static ibp41cf DhAnonDesSha = new ibp41cf
+  internal static CipherSuite DhAnonDesSha = new CipherSuite
 (      "TLS_DH_ANON_WITH_DES_CBC_SHA", 26, 9, 2, "DES", 64);
-  internal static ibp41cf DhAnon3DesSha = new ibp41cf
+  internal static CipherSuite DhAnon3DesSha = new CipherSuite
 (      "TLS_DH_ANON_WITH_3DES_EDE_CBC_SHA", 27, 9, 2, "3DES", 192);
-  internal static ibp41cf DhAnonAes128Sha = new ibp41cf
+  internal static CipherSuite DhAnonAes128Sha = new CipherSuite
 (      "TLS_DH_ANON_WITH_AES_128_CBC_SHA", 52, 9, 2, "AES", 128);
-  internal static ibp41cf DhAnonAes256Sha = new ibp41cf
+  internal static CipherSuite DhAnonAes256Sha = new CipherSuite
 (      "TLS_DH_ANON_WITH_AES_256_CBC_SHA", 58, 9, 2, "AES", 256);
   // Names the TLS engine and the cipher states use.
   public static byte[] aae { get { return Pad1Md5; } }
   public static byte[] aaf { get { return Pad1Sha; } }
   public static byte[] aag { get { return Pad2Md5; } }
   public static byte[] aah { get { return Pad2Sha; } }
-  public static ibp41cf a(int code) { return FromCode(code); }
-  public static ibp41cf a(int[] codes, ibp41km certificate, string allowed, bool excludeAnonymous) { return Select(codes, certificate, allowed, excludeAnonymous); }
+  public static CipherSuite a(int code) { return FromCode(code); }
+  public static CipherSuite a(int[] codes, ibp41km certificate, string allowed, bool excludeAnonymous) { return Select(codes, certificate, allowed, excludeAnonymous); }
   public static int[] b(string list) { return GetCodes(list); }
   public void a(byte[] key, byte[] iv) { SetCipherKeys(key, iv); }
   public void c(byte[] secret) { SetMacSecret(secret); }
@@ -434,7 +434,7 @@ switch (macAlgorithm)
   public bool l() { return UsesRsaCertificate(); }
   public int m() { return GetMacSize(); }
   public string p() { return GetKeyExchangeName(); }
-  public ibp41cf q() { return CreateInstance(); }
+  public CipherSuite q() { return CreateInstance(); }
   public string r() { return GetCipherName(); }
   public int s() { return GetBlockSize(); }
 }

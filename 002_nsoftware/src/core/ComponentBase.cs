@@ -49,8 +49,8 @@ namespace nsoftware.core
 
         public bool flag = false;
         protected internal ibp41ft charsetSettings = new ibp41ft(false);
-        protected internal ibp41gl lastError = null;
-        protected internal ibp41gl deferredError = null;
+        protected internal LibraryException lastError = null;
+        protected internal LibraryException deferredError = null;
 
         protected internal bool disposed = false;
         protected internal object syncRoot = null;
@@ -65,7 +65,7 @@ namespace nsoftware.core
         }
         public void SetSyncRoot(object synchronizationObject) {
             if (synchronizationObject == null) {
-                throw new ibp41gl(202, "Synchronization object cannot be null.");
+                throw new LibraryException(202, "Synchronization object cannot be null.");
             }
 
             syncRoot = synchronizationObject;
@@ -120,7 +120,7 @@ namespace nsoftware.core
             if (error == null) {
                 lastError = null;
             } else if (lastError == null) {
-                lastError = error is ibp41gl ? (ibp41gl)error : new ibp41gl(error);
+                lastError = error is LibraryException ? (LibraryException)error : new LibraryException(error);
             }
         }
 
@@ -170,7 +170,7 @@ namespace nsoftware.core
                     return ComponentBase.Empty + GetCharsetMode();
                 }
             } else {
-                throw new ibp41gl(202, "Unknown config property name \"" + setting.GetName() + "\".");
+                throw new LibraryException(202, "Unknown config property name \"" + setting.GetName() + "\".");
             }
             return ComponentBase.Empty;
         }
@@ -179,7 +179,7 @@ namespace nsoftware.core
             return cw(new ibp41w(setting));
         }
 
-        public void ReportError(ibp41gl error) {
+        public void ReportError(LibraryException error) {
             if (error != null) {
                 bz(error.b(), error.a());
             } else {
@@ -232,7 +232,7 @@ namespace nsoftware.core
         }
 
         protected internal object x { get { return syncRoot; } set { syncRoot = value; } }
-        protected internal ibp41gl u { get { return lastError; } set { lastError = value; } }
+        protected internal LibraryException u { get { return lastError; } set { lastError = value; } }
         protected internal ibp41ft t { get { return charsetSettings; } }
 
         public void e(object synchronizationObject) {
@@ -248,7 +248,7 @@ namespace nsoftware.core
             ThrowPendingErrors();
         }
         // Fires the error event for an error that does not stop the work.
-        protected internal void g(ibp41gl error) {
+        protected internal void g(LibraryException error) {
             ReportError(error);
         }
         public string bj(string setting) {

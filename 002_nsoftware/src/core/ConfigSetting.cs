@@ -63,7 +63,7 @@ namespace nsoftware.core
                 return false;
             }
             else {
-                throw new ibp41gl(202, "Error parsing boolean value \"" + name + "\": [" + value + "]");
+                throw new LibraryException(202, "Error parsing boolean value \"" + name + "\": [" + value + "]");
             }
         }
         internal int GetIntValue() {
@@ -72,7 +72,7 @@ namespace nsoftware.core
                 return text.StartsWith("0x") || text.StartsWith("0X") ?
                     (int)ibp41i.c(ibp41i.a(text, 2)) : int.Parse(text);
             } catch (Exception) {
-                throw new ibp41gl(202, "Error parsing integer value \"" + name + "\": [" + text + "]");
+                throw new LibraryException(202, "Error parsing integer value \"" + name + "\": [" + text + "]");
             }
         }
         internal long GetLongValue() {
@@ -80,7 +80,7 @@ namespace nsoftware.core
                 return value.StartsWith("0x") || value.StartsWith("0X") ?
                     ibp41i.b(ibp41i.a(value, 2)) : long.Parse(value);
             } catch (Exception) {
-                throw new ibp41gl(202, "Error parsing long value \"" + name + "\": [" + value + "]");
+                throw new LibraryException(202, "Error parsing long value \"" + name + "\": [" + value + "]");
             }
         }
 

@@ -40,7 +40,7 @@ internal class ContentInfo : ibp41g2
 		contentType.dw(body);
 		content.a(!body.n());
 		
-		ibp41gl error = null;
+		LibraryException error = null;
 		bool condition = content.b();
 		if (!condition) {
 			body.z();
@@ -81,7 +81,7 @@ internal class ContentInfo : ibp41g2
 							}
 							else
 							{
-								error = new ibp41gl(224, "Unrecognized Content-Type object identifier " + contentType.a);
+								error = new LibraryException(224, "Unrecognized Content-Type object identifier " + contentType.a);
 							}
 						}
 					}

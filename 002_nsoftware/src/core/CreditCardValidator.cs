@@ -49,7 +49,7 @@ namespace nsoftware.core {
 					continue;
 
 				if ((ch < '0') || (ch > '9'))
-					throw new ibp41gl(703, "Invalid CardNumber format.");
+					throw new LibraryException(703, "Invalid CardNumber format.");
 
 				digits = digits + ch;
 			}
@@ -94,27 +94,27 @@ namespace nsoftware.core {
 			}
 
 			if (sum % 10 != 0)
-				throw new ibp41gl(504, "Luhn digit check failed.");
+				throw new LibraryException(504, "Luhn digit check failed.");
 		}
 		public static void CheckExpirationDate(int month, int year) {
 			if ((year >= 2000) && (year <= 2099))
 				year -= 2000;
 
 			if ((year < 0) || (year > 99))
-				throw new ibp41gl(505, "Card expiration year is invalid.");
+				throw new LibraryException(505, "Card expiration year is invalid.");
 
 			if ((month < 1) || (month > 12))
-				throw new ibp41gl(505, "Card expiration month is invalid.");
+				throw new LibraryException(505, "Card expiration month is invalid.");
 
 			DateTime now = DateTime.Now;
 			int currentMonth = now.Month;
 			int currentYear = now.Year % 100;
 
 			if (currentYear > year)
-				throw new ibp41gl(506, "Card Expired.");
+				throw new LibraryException(506, "Card Expired.");
 
 			if ((currentYear == year) && (month < currentMonth))
-				throw new ibp41gl(506, "Card Expired.");
+				throw new LibraryException(506, "Card Expired.");
 		}
 		public string GetCardNumber() {
 			return cardNumber;
@@ -158,13 +158,13 @@ namespace nsoftware.core {
 		}
 		public void SetExpMonth(int month) {
 			if ((month < 1) || (month > 12))
-				throw new ibp41gl(505, "Card expiration month is invalid.");
+				throw new LibraryException(505, "Card expiration month is invalid.");
 
 			expMonth = month;
 		}
 		public void SetExpYear(int year) {
 			if (((year < 0) || (year > 99)) && ((year < 2000) || (year > 2099)))
-				throw new ibp41gl(505, "Card expiration year is invalid.");
+				throw new LibraryException(505, "Card expiration year is invalid.");
 
 			expYear = year;
 		}
@@ -211,25 +211,25 @@ namespace nsoftware.core {
 			try {
 				dateCheckPassed = true;
 				CheckExpirationDate(GetExpMonth(), GetExpYear());
-			} catch (ibp41gl) {
+			} catch (LibraryException) {
 				dateCheckPassed = false;
 			}
 
 			try {
 				digitCheckPassed = true;
 				CheckLuhnDigit(cardNumber);
-			} catch (ibp41gl) {
+			} catch (LibraryException) {
 				digitCheckPassed = false;
 			}
 
 			if (!digitCheckPassed)
-				throw new ibp41gl(504, "Digit check failed.");
+				throw new LibraryException(504, "Digit check failed.");
 
 			if (!dateCheckPassed)
-				throw new ibp41gl(506, "Card is expired.");
+				throw new LibraryException(506, "Card is expired.");
 
 			if (cardType == 0)
-				throw new ibp41gl(704, "Unknown credit card type.");
+				throw new LibraryException(704, "Unknown credit card type.");
 		}
 		public void ParseTrackData() {
 			trackData = trackData.Trim();
@@ -255,10 +255,10 @@ namespace nsoftware.core {
 						SetExpYear(int.Parse(ibp41i.a(trackData, start, start + 2)));
 						SetExpMonth(int.Parse(ibp41i.a(trackData, start + 2, start + 4)));
 						trackType = 1;
-					} catch (ibp41gl) {
+					} catch (LibraryException) {
 						throw;
 					} catch (Exception) {
-						throw new ibp41gl(705, "Corrupt Track1 data.");
+						throw new LibraryException(705, "Corrupt Track1 data.");
 					}
 
 					break;
@@ -282,16 +282,16 @@ namespace nsoftware.core {
 						SetExpYear(int.Parse(ibp41i.a(trackData, start, start + 2)));
 						SetExpMonth(int.Parse(ibp41i.a(trackData, start + 2, start + 4)));
 						trackType = 2;
-					} catch (ibp41gl) {
+					} catch (LibraryException) {
 						throw;
 					} catch (Exception) {
-						throw new ibp41gl(705, "Corrupt Track2 data.");
+						throw new LibraryException(705, "Corrupt Track2 data.");
 					}
 
 					break;
 				}
 				default: {
-					throw new ibp41gl(705, "Unknown track data format.");
+					throw new LibraryException(705, "Unknown track data format.");
 				}
 			}
 		}

@@ -5,7 +5,7 @@ namespace nsoftware.core {
 	/// <summary>
 	///  A set of static helper methods wrapping common operations on the .NET cryptography classes.
 	/// </summary>
-	internal class ibp41jc {
+	internal class CryptoHelper {
 		#region Static Operator Methods
 
 		// Unsigned right-shift.
@@ -105,7 +105,7 @@ namespace nsoftware.core {
 				} else if (l_Type.Equals("md5sha1")) {
 					return new Md5Sha1();
 				} else {
-					throw new ibp41gl(202, "Hash algorithm \"" + A_0 + "\" is not supported.");
+					throw new LibraryException(202, "Hash algorithm \"" + A_0 + "\" is not supported.");
 				}
 			}
 		}

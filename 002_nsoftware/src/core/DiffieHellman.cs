@@ -2,7 +2,7 @@ using System;
 using System.Text;
 
 namespace nsoftware.core {
-    internal abstract class ibp41gr {
+    internal abstract class DiffieHellman {
 
         private int keyLength;
 
@@ -94,16 +94,16 @@ namespace nsoftware.core {
         }
 
 
-        public static ibp41gr CreateClient() {
+        public static DiffieHellman CreateClient() {
             
-            ibp41gr r = new ClientRole();
+            DiffieHellman r = new ClientRole();
             return r;
         }
 
 
-        public static ibp41gr CreateServer() {
+        public static DiffieHellman CreateServer() {
 
-            ibp41gr r = new ServerRole();
+            DiffieHellman r = new ServerRole();
             return r;
         }
 
@@ -118,13 +118,13 @@ namespace nsoftware.core {
         protected internal ibp41fs publicKeyB = null;
         protected internal ibp41fs unusedKey = null;
 
-        protected ibp41gr() { }
+        protected DiffieHellman() { }
 
 
         /////////////////////////////////////////////////////////////
         //  Derived classes
 
-        class ClientRole : ibp41gr {
+        class ClientRole : DiffieHellman {
 
 
             public override byte[] GetLocalPublicKey() { // get local public key
@@ -148,7 +148,7 @@ namespace nsoftware.core {
         }
 
 
-        class ServerRole : ibp41gr {
+        class ServerRole : DiffieHellman {
 
 
             public override byte[] GetLocalPublicKey(){ // get local public key
@@ -181,8 +181,8 @@ namespace nsoftware.core {
         public static String Prime2048Hex = "FFFFFFFFFFFFFFFFC90FDAA22168C234C4C6628B80DC1CD129024E088A67CC74020BBEA63B139B22514A08798E3404DDEF9519B3CD3A431B302B0A6DF25F14374FE1356D6D51C245E485B576625E7EC6F44C42E9A637ED6B0BFF5CB6F406B7EDEE386BFB5A899FA5AE9F24117C4B1FE649286651ECE45B3DC2007CB8A163BF0598DA48361C55D39A69163FA8FD24CF5F83655D23DCA3AD961C62F356208552BB9ED529077096966D670C354E4ABC9804F1746C08CA18217C32905E462E36CE3BE39E772C180E86039B2783A2EC07A28FB5C55DF06F4C52C9DE2BCBF6955817183995497CEA956AE515D2261898FA051015728E5A8AACAA68FFFFFFFFFFFFFFFF";
         public static String Prime512Hex = "ADFD5C434D5AD94D0A7A5C58678D02AE6B1FE7887373951C5AD5C061B28B673E9B61883E77E148D214F2ACB0F753FDE39B33419D82B073F3E7A04D341A269C5B";
             // Names the TLS engine and the handshake parameters use.
-        public static ibp41gr a() { return CreateServer(); }
-        public static ibp41gr b() { return CreateClient(); }
+        public static DiffieHellman a() { return CreateServer(); }
+        public static DiffieHellman b() { return CreateClient(); }
         public void a(bool useShortPrime) { SelectGroup(useShortPrime); }
         public void a(byte[] value) { SetPrime(value); }
         public void b(byte[] value) { SetGenerator(value); }

@@ -22,7 +22,7 @@ internal class DigestAlgorithmIdentifiers : ibp41g2
 		while (index < identifiers.c())
 		{			
 			if (!(identifiers.d(index) is DigestAlgorithmIdentifier))
-				throw new ibp41gl(222, "Type validation error in DigestAlgorithmIdentifiers.");
+				throw new LibraryException(222, "Type validation error in DigestAlgorithmIdentifiers.");
 			
 			((DigestAlgorithmIdentifier)identifiers.d(index)).dv(body);
 			

@@ -33,7 +33,7 @@ internal class ExtKeyUsage : ibp41g2
 		while (index < keyPurposes.c())
 		{			
 			if (!(keyPurposes.d(index) is ibp41dh))
-				throw new ibp41gl(222, "Type validation error in ExtKeyUsage.");
+				throw new LibraryException(222, "Type validation error in ExtKeyUsage.");
 			
 			((ibp41dh)keyPurposes.d(index)).dv(body);
 			

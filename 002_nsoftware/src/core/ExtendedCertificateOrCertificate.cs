@@ -19,7 +19,7 @@ internal class ExtendedCertificateOrCertificate : ibp41ji
 	public override void dv(ibp41de output)
 	{
 		if (certificate == null && extendedCertificate == null)
-			throw new ibp41gl(226, "None of the choices were specified in ExtendedCertificateOrCertificate.");
+			throw new LibraryException(226, "None of the choices were specified in ExtendedCertificateOrCertificate.");
 
 		if (certificate != null)
 		{
@@ -47,7 +47,7 @@ internal class ExtendedCertificateOrCertificate : ibp41ji
 		}
 		else
 		{
-			throw new ibp41gl(222, "Unrecognized ASN type found in ExtendedCertificateOrCertificate.");
+			throw new LibraryException(222, "Unrecognized ASN type found in ExtendedCertificateOrCertificate.");
 		}
 	}
 	// Field names as the callers use them (declaration order).

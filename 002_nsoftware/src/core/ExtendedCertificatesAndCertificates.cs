@@ -28,7 +28,7 @@ internal class ExtendedCertificatesAndCertificates : ibp41g2
 		while (index < certificates.c())
 		{			
 			if (!(certificates.d(index) is ibp41g2))
-				throw new ibp41gl(222, "Type validation error in ExtendedCertificatesAndCertificates.");
+				throw new LibraryException(222, "Type validation error in ExtendedCertificatesAndCertificates.");
 			
 			((ExtendedCertificateOrCertificate)certificates.d(index)).dv(body);
 			

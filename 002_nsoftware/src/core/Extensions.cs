@@ -19,7 +19,7 @@ internal class Extensions : ibp41g2
 		while (index < items.c())
 		{			
 			if (!(items.d(index) is Extension))
-				throw new ibp41gl(222, "Type validation error in Extensions.");
+				throw new LibraryException(222, "Type validation error in Extensions.");
 			
 			((Extension)items.d(index)).dv(body);
 			

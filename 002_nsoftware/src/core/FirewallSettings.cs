@@ -3,7 +3,7 @@ namespace nsoftware.core {
 	using System.Net;
 	using IBizPay;
 	
-	internal class ibp41ar : ibp41j0 {
+	internal class FirewallSettings : ibp41j0 {
 		private bool connected = false;
 		private String authorization = "";
 		private String host = "";
@@ -13,7 +13,7 @@ namespace nsoftware.core {
 		private String user = "";
 		private bool autoDetect = false;
 
-		public ibp41ar() {		
+		public FirewallSettings() {		
 		}
 		public String f() {
 			return authorization;
@@ -38,28 +38,28 @@ namespace nsoftware.core {
 		}
 		public void c(String value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall Authorization while connected.");
+				throw new LibraryException(211, "Cannot change Firewall Authorization while connected.");
 			authorization = (value != null ? value : ibp41x.c);
 		}
 		public void a(String value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall Host while connected.");
+				throw new LibraryException(211, "Cannot change Firewall Host while connected.");
 			host = (value != null ? value : ibp41x.c);
 		}
 		public void b(String value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall Password while connected.");
+				throw new LibraryException(211, "Cannot change Firewall Password while connected.");
 			password = (value != null ? value : ibp41x.c);
 			this.UpdateAuthorization();
 		}
 		public void a(int value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall Port while connected.");
+				throw new LibraryException(211, "Cannot change Firewall Port while connected.");
 			port = value;
 		}
 		public void b(int value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall Type while connected.");
+				throw new LibraryException(211, "Cannot change Firewall Type while connected.");
 			firewallType = value;
 			if (port == 0) {
 				port = (value == 1 ? 80 : 1080);
@@ -67,13 +67,13 @@ namespace nsoftware.core {
 		}
 		public void d(String value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall User while connected.");
+				throw new LibraryException(211, "Cannot change Firewall User while connected.");
 			user = (value != null ? value : ibp41x.c);
 			this.UpdateAuthorization();
 		}
 		public void b(bool value) {
 			if (connected)
-				throw new ibp41gl(211, "Cannot change Firewall AutoDetect while connected.");
+				throw new LibraryException(211, "Cannot change Firewall AutoDetect while connected.");
 			autoDetect = value;
 		}
 		private void UpdateAuthorization() {
@@ -85,7 +85,7 @@ namespace nsoftware.core {
 				t.a(ibp41i.f(user + ":" + password));
 				try {
 					t.e(2);
-				} catch (ibp41gl) {
+				} catch (LibraryException) {
 				}
 				authorization = ibp41i.a(t.m());
 			}

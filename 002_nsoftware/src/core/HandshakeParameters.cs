@@ -5,7 +5,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
-internal class ibp41ea
+internal class HandshakeParameters
 {
   public short Version;
   public short CipherSuiteCode;
@@ -19,12 +19,12 @@ internal class ibp41ea
   private static bool temporaryKeyCreated = false;
   private static RSAParameters temporaryKey;
   private RSAParameters rsaParameters;
-  public ibp41gr ExchangeKey;
+  public DiffieHellman ExchangeKey;
   public bool IsClient = true;
   public bool IsResumed = false;
   public ibp41d PeerCertificates = new ibp41d();
-  public ibp41fo ServerState = new ibp41fo();
-  public ibp41fo ClientState = new ibp41fo();
+  public CipherState ServerState = new CipherState();
+  public CipherState ClientState = new CipherState();
   public bool IsSsl3()
   {
     return Version == 768;
@@ -131,15 +131,15 @@ internal class ibp41ea
     {
       if (IsSsl3())
       {
-        return IsClient ? ibp41is.ClientSender : ibp41is.ServerSender;
+        return IsClient ? TlsUtil.ClientSender : TlsUtil.ServerSender;
       }
-      else return IsClient ? ibp41is.ClientFinishedLabel : ibp41is.ServerFinishedLabel;
+      else return IsClient ? TlsUtil.ClientFinishedLabel : TlsUtil.ServerFinishedLabel;
     }
     if (IsSsl3())
     {
-      return IsClient ? ibp41is.ServerSender : ibp41is.ClientSender;
+      return IsClient ? TlsUtil.ServerSender : TlsUtil.ClientSender;
     }
-    else return IsClient ? ibp41is.ServerFinishedLabel : ibp41is.ClientFinishedLabel;
+    else return IsClient ? TlsUtil.ServerFinishedLabel : TlsUtil.ClientFinishedLabel;
   }
   
   public ibp41gd CreateSessionInfo()
@@ -147,7 +147,7 @@ internal class ibp41ea
     return new ibp41gd(ClientRandom, ServerRandom);
   }
   
-  public void CopyFrom(ibp41ea other)
+  public void CopyFrom(HandshakeParameters other)
   {
     SessionId = other.SessionId;
     CipherSuiteCode = other.CipherSuiteCode;
@@ -192,8 +192,8 @@ internal class ibp41ea
       {
         if (!temporaryKeyCreated)
         {
-          RSA rsa = (RSA)ibp41jc.a("RSA", ibp41d4.r);
-          ibp41jc.a(rsa, 512);
+          RSA rsa = (RSA)CryptoHelper.a("RSA", ibp41d4.r);
+          CryptoHelper.a(rsa, 512);
           temporaryKey = rsa.ExportParameters(true);
           temporaryKeyCreated = true;
         }
@@ -207,7 +207,7 @@ internal class ibp41ea
     byte[] labelAndSeed = seed;
     if (label.Length > 0)
     {
-      labelAndSeed = ibp41is.Concat(ibp41i.e(label), seed);
+      labelAndSeed = TlsUtil.Concat(ibp41i.e(label), seed);
     }
     if (IsSsl3())
     {
@@ -215,7 +215,7 @@ internal class ibp41ea
     }
     else if (IsTls12())
     {
-      throw new ibp41gl(278, "TLS 1.2 Not supported yet");
+      throw new LibraryException(278, "TLS 1.2 Not supported yet");
     }
     return TlsPrf
 (secret, labelAndSeed, length);
@@ -261,11 +261,11 @@ internal class ibp41ea
       sha1.TransformBlock(prefix, 0, prefixLength, prefix, 0);
       sha1.TransformBlock(secret, 0, secret.Length, secret, 0);
       sha1.TransformFinalBlock(seed, 0, seed.Length);
-      byte[] inner = ibp41jc.a(sha1);
+      byte[] inner = CryptoHelper.a(sha1);
       md5.Initialize();
       md5.TransformBlock(secret, 0, secret.Length, secret, 0);
       md5.TransformFinalBlock(inner, 0, inner.Length);
-      byte[] block = ibp41jc.a(md5);
+      byte[] block = CryptoHelper.a(md5);
       ibp41o.a(block, 0, result, offset, block.Length);
       remaining -= block.Length;
       offset += block.Length;
@@ -298,13 +298,13 @@ internal class ibp41ea
     return result;
   }
   
-  public void WriteEncryptedPreMaster(byte[] preMaster, ibp41iy writer)
+  public void WriteEncryptedPreMaster(byte[] preMaster, Packet writer)
   {
     ibp41km certificate = GetPeerCertificate();
     byte[] encrypted = null;
     if (certificate.t() == 1)
     {
-      encrypted = ibp41jc.a(GetRsaPublicKey(certificate), preMaster, ibp41d4.r);
+      encrypted = CryptoHelper.a(GetRsaPublicKey(certificate), preMaster, ibp41d4.r);
       int length = encrypted.Length;
       if ((encrypted.Length & 1) != 0)
         length -= 1;
@@ -316,7 +316,7 @@ internal class ibp41ea
     }
     else
     {
-      throw new ibp41gl
+      throw new LibraryException
 (278, "Public Key Encryption only supported with RSA certificates"
 );
     }
@@ -331,11 +331,11 @@ internal class ibp41ea
 () ? GetTemporaryRsaKey() : GetRsaPrivateKey
 (certificate);
       return StripLeadingZero
-(ibp41jc.a(parameters, encrypted, false, ibp41d4.r));
+(CryptoHelper.a(parameters, encrypted, false, ibp41d4.r));
     }
     else
     {
-      throw new ibp41gl
+      throw new LibraryException
 (278, "Public Key Encryption only supported with RSA certificates"
 );
     }
@@ -351,13 +351,13 @@ internal class ibp41ea
   {
     if (certificate.t() == 1)
     {
-      return ibp41jc.a(GetRsaPublicKey(certificate), signature, data, "MD5SHA1", ibp41d4.r);
+      return CryptoHelper.a(GetRsaPublicKey(certificate), signature, data, "MD5SHA1", ibp41d4.r);
     }
     ibp41de decoder = new ibp41de(signature);
     decoder.q();
-    byte[] rawSignature = ibp41is.Concat(ToBytes
+    byte[] rawSignature = TlsUtil.Concat(ToBytes
 (decoder.c()), ToBytes(decoder.c()));
-    return ibp41jc.a(this.GetDsaPublicKey(certificate), rawSignature, data, "SHA1", ibp41d4.r);
+    return CryptoHelper.a(this.GetDsaPublicKey(certificate), rawSignature, data, "SHA1", ibp41d4.r);
   }
   
   public byte[] Sign(byte[] data)
@@ -366,11 +366,11 @@ internal class ibp41ea
     if (certificate.t() == 1)
     {
       return StripLeadingZero
-(ibp41jc.a(GetRsaPrivateKey(certificate), data, "MD5SHA1", ibp41d4.r));
+(CryptoHelper.a(GetRsaPrivateKey(certificate), data, "MD5SHA1", ibp41d4.r));
     }
     else
     {
-      byte[] rawSignature = ibp41jc.a(GetDsaPrivateKey(certificate), data, "SHA1", ibp41d4.r);
+      byte[] rawSignature = CryptoHelper.a(GetDsaPrivateKey(certificate), data, "SHA1", ibp41d4.r);
       byte[] r = new byte[20];
       byte[] s = new byte[rawSignature.Length - r.Length];
       ibp41o.a(rawSignature, 0, r, 0, r.Length);
@@ -397,7 +397,7 @@ internal class ibp41ea
   private RSAParameters GetRsaPrivateKey(ibp41km certificate)
   {
     if (certificate == null)
-      throw new ibp41gl
+      throw new LibraryException
 (278, "Have no Certificate to get private keys from");
     RSAParameters parameters = default(RSAParameters);
     IEntryValueSource key = (IEntryValueSource)
@@ -443,14 +443,14 @@ certificate.b();
       return parameters;
     }
     else
-      throw new ibp41gl(278, "No RSA Public Key Available");
+      throw new LibraryException(278, "No RSA Public Key Available");
   }
   
   private DSAParameters GetDsaPrivateKey(ibp41km certificate)
   {
     if (certificate == null)
     {
-      throw new ibp41gl
+      throw new LibraryException
 (278, "Have no Certificate to get private keys from");
     }
     ICompositeValueSource key = (ICompositeValueSource)
@@ -503,7 +503,7 @@ certificate.b();
         return parameters;
       }
     }
-    throw new ibp41gl
+    throw new LibraryException
 (278, "No DSA Public Key Available");
   }
   
@@ -532,23 +532,23 @@ certificate.b();
   public byte[] aav { get { return ServerRandom; } set { ServerRandom = value; } }
   public ibp41d aaw { get { return PeerCertificates; } set { PeerCertificates = value; } }
   public ibp41km aax { get { return LocalCertificate; } set { LocalCertificate = value; } }
-  public ibp41gr m { get { return ExchangeKey; } set { ExchangeKey = value; } }
-  public ibp41fo n
+  public DiffieHellman m { get { return ExchangeKey; } set { ExchangeKey = value; } }
+  public CipherState n
   {
     get { return IsClient ? ServerState : ClientState; }
     set { if (IsClient) ServerState = value; else ClientState = value; }
   }
-  public ibp41fo o
+  public CipherState o
   {
     get { return IsClient ? ClientState : ServerState; }
     set { if (IsClient) ClientState = value; else ServerState = value; }
   }
   public static byte[] a(byte[] data) { return StripLeadingZero(data); }
   public static RSAParameters a() { return GetTemporaryRsaKey(); }
-  public void a(ibp41ea other) { CopyFrom(other); }
+  public void a(HandshakeParameters other) { CopyFrom(other); }
   public void a(RSAParameters parameters) { SetRsaParameters(parameters); }
   public string a(bool local) { return GetFinishedLabel(local); }
-  public void a(byte[] preMaster, ibp41iy writer) { WriteEncryptedPreMaster(preMaster, writer); }
+  public void a(byte[] preMaster, Packet writer) { WriteEncryptedPreMaster(preMaster, writer); }
   public byte[] a(byte[] secret, string label, byte[] seed, int length) { return Prf(secret, label, seed, length); }
   public void a(byte[] key, byte[] iv)
   {

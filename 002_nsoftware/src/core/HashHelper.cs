@@ -2,7 +2,7 @@ using System.Security.Cryptography;
 
 namespace nsoftware.core
 {
-	internal class ibp41gt
+	internal class HashHelper
 	{
 		// Names as the callers use them.
 		public static byte[] a(byte[] data) { return ComputeSha1(data); }

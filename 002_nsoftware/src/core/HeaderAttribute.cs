@@ -1,12 +1,11 @@
 using System;
 using nsoftware.core.j2cs;
-using HeaderAttribute = nsoftware.core.ibp41jz;
 
 namespace nsoftware.core
 {
 
 /* This is an internal class and is subject to change without notice. */
-internal class ibp41jz
+internal class HeaderAttribute
 {
     private static String trim(char[] buf, int start, int end,
                                bool trimWhitespace, bool trimQuotes)
@@ -110,7 +109,7 @@ internal class ibp41jz
                 String lang = ibp41i.Substring(value, pos + 1, pos2);
                 byte[] bytes = ibp41i.encode(ibp41i.Substring(value, pos2 + 1));
                 
-                ibp41hy parser = new ibp41hy();
+                ByteBuffer parser = new ByteBuffer();
                 parser.setSourceCharset(charset);
                 
                 for (int b = 0; b < bytes.Length; ) {
@@ -159,7 +158,7 @@ internal class ibp41jz
     private String name = "";
     private String value = "";
 
-    public ibp41jz(String name, String value)
+    public HeaderAttribute(String name, String value)
     {
         this.name = name;
         this.value = value;

@@ -79,7 +79,7 @@ namespace nsoftware.core {
             return EncodeHeader(name, value, maxLength, encodeCharset == null ? TextUtil.NoCharset : encodeCharset);
         }
 
-        private static int Append(ibp41hy buffer, byte[] data, int column, int maxLength) {
+        private static int Append(ByteBuffer buffer, byte[] data, int column, int maxLength) {
             buffer.e(data);
             column += data.Length;
 
@@ -104,7 +104,7 @@ namespace nsoftware.core {
             return column;
         }
 
-        private static void AppendEncoded(ibp41hy buffer, String text, String charset, String previousCharset, int maxLength) {
+        private static void AppendEncoded(ByteBuffer buffer, String text, String charset, String previousCharset, int maxLength) {
             int lineStart = buffer.b(ibp41x.l) + 2;
             if (lineStart == 1) lineStart = 0;
 
@@ -134,7 +134,7 @@ namespace nsoftware.core {
                 Append(buffer, TextUtil.Latin1Bytes(word.b()), column, maxLength);
             }
             else {
-                ibp41hy encoded = new ibp41hy();
+                ByteBuffer encoded = new ByteBuffer();
                 ibp41i6 encoder = new ibp41i6(null, new object());
                 encoder.f(1);
                 encoder.a(false);
@@ -201,7 +201,7 @@ namespace nsoftware.core {
         }
 
         private static String EncodeHeader(string name, string value, int maxLength, string charset) {
-            ibp41hy buffer = new ibp41hy();
+            ByteBuffer buffer = new ByteBuffer();
             buffer.b(name);
             string pending = ibp41x.c;
             string word = ibp41x.c;

@@ -31,13 +31,13 @@ namespace nsoftware.core
 		}
 
 		// SSH2 (ssh.com) integer: bit count, then the magnitude
-		protected static ibp41fs BitInteger(ibp41iy reader)
+		protected static ibp41fs BitInteger(Packet reader)
 		{
 			return new ibp41fs(1, reader.ReadBitLengthPrefixedBytes());
 		}
 
 		// SSH wire integer: byte count, then two's complement bytes
-		protected static ibp41fs WireInteger(ibp41iy reader)
+		protected static ibp41fs WireInteger(Packet reader)
 		{
 			return new ibp41fs(reader.i());
 		}
@@ -104,7 +104,7 @@ namespace nsoftware.core
 	{
 		internal Ssh2RsaPrivateKeyReader(byte[] data, string name)
 		{
-			ibp41iy reader = new ibp41iy(data);
+			Packet reader = new Packet(data);
 			reader.h();
 			ibp41fs e = BitInteger(reader), d = BitInteger(reader), n = BitInteger(reader);
 			BitInteger(reader);
@@ -139,7 +139,7 @@ namespace nsoftware.core
 	{
 		internal Ssh2DsaPrivateKeyReader(byte[] data, string name)
 		{
-			ibp41iy reader = new ibp41iy(data);
+			Packet reader = new Packet(data);
 			reader.h();
 			reader.h();
 			ibp41fs p = BitInteger(reader), g = BitInteger(reader), q = BitInteger(reader), y = BitInteger(reader);
@@ -167,7 +167,7 @@ namespace nsoftware.core
 			byte[] parameters;
 			ibp41de reader = Open(der, false, out parameters);
 			if (parameters == null)
-				throw new ibp41gl(271, "Cannot open certificate store: DSA public key without parameters.");
+				throw new LibraryException(271, "Cannot open certificate store: DSA public key without parameters.");
 			ibp41de values = new ibp41de(parameters);
 			ibp41fs p = Integer(values), q = Integer(values), g = Integer(values);
 			SetDsa(p, q, g, Integer(reader), null);
@@ -177,7 +177,7 @@ namespace nsoftware.core
 	// "ssh-rsa" public key blob, read after its algorithm name: e, n
 	internal class SshRsaPublicKeyReader : KeyFileReader
 	{
-		internal SshRsaPublicKeyReader(ibp41iy reader, string name)
+		internal SshRsaPublicKeyReader(Packet reader, string name)
 		{
 			ibp41fs e = WireInteger(reader);
 			SetRsa(WireInteger(reader), e, null, null, null);
@@ -187,7 +187,7 @@ namespace nsoftware.core
 	// "ssh-dss" public key blob, read after its algorithm name: p, q, g, y
 	internal class SshDsaPublicKeyReader : KeyFileReader
 	{
-		internal SshDsaPublicKeyReader(ibp41iy reader, string name)
+		internal SshDsaPublicKeyReader(Packet reader, string name)
 		{
 			ibp41fs p = WireInteger(reader), q = WireInteger(reader), g = WireInteger(reader);
 			SetDsa(p, q, g, WireInteger(reader), null);

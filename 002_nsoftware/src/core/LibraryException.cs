@@ -1,10 +1,9 @@
 using System;
 using System.Net.Sockets;
-using LibraryException = nsoftware.core.ibp41gl;
 
 namespace nsoftware.core {
     // LibraryException: the library's error (code + description); ibp41li derives from it.
-    class ibp41gl : Exception {
+    class LibraryException : Exception {
         public static string GetMessage(Exception error) {
             return error.Message;
         }
@@ -29,16 +28,16 @@ namespace nsoftware.core {
             else return "System error: " + GetMessage(error);
         }
 
-        public ibp41gl(int code, string message)
+        public LibraryException(int code, string message)
             : this((Exception)null, code, message) {
         }
 
-        public ibp41gl(Exception error)
+        public LibraryException(Exception error)
             : this(error, GetCode(error), GetDescription(error)) {
         }
 
         int code = 0;
-        public ibp41gl(System.Exception inner, int code, String message) : base(message, inner) {
+        public LibraryException(System.Exception inner, int code, String message) : base(message, inner) {
             this.code = code;
         }
 

@@ -4,12 +4,12 @@ using System.Collections;
 namespace nsoftware.core 
 {
     // Enumerator that passes every item of an inner enumerator through a converter.
-    internal class ibp41er : IEnumerator {
+    internal class MappingEnumerator : IEnumerator {
         // Converts the items returned by the inner enumerator.
         private ibp41al converter;
         // MoveNext and Reset are delegated to the inner enumerator.
         private IEnumerator inner = null;
-        internal ibp41er( IEnumerator source, ibp41al itemConverter ) {
+        internal MappingEnumerator( IEnumerator source, ibp41al itemConverter ) {
             inner = source;
             converter = itemConverter;
         }

@@ -20,7 +20,7 @@ internal class OtherPrimeInfos : ibp41g2
 		while (index < infos.c())
 		{
 			if (!(infos.d(index) is OtherPrimeInfo))
-				throw new ibp41gl(222, "Type validation error in OtherPrimeInfos.");
+				throw new LibraryException(222, "Type validation error in OtherPrimeInfos.");
 			
 			((OtherPrimeInfo)infos.d(index)).dv(body);
 			

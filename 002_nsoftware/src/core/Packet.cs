@@ -6,10 +6,10 @@ using ComponentBase = nsoftware.core.ibp41d4;
 namespace nsoftware.core
 {
     // Represents a packet of data that is written and read sequentially.
-    internal class ibp41iy {
+    internal class Packet {
         protected internal static RandomNumberGenerator random;
 
-        static ibp41iy() {
+        static Packet() {
             random = null;
             try {
                 // get a cryptographic random number generator
@@ -29,16 +29,16 @@ namespace nsoftware.core
         protected internal int position = 0;
 
         // Initializes an empty Packet.
-        internal ibp41iy() {
+        internal Packet() {
             codec = CreateCodec();
         }
         // Creates a packet from a copy of part of an existing array.
-        internal ibp41iy(byte[] source, int offset, int count) : this() {
+        internal Packet(byte[] source, int offset, int count) : this() {
             SetData(source, offset, count);
         }
-        internal ibp41iy(byte[] source) : this(source, 0, source.Length) {
+        internal Packet(byte[] source) : this(source, 0, source.Length) {
         }
-        internal ibp41iy(int capacity) : this(new byte[capacity]) {
+        internal Packet(int capacity) : this(new byte[capacity]) {
             length = 0;
         }
         protected internal virtual IntegerCodec CreateCodec() {
@@ -203,7 +203,7 @@ namespace nsoftware.core
 
         protected internal void CheckAvailable(int count) {
             if (position + count > length) {
-                throw new ibp41gl(0, "Packet too short.");
+                throw new LibraryException(0, "Packet too short.");
             }
         }
 
@@ -234,7 +234,7 @@ namespace nsoftware.core
             }
             if (end > length) {
                 string message = "Could not find null terminator for string.";
-                throw new ibp41gl(0, message);
+                throw new LibraryException(0, message);
             }
             string result = ibp41i.d(data, position, end - position);
             position = end + 1;

@@ -8,13 +8,13 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-	internal class ibp41a7 : ibp41kq
+	internal class Pkcs12CertStore : ibp41kq
 	{
 		private String keyAlgorithm = ibp41d4.hx;
 		private String password = ibp41d4.hx;
 		private j2cs.ibp41d keyEntries = new j2cs.ibp41d();
 
-		protected internal ibp41a7() : base()
+		protected internal Pkcs12CertStore() : base()
 		{
 		}
 
@@ -26,10 +26,10 @@ namespace nsoftware.core
 				j2cs.ibp41f file = new j2cs.ibp41f(ibp41i.b(store));
 				if(!file.b())
 				{
-					throw new ibp41gl(303, "Could not open file (" + file.f() + ").");
+					throw new LibraryException(303, "Could not open file (" + file.f() + ").");
 				}
 
-				ibp41hy buffer = new ibp41hy();
+				ByteBuffer buffer = new ByteBuffer();
 				var chunk = new byte[65536];
 				int count;
 
@@ -46,7 +46,7 @@ namespace nsoftware.core
 				}
 				catch (Exception)
 				{
-					throw new ibp41gl(305, "Could not read file (" + file.f() + ").");
+					throw new LibraryException(305, "Could not read file (" + file.f() + ").");
 				}
 
 				store = buffer.f();
@@ -244,7 +244,7 @@ namespace nsoftware.core
 			}
 			catch (Exception)
 			{
-				throw new ibp41gl(271, "Cannot open certificate store: The specified password is not correct.");
+				throw new LibraryException(271, "Cannot open certificate store: The specified password is not correct.");
 			}
 		}
 
@@ -267,7 +267,7 @@ namespace nsoftware.core
 			Pkcs12KeyEntry entry = FindKeyEntry(keyId);
 			if (entry == null)
 			{
-				throw new ibp41gl(289, "Unable to parse private key");
+				throw new LibraryException(289, "Unable to parse private key");
 			}
 
 			try
@@ -286,7 +286,7 @@ namespace nsoftware.core
 			}
 			catch (Exception)
 			{
-				throw new ibp41gl(289, "Unable to parse private key");
+				throw new LibraryException(289, "Unable to parse private key");
 			}
 		}
 
@@ -374,7 +374,7 @@ namespace nsoftware.core
 			Pkcs12KeyEntry entry = FindKeyEntry(keyId);
 			if (entry == null)
 			{
-				throw new ibp41gl(289, "Unable to parse private key");
+				throw new LibraryException(289, "Unable to parse private key");
 			}
 
 			try
@@ -435,7 +435,7 @@ namespace nsoftware.core
 			}
 			catch (Exception)
 			{
-				throw new ibp41gl(289, "Unable to parse private key");
+				throw new LibraryException(289, "Unable to parse private key");
 			}
 		}
 

@@ -3,16 +3,16 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-internal class ibp41e5 : ibp41gf
+internal class ProtocolClient : ibp41gf
 {
     protected internal int mode;
 
-    internal ibp41e5(object callback, Object outputStream)
+    internal ProtocolClient(object callback, Object outputStream)
         : this(callback, null, outputStream)
     {
     }
 
-    protected internal ibp41hy lineBuffer = new ibp41hy();
+    protected internal ByteBuffer lineBuffer = new ByteBuffer();
     protected internal String line = null;
     protected internal ibp41p inputStream = null;
     protected internal String inputFile = "";
@@ -27,7 +27,7 @@ internal class ibp41e5 : ibp41gf
     private ibp41k4 m_ntlm = null;
     internal int filterIndex = 0;
 
-    internal ibp41e5(object callback, System.Net.Sockets.Socket socket, Object outputStream)
+    internal ProtocolClient(object callback, System.Net.Sockets.Socket socket, Object outputStream)
         : base(callback, socket, outputStream)
     {
         a7(60);
@@ -71,7 +71,7 @@ internal class ibp41e5 : ibp41gf
         }
         catch (Exception e)
         {
-            throw new ibp41gl(0, ibp41gl.GetMessage(e));
+            throw new LibraryException(0, LibraryException.GetMessage(e));
         }
         return ret.Replace(ibp41d4.LF, ibp41d4.CR);      
     }
@@ -132,7 +132,7 @@ internal class ibp41e5 : ibp41gf
             }
             catch (System.IO.IOException e)
             {
-                throw new ibp41gl(304, e.Message);
+                throw new LibraryException(304, e.Message);
             }
         }
         else
@@ -215,7 +215,7 @@ internal class ibp41e5 : ibp41gf
             ibp41f fi = new ibp41f(inputFile);
             if (!fi.exists())
             {
-                throw new ibp41gl(303, "Specified file does not exist.");
+                throw new LibraryException(303, "Specified file does not exist.");
             }
             return fi.length();
         }
@@ -224,7 +224,7 @@ internal class ibp41e5 : ibp41gf
 
     protected internal virtual void b(long offset)
     {
-        ibp41gl e;
+        LibraryException e;
         try
         {
             if (offset == 0 && System.IO.File.Exists(localFile))
@@ -237,7 +237,7 @@ internal class ibp41e5 : ibp41gf
         }
         catch (System.IO.IOException)
         {
-            e = new ibp41gl(304, "Cannot open/write file \"" + localFile + "\".");
+            e = new LibraryException(304, "Cannot open/write file \"" + localFile + "\".");
             switch (errorMode)
             {
                 case 0:
@@ -264,7 +264,7 @@ internal class ibp41e5 : ibp41gf
             catch (System.IO.IOException)
             {
                 cleanupLocal();
-                throw new ibp41gl(304, "Cannot write to local stream.");
+                throw new LibraryException(304, "Cannot write to local stream.");
             }
         }
         else if (outputStream != null)
@@ -280,7 +280,7 @@ internal class ibp41e5 : ibp41gf
             catch (System.IO.IOException)
             {
                 cleanupLocal();
-                throw new ibp41gl(304, "Cannot write file \"" + localFile + "\".");
+                throw new LibraryException(304, "Cannot write file \"" + localFile + "\".");
             }
         }
     }
@@ -343,7 +343,7 @@ internal class ibp41e5 : ibp41gf
 
     internal virtual void b3()
     {
-        ((ibp41hm)this).ai();
+        ((TimedComponent)this).ai();
         line = null;
 
         if (lineBuffer.GetLength() > 0 && readLine())
@@ -359,7 +359,7 @@ internal class ibp41e5 : ibp41gf
             if (!co())
             {
                 throw (((ibp41d4)this).u == null) ?
-                    new ibp41gl(32000, "Connection closed.") : ((ibp41d4)this).u;
+                    new LibraryException(32000, "Connection closed.") : ((ibp41d4)this).u;
             }
             c5();
         }

@@ -15,7 +15,7 @@ internal class RdnSequence : ibp41g2 {
 
 		int i = 0;
 		for (; i < relativeNames.c(); i++) {
-			if (!(relativeNames.d(i) is RelativeDistinguishedName)) throw new ibp41gl(222, "Type validation error in RDNSequence.");
+			if (!(relativeNames.d(i) is RelativeDistinguishedName)) throw new LibraryException(222, "Type validation error in RDNSequence.");
 			((RelativeDistinguishedName) relativeNames.d(i)).dv(content);
 		}
 

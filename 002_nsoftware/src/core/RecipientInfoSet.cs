@@ -15,7 +15,7 @@ internal class RecipientInfoSet : ibp41g2 {
 
 		int i = 0;
 		for (; i < recipientInfos.c(); i++) {
-			if (!(recipientInfos.d(i) is RecipientInfo)) throw new ibp41gl(222, "Type validation error in RDNSequence.");
+			if (!(recipientInfos.d(i) is RecipientInfo)) throw new LibraryException(222, "Type validation error in RDNSequence.");
 			((RecipientInfo) recipientInfos.d(i)).dv(content);
 		}
 

@@ -4,7 +4,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core 
 {
-internal class ibp41k7 {
+internal class RecordData {
 	private byte[] data = ibp41d4.b;
 	private int number = 0;
 	private String text1 = ibp41d4.hx;
@@ -18,7 +18,7 @@ internal class ibp41k7 {
 	private String text9 = ibp41d4.hx;
 	private j2cs.ibp41d items = new j2cs.ibp41d();
 
-	internal ibp41k7() {
+	internal RecordData() {
 	}
 
 	public byte[] GetData() {

@@ -15,7 +15,7 @@ internal class RelativeDistinguishedName : ibp41g2 {
 
 		int i = 0;
 		for (; i < values.c(); i++) {
-			if (!(values.d(i) is AttributeTypeAndValue)) throw new ibp41gl(222, "Type validation error in RDNSequence.");
+			if (!(values.d(i) is AttributeTypeAndValue)) throw new LibraryException(222, "Type validation error in RDNSequence.");
 			((AttributeTypeAndValue) values.d(i)).dv(content);
 		}
 

@@ -42,7 +42,7 @@ internal class SafeBag : ibp41g2
 		ibp41de body = input.x();
 		c(body);
 		bagId.dw(body);
-		ibp41gl error = null;
+		LibraryException error = null;
 		bool mismatch = !bagId.a.Equals(Oids.ShroudedKeyBag);
 		if (!mismatch)
 		{
@@ -57,7 +57,7 @@ internal class SafeBag : ibp41g2
 			}
 			else
 			{
-				error = new ibp41gl(224, "Unrecognized Content-Type object identifier " + bagId.a);
+				error = new LibraryException(224, "Unrecognized Content-Type object identifier " + bagId.a);
 			}
 		}
 

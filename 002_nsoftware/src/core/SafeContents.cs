@@ -18,7 +18,7 @@ internal class SafeContents : ibp41g2
 		while (index < bags.c())
 		{			
 			if (!(bags.d(index) is SafeBag))
-				throw new ibp41gl(222, "Type validation error in SafeContents.");
+				throw new LibraryException(222, "Type validation error in SafeContents.");
 			
 			((SafeBag)bags.d(index)).dv(body);
 			

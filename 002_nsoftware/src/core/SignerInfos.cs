@@ -21,7 +21,7 @@ internal class SignerInfos : ibp41g2
 		while (index < infos.c())
 		{			
 			if (!(infos.d(index) is SignerInfo))
-				throw new ibp41gl(222, "Type validation error in SignerInfos.");
+				throw new LibraryException(222, "Type validation error in SignerInfos.");
 			
 			((SignerInfo)infos.d(index)).dv(body);
 			

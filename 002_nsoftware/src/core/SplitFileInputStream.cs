@@ -33,7 +33,7 @@ namespace nsoftware.core
 		  string number;
 		  bool exists, check;
 		  try { check = input == null; if (!check) input.Close(); } 
-		  catch (System.IO.IOException) { throw new ibp41gl(304, "Error closing file \"" + path + "\"."); }
+		  catch (System.IO.IOException) { throw new LibraryException(304, "Error closing file \"" + path + "\"."); }
 		  check = path.IndexOf("?") <= 0; 
 		  if (!check) {
 			multiPart = true;
@@ -55,12 +55,12 @@ namespace nsoftware.core
 		  exists = new FileInfo(path).Exists;
 		  check = partCount != 0 || exists; 
 		  if (!check) {
-			throw new ibp41gl(4, "File \"" + path + "\" does not exist."); }
+			throw new LibraryException(4, "File \"" + path + "\" does not exist."); }
 		  try {
 			input = new ibp41e(path); }
 		  catch (System.IO.IOException) {
 			check = partCount > 0;
-			if (!check) throw new ibp41gl(4, "Cannot open file \"" + path + "\" for reading.");
+			if (!check) throw new LibraryException(4, "Cannot open file \"" + path + "\" for reading.");
 			input = null;
 			multiPart = false;
 			partCount--; }}

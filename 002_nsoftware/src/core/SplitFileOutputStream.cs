@@ -38,7 +38,7 @@ namespace nsoftware.core
 		try { check = output == null; if (!check){
 		  output.Close(); }}
 		catch ( System.IO.IOException ) {
-		  throw new ibp41gl(304, "Error closing file \"" + path + "\"."); } 
+		  throw new LibraryException(304, "Error closing file \"" + path + "\"."); } 
 		written = 0;
 		check = maxSize <= 0 || !(path.IndexOf("?") > 0); 
 		if (!check){
@@ -60,11 +60,11 @@ namespace nsoftware.core
 		exists = new FileInfo(path).Exists;
 		check = overwrite || !exists; 
 		if (!check) {
-		  throw new ibp41gl(8, "File \"" + path + "\" exists and Overwrite is set to false."); }
+		  throw new LibraryException(8, "File \"" + path + "\" exists and Overwrite is set to false."); }
 		try {
 		  output = new ibp41j(path); } 
 		catch ( System.IO.IOException ) {
-		  throw new ibp41gl(3, "Cannot create file \"" + path + "\"."); }}
+		  throw new LibraryException(3, "Cannot create file \"" + path + "\"."); }}
 
 
 		public override void WriteLong(long value) {
@@ -129,7 +129,7 @@ namespace nsoftware.core
 			}
 			catch (System.IO.IOException)
 			{	
-				throw new ibp41gl(3, "Cannot create file \"" + fileName + "\".");
+				throw new LibraryException(3, "Cannot create file \"" + fileName + "\".");
 			}	        
 			written++;
 		}

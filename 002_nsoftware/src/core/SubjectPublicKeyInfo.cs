@@ -49,7 +49,7 @@ internal class SubjectPublicKeyInfo : ibp41g2
 		byte[]          keyBits = keyData.a;
 		if (keyBits[0] != 0)
 		{
-			throw new ibp41gl(225, "Unrecognized public key format.");
+			throw new LibraryException(225, "Unrecognized public key format.");
 		}
 		
 		byte[]          keyBytes = new byte[keyBits.Length - 1];
@@ -71,7 +71,7 @@ internal class SubjectPublicKeyInfo : ibp41g2
 		}
 		else
 		{
-			throw new ibp41gl(225, "Unrecognized public key format.");
+			throw new LibraryException(225, "Unrecognized public key format.");
 		}
 		
 		body.z();

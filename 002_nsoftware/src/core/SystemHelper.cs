@@ -4,7 +4,7 @@ using System.Collections;
 using System.Threading;
 
 namespace nsoftware.core {
-    class ibp41gj
+    class SystemHelper
     {
         public static void ArrayCopy(byte[] source, int sourceOffset, byte[] target, int targetOffset, int length)
        {

@@ -2,7 +2,6 @@ using System;
 using System.Globalization;
 using System.Text;
 using nsoftware.core.j2cs;
-using LibraryException = nsoftware.core.ibp41gl;
 using TextUtil = nsoftware.core.ibp41i;
 
 namespace nsoftware.core {
@@ -265,14 +264,14 @@ namespace nsoftware.core {
                 data = coder.m();
             }
 
-            if (ibp41hy.b(data, ibp41x.l)) {
+            if (ByteBuffer.b(data, ibp41x.l)) {
                 lineEnd = ibp41x.ho;
             }
             else {
                 lineEnd = ibp41x.l;
             }
 
-            return new ibp41hy().e(beginLine).b(headers).e(data).e(lineEnd).e(endLine).f();
+            return new ByteBuffer().e(beginLine).b(headers).e(data).e(lineEnd).e(endLine).f();
         }
 
         internal static bool IsBinary(byte[] data) {
@@ -292,7 +291,7 @@ namespace nsoftware.core {
 
             byte[] beginLine = Latin1Bytes("-----BEGIN " + label.ToUpper() + "-----");
             byte[] endLine = Latin1Bytes("-----END " + label.ToUpper() + "-----");
-            ibp41hy buffer = new ibp41hy();
+            ByteBuffer buffer = new ByteBuffer();
             buffer.a(data);
             int start = buffer.d(beginLine);
 
@@ -344,7 +343,7 @@ namespace nsoftware.core {
         }
 
         internal static bool CertificatesEqual(byte[] first, byte[] second) {
-            return ibp41hy.a(PemDecodeCertificate(first), PemDecodeCertificate(second));
+            return ByteBuffer.a(PemDecodeCertificate(first), PemDecodeCertificate(second));
         }
 
         internal static bool BytesEqual(byte[] first, byte[] second) {

@@ -9,13 +9,13 @@ namespace nsoftware.core {
 
 			try {
 				RsaPublicKey publicKey = (RsaPublicKey)(object)(certificate.a.g.c);
-				byte[] decrypted = ibp41k1.a(signatureValue, publicKey.a.a, publicKey.b.a);
+				byte[] decrypted = RsaDecryptor.a(signatureValue, publicKey.a.a, publicKey.b.a);
 				DigestInfo digestInfo = new DigestInfo();
 				digestInfo.a(decrypted);
 				byte[] signedDigest = digestInfo.b.a;
 
-				return ibp41lm.a(digest, signedDigest);
-			} catch (ibp41gl) {
+				return ByteArrays.a(digest, signedDigest);
+			} catch (LibraryException) {
 				return false;
 			}
 		}
@@ -44,23 +44,23 @@ namespace nsoftware.core {
 				byte[] computedDigest = null;
 
 				if (keyAlgorithm.Equals("rsa")) {
-					decrypted = ibp41k1.a(certificate.c.a, issuerKey.a.a, issuerKey.b.a);
+					decrypted = RsaDecryptor.a(certificate.c.a, issuerKey.a.a, issuerKey.b.a);
 				}
 
 				if (hashAlgorithm.Equals("md5")) {
-					computedDigest = ibp41gt.c(certificate.a.a());
+					computedDigest = HashHelper.c(certificate.a.a());
 				} else if (hashAlgorithm.Equals("md2")) {
-					computedDigest = ibp41gt.b(certificate.a.a());
+					computedDigest = HashHelper.b(certificate.a.a());
 				} else if (hashAlgorithm.Equals("sha1")) {
-					computedDigest = ibp41gt.a(certificate.a.a());
+					computedDigest = HashHelper.a(certificate.a.a());
 				}
 
 				DigestInfo digestInfo = new DigestInfo();
 				digestInfo.a(decrypted);
 				byte[] signedDigest = digestInfo.b.a;
 
-				return ibp41lm.a(computedDigest, signedDigest);
-			} catch (ibp41gl) {
+				return ByteArrays.a(computedDigest, signedDigest);
+			} catch (LibraryException) {
 				return false;
 			}
 		}
@@ -76,156 +76,156 @@ namespace nsoftware.core {
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignatureValue");
 				signatureValue = ibp41i.g(ibp41i.f(parser.t()));
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find signature value");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find signature value");
 			}
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestValue");
 				messageDigest = ibp41i.g(ibp41i.f(parser.t()));
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find message digest");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find message digest");
 			}
 
 			try {
 				parser.j("/ThreeDSecure/Message/PARes");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find PARes element.");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find PARes element.");
 			}
 
 			byte[] paresBytes = ibp41i.f(parser.p());
 
 			try {
-				computedDigest = ibp41gt.a(paresBytes);
+				computedDigest = HashHelper.a(paresBytes);
 			} catch (Exception) {
-				throw new ibp41gl(535, "cannot compute hash");
+				throw new LibraryException(535, "cannot compute hash");
 			}
 
 			if (computedDigest.Length != messageDigest.Length)
-				throw new ibp41gl(535, "digest length mismatch");
+				throw new LibraryException(535, "digest length mismatch");
 
 			for (int index = 0; index < computedDigest.Length; index++) {
 				if (computedDigest[index] != messageDigest[index])
-					throw new ibp41gl(535, "digest value mismatch");
+					throw new LibraryException(535, "digest value mismatch");
 			}
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find Signature");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find Signature");
 			}
 
 			if ((parser.o() == null) || (parser.o().Length == 0))
-				throw new ibp41gl(535, "cannot find Signature namespace");
+				throw new LibraryException(535, "cannot find Signature namespace");
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "unknown Signature namespace");
+				throw new LibraryException(535, "unknown Signature namespace");
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find SignedInfo");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find SignedInfo");
 			}
 
 			if ((parser.o() == null) || (parser.o().Length == 0))
-				throw new ibp41gl(535, "cannot find SignedInfo namespace");
+				throw new LibraryException(535, "cannot find SignedInfo namespace");
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "invalid SignedInfo namespace");
+				throw new LibraryException(535, "invalid SignedInfo namespace");
 
 			signedInfoBytes = parser.signedInfoText.c();
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/CanonicalizationMethod");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find CanonicalizationMethod");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find CanonicalizationMethod");
 			}
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "invalid CanonicalizationMethod namespace");
+				throw new LibraryException(535, "invalid CanonicalizationMethod namespace");
 
 			if (parser.AttributeCount() != 1)
-				throw new ibp41gl(535, "invalid CanonicalizationMethod syntax");
+				throw new LibraryException(535, "invalid CanonicalizationMethod syntax");
 
 			if (!parser.AttributeName(0).Equals("Algorithm"))
-				throw new ibp41gl(535, "missing CanonicalizationMethod Algorithm");
+				throw new LibraryException(535, "missing CanonicalizationMethod Algorithm");
 
 			if (!parser.AttributeValue(0).Equals("http://www.w3.org/TR/2001/REC-xml-c14n-20010315"))
-				throw new ibp41gl(535, "bad CanonicalizationMethod Algorithm");
+				throw new LibraryException(535, "bad CanonicalizationMethod Algorithm");
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/SignatureMethod");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find SignatureMethod");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find SignatureMethod");
 			}
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "invalid SignatureMethod namespace");
+				throw new LibraryException(535, "invalid SignatureMethod namespace");
 
 			if (parser.AttributeCount() != 1)
-				throw new ibp41gl(535, "invalid SignatureMethod syntax");
+				throw new LibraryException(535, "invalid SignatureMethod syntax");
 
 			if (!parser.AttributeName(0).Equals("Algorithm"))
-				throw new ibp41gl(535, "missing SignatureMethod Algorithm");
+				throw new LibraryException(535, "missing SignatureMethod Algorithm");
 
 			if (!parser.AttributeValue(0).Equals("http://www.w3.org/2000/09/xmldsig#rsa-sha1"))
-				throw new ibp41gl(535, "bad SignatureMethod Algorithm");
+				throw new LibraryException(535, "bad SignatureMethod Algorithm");
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find SignedInfo Reference");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find SignedInfo Reference");
 			}
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "invalid Reference namespace");
+				throw new LibraryException(535, "invalid Reference namespace");
 
 			if (parser.AttributeCount() != 1)
-				throw new ibp41gl(535, "invalid SignedInfo Reference syntax");
+				throw new LibraryException(535, "invalid SignedInfo Reference syntax");
 
 			if (!parser.AttributeName(0).Equals("URI"))
-				throw new ibp41gl(535, "missing Reference URI");
+				throw new LibraryException(535, "missing Reference URI");
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestMethod");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find Digest Method");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find Digest Method");
 			}
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "invalid DigestMethod namespace");
+				throw new LibraryException(535, "invalid DigestMethod namespace");
 
 			if (parser.AttributeCount() != 1)
-				throw new ibp41gl(535, "invalid DigestMethod syntax");
+				throw new LibraryException(535, "invalid DigestMethod syntax");
 
 			if (!parser.AttributeName(0).Equals("Algorithm"))
-				throw new ibp41gl(535, "missing DigestMethod Algorithm");
+				throw new LibraryException(535, "missing DigestMethod Algorithm");
 
 			if (!parser.AttributeValue(0).Equals("http://www.w3.org/2000/09/xmldsig#sha1"))
-				throw new ibp41gl(535, "bad SignatureMethod Algorithm");
+				throw new LibraryException(535, "bad SignatureMethod Algorithm");
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestValue");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find SignedInfo DigestValue");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find SignedInfo DigestValue");
 			}
 
 			if (!parser.o().Equals(xmldsigNamespace))
-				throw new ibp41gl(535, "invalid DigestValue namespace");
+				throw new LibraryException(535, "invalid DigestValue namespace");
 
 			if (parser.AttributeCount() != 0)
-				throw new ibp41gl(535, "invalid SignedInfo DigestValue syntax");
+				throw new LibraryException(535, "invalid SignedInfo DigestValue syntax");
 
 			try {
-				signedInfoDigest = ibp41gt.a(signedInfoBytes);
+				signedInfoDigest = HashHelper.a(signedInfoBytes);
 			} catch (Exception) {
-				throw new ibp41gl(535, "cannot compute hash [2]");
+				throw new LibraryException(535, "cannot compute hash [2]");
 			}
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/KeyInfo/X509Data");
-			} catch (ibp41gl) {
-				throw new ibp41gl(535, "cannot find signing x509 data");
+			} catch (LibraryException) {
+				throw new LibraryException(535, "cannot find signing x509 data");
 			}
 
 			int childCount = parser.m();
@@ -234,8 +234,8 @@ namespace nsoftware.core {
 			for (int index = 1; index <= childCount; index++) {
 				try {
 					parser.j("/ThreeDSecure/Message/Signature/KeyInfo/X509Data/[" + index + "]");
-				} catch (ibp41gl) {
-					throw new ibp41gl(535, "cannot find signing certificate");
+				} catch (LibraryException) {
+					throw new LibraryException(535, "cannot find signing certificate");
 				}
 
 				if (!parser.u().Equals("X509Certificate"))
@@ -247,7 +247,7 @@ namespace nsoftware.core {
 				try {
 					certificate.a(ibp41i.d(ibp41i.g(signingCertificate)));
 				} catch (Exception) {
-					throw new ibp41gl(535, "cannot decode signing certificate");
+					throw new LibraryException(535, "cannot decode signing certificate");
 				}
 
 				if (VerifySignature(certificate, signatureValue, signedInfoDigest)) {
@@ -257,7 +257,7 @@ namespace nsoftware.core {
 			}
 
 			if (!verified) {
-				throw new ibp41gl(535, "invalid signature");
+				throw new LibraryException(535, "invalid signature");
 			}
 
 			ibp41d9 certificateStore = new ibp41d9(null, new Object());
@@ -267,14 +267,14 @@ namespace nsoftware.core {
 				int validity = certificateStore.j().aa();
 
 				if (validity > 0)
-					throw new ibp41gl(535, "the signing certificate has expired");
+					throw new LibraryException(535, "the signing certificate has expired");
 
 				if (validity < 0)
-					throw new ibp41gl(535, "the signing certificate is not yet valid");
+					throw new LibraryException(535, "the signing certificate is not yet valid");
 			}
 
 			if ((rootCertificates == null) || (rootCertificates.c() == 0) || (rootCertificates.b(0) == null)) {
-				throw new ibp41gl(535, "no CA certificate(s) specified (RootCertificate property)");
+				throw new LibraryException(535, "no CA certificate(s) specified (RootCertificate property)");
 			}
 
 			for (int index = 0; index < rootCertificates.c(); index++) {
@@ -295,10 +295,10 @@ namespace nsoftware.core {
 				}
 			}
 
-			throw new ibp41gl(535, "the signing certificate could not be verified");
+			throw new LibraryException(535, "the signing certificate could not be verified");
 		}
 		public static byte[] StripWhitespace(byte[] data) {
-			ibp41hy result = new ibp41hy();
+			ByteBuffer result = new ByteBuffer();
 
 			for (int index = 0; index < data.Length; index++) {
 				if ((data[index] != 32) && (data[index] != 10) && (data[index] != 13) && (data[index] != 9))

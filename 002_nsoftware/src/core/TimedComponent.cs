@@ -6,7 +6,7 @@ namespace nsoftware.core {
 	
 	using IBizPay;
 	
-	internal class ibp41hm : ibp41d4, ibp41hr {
+	internal class TimedComponent : ibp41d4, ibp41hr {
 		protected internal ibp41jq transport = null;
 		protected internal int timeout = 0;
 		protected internal long timeoutStart = 0;
@@ -21,10 +21,10 @@ namespace nsoftware.core {
 		private j2cs.ibp41j recorder = null;
 		private static bool defaultGuiAvailable = true;
 
-		internal ibp41hm(Object owner) : base(owner) {
+		internal TimedComponent(Object owner) : base(owner) {
 			try {
 				bp(defaultGuiAvailable);
-			} catch (ibp41gl) {
+			} catch (LibraryException) {
 			}
 		}
 		protected internal void SetUseMasterThread(bool value) {
@@ -41,7 +41,7 @@ namespace nsoftware.core {
 		}
 		internal void SyncToMasterThread() {
 			if (useMasterThread) {
-				PushThread(ibp41gj.a());
+				PushThread(SystemHelper.a());
 			}
 		}
 		internal void PushThread(Thread thread) {
@@ -109,7 +109,7 @@ namespace nsoftware.core {
 		virtual public void a7(int value) {
 			lock (x) {
 				timeout = value;
-				ibp41gj.a(x);
+				SystemHelper.a(x);
 			}
 		}
 		public int c4() {
@@ -132,8 +132,8 @@ namespace nsoftware.core {
 		}
 		virtual internal void Interrupt() {
 			lock (x) {
-				d(new ibp41gl(301, "Interrupted."));
-				ibp41gj.a(x);
+				d(new LibraryException(301, "Interrupted."));
+				SystemHelper.a(x);
 			}
 		}
 		private Object GetHttpContext() {
@@ -172,7 +172,7 @@ namespace nsoftware.core {
 		virtual internal void @as(int remaining) {
 			lock (x) {
 				if (remaining < 0) {
-					throw new ibp41gl(201, "Timeout.");
+					throw new LibraryException(201, "Timeout.");
 				}
 				dh();
 				if (guiAvailable) {
@@ -181,7 +181,7 @@ namespace nsoftware.core {
 					}
 				}
 				if (remaining > 0) {
-					ibp41gj.a(x, ((remaining > 20 ? 20 : remaining)));
+					SystemHelper.a(x, ((remaining > 20 ? 20 : remaining)));
 				}
 				dh();
 			}
@@ -198,7 +198,7 @@ namespace nsoftware.core {
 				try {
 					recorder = new j2cs.ibp41j(recordFile, true);
 				} catch (IOException) {
-					throw new ibp41gl(303, "Error opening file to record.");
+					throw new LibraryException(303, "Error opening file to record.");
 				}
 			}
 		}
@@ -235,7 +235,7 @@ namespace nsoftware.core {
 							break;
 					}
 				} catch (IOException) {
-					throw new ibp41gl(304, "Error writing recorded data to file.");
+					throw new LibraryException(304, "Error writing recorded data to file.");
 				}
 			}
 		}
@@ -250,7 +250,7 @@ namespace nsoftware.core {
 					recorder.ch(ch);
 				}
 			} catch (IOException) {
-				throw new ibp41gl(304, "Error writing recorded data to file.");
+				throw new LibraryException(304, "Error writing recorded data to file.");
 			}
 		}
 		internal void c1() {

@@ -4,7 +4,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
-internal class ibp41is
+internal class TlsUtil
 {
   internal static byte[] Concat(byte[] first, byte[] second)
   {

@@ -25,7 +25,7 @@ namespace nsoftware.core
 			{
 				this.d();
 			}
-			catch (ibp41gl)
+			catch (LibraryException)
 			{
 			}
 		}

@@ -16,7 +16,7 @@ namespace nsoftware.core
 		int cp(byte[] buffer, int offset, int count);
 		void cq(byte[] buffer, int offset, int count, int flags, int position);
 		void cr(byte[] data);
-		void cs(ibp41gl listener);
+		void cs(LibraryException listener);
 		void ct();
 		void cu();
 		void cv();
@@ -35,7 +35,7 @@ namespace nsoftware.core
 	interface ibp41bf {
 
 		ibp41km[] di(); // ListItems
-		ibp41k7 c9(string name, byte[] data); // OpenItem
+		RecordData c9(string name, byte[] data); // OpenItem
 		ibp41km[] dh(string filter); // FindItems
 		IntPtr dj(); // GetHandle
 		string dd(string name, string defaultValue); // GetValue

@@ -75,7 +75,7 @@ namespace nsoftware.core {
                     hash.TransformBlock(digest, 0, digest.Length, digest, 0);
                 }
                 hash.TransformFinalBlock(salt, 0, salt.Length);
-                digest = ibp41jc.a(hash);
+                digest = CryptoHelper.a(hash);
 
                 for (int inner = 1; inner < iterations; inner++) {
                     hash.Initialize();

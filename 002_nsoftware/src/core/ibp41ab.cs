@@ -88,7 +88,7 @@ namespace nsoftware.core
 
 		public void a(int value)
 		{
-			if (value < 0 || value > 1) throw new ibp41gl(503, "Invalid AccountType.");
+			if (value < 0 || value > 1) throw new LibraryException(503, "Invalid AccountType.");
 			accountType = value;
 		}
 

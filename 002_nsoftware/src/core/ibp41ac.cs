@@ -61,7 +61,7 @@ namespace nsoftware.core
 			if (value == -1) {
 				expMonth = value;
 			} else {
-				if (value < 1 || value > 12) throw new ibp41gl(505, "Invalid expiration month. (Must be between 1 and 12).");
+				if (value < 1 || value > 12) throw new LibraryException(505, "Invalid expiration month. (Must be between 1 and 12).");
 				expMonth = value;
 			}
 		}
@@ -72,7 +72,7 @@ namespace nsoftware.core
 				expYear = -1;
 			} else {
 				if (2000 <= value && value <= 2099) value -= 2000;
-				if (value < 0 || value > 99) throw new ibp41gl(505, "Invalid expiration year (must be between 2000 and 2099).");
+				if (value < 0 || value > 99) throw new LibraryException(505, "Invalid expiration year (must be between 2000 and 2099).");
 				expYear = value;
 			}
 		}
@@ -86,13 +86,13 @@ namespace nsoftware.core
 
 		public void c(int value)
 		{
-			if (value < 0 || value >= 18) throw new ibp41gl(507, "Invalid card type.");
+			if (value < 0 || value >= 18) throw new LibraryException(507, "Invalid card type.");
 			cardType = value;
 		}
 
 		public void b(int value)
 		{
-			if (value < 0 || value > 2) throw new ibp41gl(503, "Invalid enumeration for CVVIndicator.");
+			if (value < 0 || value > 2) throw new LibraryException(503, "Invalid enumeration for CVVIndicator.");
 			cvvIndicator = value;
 		}
 
@@ -202,7 +202,7 @@ namespace nsoftware.core
 				if (!xml.i(path)) return "";
 				xml.j(path);
 				return xml.t();
-			} catch (ibp41gl){
+			} catch (LibraryException){
 				return "";
 			}
 		}

@@ -91,11 +91,11 @@ internal class ibp41ad : ibp41c3
 		uint expectedSize = (uint)(trailer[4] | trailer[5] << 8 | trailer[6] << 16 | trailer[7] << 24);
 		if (expectedCrc != ~crc)
 		{
-			throw new ibp41gl(127, "The GZIP CRC-32 checksum is incorrect.");
+			throw new LibraryException(127, "The GZIP CRC-32 checksum is incorrect.");
 		}
 		if (expectedSize != size)
 		{
-			throw new ibp41gl(127, "The GZIP data size is incorrect.");
+			throw new LibraryException(127, "The GZIP data size is incorrect.");
 		}
 	}
 }

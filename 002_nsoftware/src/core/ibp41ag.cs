@@ -7,7 +7,7 @@ namespace nsoftware.core {
   internal class ibp41ag {
     public int a = 0;
     public byte[] b = ibp41x.ho;
-    internal ibp41ag(ibp41iy buffer) {
+    internal ibp41ag(Packet buffer) {
       a = buffer.f();
       int length = buffer.f();
       b = buffer.e(length);

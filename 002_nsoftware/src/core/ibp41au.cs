@@ -32,13 +32,13 @@ namespace nsoftware.core {
 	        encodings[4] = "binary";
 	        transferEncodings = encodings;
 	        extensionTypes = new Hashtable();
-            ibp41gj.a(extensionTypes, "htm", new string[] { "text/html", transferEncodings[1] });
-            ibp41gj.a(extensionTypes, "txt", new string[] { "text/plain", transferEncodings[1] });
-            ibp41gj.a(extensionTypes, "jpg", new string[] { "image/jpg", transferEncodings[2] });
-            ibp41gj.a(extensionTypes, "gif", new string[] { "image/gif", transferEncodings[2] });
-            ibp41gj.a(extensionTypes, "bmp", new string[] { "image/bmp", transferEncodings[2] });
-            ibp41gj.a(extensionTypes, "pdf", new string[] { "application/pdf", transferEncodings[2] });
-            ibp41gj.a(extensionTypes, "exe", new string[] { "application/stream", transferEncodings[2] });
+            SystemHelper.a(extensionTypes, "htm", new string[] { "text/html", transferEncodings[1] });
+            SystemHelper.a(extensionTypes, "txt", new string[] { "text/plain", transferEncodings[1] });
+            SystemHelper.a(extensionTypes, "jpg", new string[] { "image/jpg", transferEncodings[2] });
+            SystemHelper.a(extensionTypes, "gif", new string[] { "image/gif", transferEncodings[2] });
+            SystemHelper.a(extensionTypes, "bmp", new string[] { "image/bmp", transferEncodings[2] });
+            SystemHelper.a(extensionTypes, "pdf", new string[] { "application/pdf", transferEncodings[2] });
+            SystemHelper.a(extensionTypes, "exe", new string[] { "application/stream", transferEncodings[2] });
 	    }
 	    
 	    protected internal ibp41d sb = new ibp41d();
@@ -123,10 +123,10 @@ namespace nsoftware.core {
 	    public void  l(String parameters)
 	    {
 	        sj = "";
-	        ibp41d list = ibp41jz.a(parameters);
+	        ibp41d list = HeaderAttribute.a(parameters);
 	        for (int i = 0; i < list.c(); i++)
 	        {
-	            ibp41jz parameter = (ibp41jz) list.b(i);
+	            HeaderAttribute parameter = (HeaderAttribute) list.b(i);
 	            if (parameter.c("filename"))
 	            {
 	                sl = parameter.a();
@@ -202,10 +202,10 @@ namespace nsoftware.core {
 	    public void  b(String parameters)
 	    {
 	        sf = "";
-	        ibp41d list = ibp41jz.a(parameters);
+	        ibp41d list = HeaderAttribute.a(parameters);
 	        for (int i = 0; i < list.c(); i++)
 	        {
-	            ibp41jz parameter = (ibp41jz) list.b(i);
+	            HeaderAttribute parameter = (HeaderAttribute) list.b(i);
 	            if (parameter.c("name"))
 	            {
 	                sm = parameter.a();
@@ -274,7 +274,7 @@ namespace nsoftware.core {
 	            try
 	            {
 	                String extension = ibp41i.a(fileName, dot + 1).ToLower();
-	                String[] typeInfo = (String[]) ibp41gj.a(extensionTypes, extension);
+	                String[] typeInfo = (String[]) SystemHelper.a(extensionTypes, extension);
 	                if (typeInfo != null)
 	                {
 	                    d(typeInfo[0]);

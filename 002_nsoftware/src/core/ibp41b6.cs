@@ -104,7 +104,7 @@ namespace nsoftware.core
 		public void a(bool value)
 		{
 			if (value && ibp41dp.a[n()].c[29].Equals("NULL")) {
-				throw new ibp41gl(202, "This gateway does not support TestMode.");
+				throw new LibraryException(202, "This gateway does not support TestMode.");
 			}
 			testMode = value;
 			
@@ -115,7 +115,7 @@ namespace nsoftware.core
 		{
 			if (value < 0 || value >= 68 || ibp41dp.a[value].a == -1) {
 				string message = "Invalid Gateway (Please see help file for valid values).";
-				throw new ibp41gl(503, message);
+				throw new LibraryException(503, message);
 			}
 				gateway = value;
 			p();
@@ -128,7 +128,7 @@ namespace nsoftware.core
             if (value < 0 || value > 1)
             {
                 string message = "Data out of range (Please see help file for valid values).";
-                throw new ibp41gl(503, message);
+                throw new LibraryException(503, message);
             }
 			transactionType = value;
 		}
@@ -247,10 +247,10 @@ namespace nsoftware.core
         // Builds and sends the request, then parses the response.
 		public void e()
         {
-        	ibp41gl error = null;
+        	LibraryException error = null;
         	if (n() == 0) {
         		string message = "Must specify gateway";
-        		throw new ibp41gl(510, message);
+        		throw new LibraryException(510, message);
         	}
         	am();
         	i(0);
@@ -265,7 +265,7 @@ namespace nsoftware.core
         		if (n() == 44 || n() == 45 || n() == 46) {
 					a5(bl());
         		} else @as();
-        	}catch(ibp41gl ex){
+        	}catch(LibraryException ex){
         		error = ex;
         	}
         	base.c.aia = ibp41i.a(bn());
@@ -365,7 +365,7 @@ namespace nsoftware.core
 			else agd.Clear();
 			if (n() > 0 && n() < 68) {
 				for (int index = 0; index < ibp41dp.a[n()].f * 2; index += 2) {
-					if (index > 20) throw new ibp41gl(503, "Maximum number of special fields exceeded.");
+					if (index > 20) throw new LibraryException(503, "Maximum number of special fields exceeded.");
 					d(ibp41dp.a[n()].e[index], ibp41dp.a[n()].e[index + 1]);
 				}
 			}
@@ -392,9 +392,9 @@ namespace nsoftware.core
 		internal override void bm(byte[] data)
 		{
             int index, lineEnd;
-			ibp41hy response;
+			ByteBuffer response;
 			string message;
-			ibp41hy hashData;
+			ByteBuffer hashData;
 			string computedHash;
 			ibp41il xml;
 			string prefix;
@@ -402,7 +402,7 @@ namespace nsoftware.core
 			agf = new ibp41ai(0);
 			base.f = new ibp41ai(0);
 			base.g = new ibp41ai(0);
-			response = new ibp41hy();
+			response = new ByteBuffer();
 			response.e(data);
 			switch (n()) {
 				case 1:
@@ -413,7 +413,7 @@ namespace nsoftware.core
 					a(ibp41dp.a[n()].d, response.d(), ',', true);
 					if (!ibp41dp.a[1].e[1].Equals("3.0") && age.Length > 0)
 					{
-						hashData = new ibp41hy();
+						hashData = new ByteBuffer();
 						hashData.a(age);
 						hashData.e(ibp41i.e(d()));
 						hashData.e(ibp41i.e(base.c.a()));
@@ -421,7 +421,7 @@ namespace nsoftware.core
 						computedHash = ibp41i.b(ibp41i.a(8, ibp41i.a(6, hashData.f())));
 						if (!ibp41i.b(computedHash, base.g.b(37)))
 						{
-							throw new ibp41gl(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
+							throw new LibraryException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
 						}
 					}
 					break;
@@ -596,7 +596,7 @@ namespace nsoftware.core
 					break;
 				default:
 					message = "Invalid Gateway or Gateway not specified: ParseResponse";
-					throw new ibp41gl(503, message);
+					throw new LibraryException(503, message);
 			}
 			for (index = 0; index < 4; index++) {
 				prefix = ibp41dp.a[n()].i[index];
@@ -640,7 +640,7 @@ namespace nsoftware.core
 								else {
 									if (ibp41dp.a[n()].g[transactionType].Equals("NULL")) {
 										string message = "Invalid transaction type for this Gateway. Please see help file.";
-										throw new ibp41gl(511, message);
+										throw new LibraryException(511, message);
 									}
 									f(ibp41dp.a[n()].c[index], ibp41dp.a[n()].g[transactionType]);
 								}
@@ -772,7 +772,7 @@ namespace nsoftware.core
 					if (ibp41dp.a[n()].j == null) return "";
 					return ibp41dp.a[n()].j[q() ? 1 : 0];
 				default:
-					throw new ibp41gl(508, "Error Indexing FieldVals.");
+					throw new LibraryException(508, "Error Indexing FieldVals.");
 			}
 		}
 
@@ -811,7 +811,7 @@ namespace nsoftware.core
 					}
 					break;
 				case 25:
-					if (transactionAmount.IndexOf(".") != -1) throw new ibp41gl(511, "For this gateway the TransactionAmount must be formatted as the number of pennies with no decimal point.");
+					if (transactionAmount.IndexOf(".") != -1) throw new LibraryException(511, "For this gateway the TransactionAmount must be formatted as the number of pennies with no decimal point.");
 					break;
 				case 44:
 				case 45:

@@ -89,7 +89,7 @@ namespace nsoftware.core
 					i.j(name);
 					return i.t();
 				}
-				catch (ibp41gl) {
+				catch (LibraryException) {
 					return ibp41d4.hx;
 				}
 			}
@@ -226,7 +226,7 @@ namespace nsoftware.core
 					i.j(prefix + names[field]);
 					a(field, i.t());
 				}
-				catch (ibp41gl) {
+				catch (LibraryException) {
 				}
 			}
 		}

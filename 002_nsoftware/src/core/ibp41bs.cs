@@ -215,15 +215,15 @@ namespace nsoftware.core {
                 inverseQ = primeQ.a(primeP);
             }
             RSAParameters parameters = new RSAParameters();
-            parameters.Modulus = ibp41jc.a(modulus);
-            parameters.Exponent = ibp41jc.a(exponent);
+            parameters.Modulus = CryptoHelper.a(modulus);
+            parameters.Exponent = CryptoHelper.a(exponent);
             if (includePrivateParameters) {
-                parameters.P = ibp41jc.a(primeP);
-                parameters.Q = ibp41jc.a(primeQ);
-                parameters.DP = ibp41jc.a(exponentP);
-                parameters.DQ = ibp41jc.a(exponentQ);
-                parameters.InverseQ = ibp41jc.a(inverseQ);
-                parameters.D = ibp41jc.a(privateExponent);
+                parameters.P = CryptoHelper.a(primeP);
+                parameters.Q = CryptoHelper.a(primeQ);
+                parameters.DP = CryptoHelper.a(exponentP);
+                parameters.DQ = CryptoHelper.a(exponentQ);
+                parameters.InverseQ = CryptoHelper.a(inverseQ);
+                parameters.D = CryptoHelper.a(privateExponent);
             }
             return parameters;
         }
@@ -256,8 +256,8 @@ namespace nsoftware.core {
                     throw new CryptographicException("Invalid RSA paramete: D" +
                                                                                 " cannot be zero.");
             }
-            if ((checkKeySize) && (!ibp41jc.a(LegalKeySizesValue, newModulus.m())))
-                ibp41jc.a(LegalKeySizesValue);
+            if ((checkKeySize) && (!CryptoHelper.a(LegalKeySizesValue, newModulus.m())))
+                CryptoHelper.a(LegalKeySizesValue);
             modulus = newModulus;
             exponent = newExponent;
             privateExponent = newPrivateExponent;

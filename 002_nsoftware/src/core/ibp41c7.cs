@@ -14,10 +14,10 @@ namespace nsoftware.core
         private object sendLock;
         private object receiveLock;
         private byte[] pendingInput;
-        private ibp41ea currentContext;
-        private ibp41ea pendingContext;
+        private HandshakeParameters currentContext;
+        private HandshakeParameters pendingContext;
         private int state;
-        private ibp41iy handshakeMessages;
+        private Packet handshakeMessages;
         private RandomNumberGenerator random;
         private bool authenticateClients;
         private ibp41km certificate;
@@ -26,7 +26,7 @@ namespace nsoftware.core
         private ibp41gb sessionCache;
         private int protocols;
         private string serverName;
-        private ibp41iy outputBuffer;
+        private Packet outputBuffer;
         private string cipherSuites;
         private byte[] undeliveredData;
         private long byteCount;
@@ -39,7 +39,7 @@ namespace nsoftware.core
             this.sendLock = new object();
             this.receiveLock = new object();
             this.pendingInput = null;
-            this.handshakeMessages = new ibp41iy();
+            this.handshakeMessages = new Packet();
             this.random = null;
             this.authenticateClients = false;
             this.certificate = null;
@@ -137,7 +137,7 @@ namespace nsoftware.core
             catch (Exception ex)
             {
                 this.HandleError(ex);
-                throw new ibp41gl(ex);
+                throw new LibraryException(ex);
             }
         }
 
@@ -152,7 +152,7 @@ namespace nsoftware.core
             lock(this.receiveLock)
             {
             int pendingLength = (this.pendingInput != null) ? this.pendingInput.Length : 0;
-            ibp41iy data = new ibp41iy(pendingLength + count);
+            Packet data = new Packet(pendingLength + count);
             if (pendingLength > 0)
             {
                 data.a(this.pendingInput);
@@ -167,11 +167,11 @@ namespace nsoftware.core
             catch (Exception ex)
             {
                 this.HandleError(ex);
-                if (ex is ibp41gl)
+                if (ex is LibraryException)
                 {
                     throw;
                 }
-                throw new ibp41gl(ex);
+                throw new LibraryException(ex);
             }
             if ((this.state == 20) && (this.connection != null))
             {
@@ -200,11 +200,11 @@ namespace nsoftware.core
                     catch (Exception ex)
                     {
                         this.HandleError(ex);
-                        if (ex is ibp41gl)
+                        if (ex is LibraryException)
                         {
                             throw;
                         }
-                        throw new ibp41gl(ex);
+                        throw new LibraryException(ex);
                     }
                 }
             }
@@ -219,7 +219,7 @@ namespace nsoftware.core
         {
             if (this.connection != null)
             {
-                this.connection.cs(new ibp41gl(code, message));
+                this.connection.cs(new LibraryException(code, message));
             }
             if (this.listener != null)
             {
@@ -233,14 +233,14 @@ namespace nsoftware.core
 
         private void HandleError(Exception exception)
         {
-            ibp41gl error;
-            if ((exception is ibp41gl))
+            LibraryException error;
+            if ((exception is LibraryException))
             {
-                error = (ibp41gl) exception;
+                error = (LibraryException) exception;
             }
             else
             {
-                error = new ibp41gl(exception);
+                error = new LibraryException(exception);
             }
             if (this.connection != null)
             {
@@ -273,18 +273,18 @@ namespace nsoftware.core
             bool accepted;
             if (this.listener != null)
             {
-                bool[] accept = new bool[1] { status == ibp41is.j };
+                bool[] accept = new bool[1] { status == TlsUtil.j };
                 this.listener.ba(encoded, cert.w(), cert.i(), statusText, accept);
                 accepted = accept[0];
             }
             else
             {
-                accepted = (status == ibp41is.j);
+                accepted = (status == TlsUtil.j);
             }
             return accepted;
         }
 
-        private void NotifyHandshakeEnd(ibp41gl error)
+        private void NotifyHandshakeEnd(LibraryException error)
         {
             if (this.listener != null)
             {
@@ -310,12 +310,12 @@ namespace nsoftware.core
 
         private void BeginBuffering()
         {
-            this.outputBuffer = new ibp41iy(0x4000);
+            this.outputBuffer = new Packet(0x4000);
         }
 
         private void FlushBuffered()
         {
-            ibp41iy buffered = this.outputBuffer;
+            Packet buffered = this.outputBuffer;
             this.outputBuffer = null;
             this.Write(buffered);
         }
@@ -336,19 +336,19 @@ namespace nsoftware.core
             }
         }
 
-        private void SendRecord(byte contentType, short version, ibp41iy body)
+        private void SendRecord(byte contentType, short version, Packet body)
         {
             this.SendRecord(contentType, version, body.a(), 0, body.j());
         }
 
         private void SendRecord(byte contentType, short version, byte[] buffer, int offset, int count)
         {
-            ibp41iy record = this.CreateRecord(contentType, version);
+            Packet record = this.CreateRecord(contentType, version);
             record.f(count);
             record.a(buffer, offset, count);
             if ((this.currentContext != null) && this.currentContext.d())
             {
-                this.EncryptAndWrite(new ibp41iy(record.k()));
+                this.EncryptAndWrite(new Packet(record.k()));
             }
             else
             {
@@ -356,25 +356,25 @@ namespace nsoftware.core
             }
         }
 
-        private void SendHandshake(ibp41iy message)
+        private void SendHandshake(Packet message)
         {
             this.WriteHandshakeLength(message);
             this.handshakeMessages.a(message.k());
             this.SendRecord(0x16, this.pendingContext.aaq, message);
         }
 
-        private void WriteHandshakeLength(ibp41iy message)
+        private void WriteHandshakeLength(Packet message)
         {
             int length = message.j() - 4;
             message.a(1, length);
         }
 
-        private void EncryptAndWrite(ibp41iy record)
+        private void EncryptAndWrite(Packet record)
         {
             byte contentType = record.b();
             short version = record.f();
             int length = record.f();
-            ibp41iy plain = new ibp41iy();
+            Packet plain = new Packet();
             int blockSize = this.currentContext.o.abf.s();
             byte[] content = record.e(length);
             plain.a(content);
@@ -392,13 +392,13 @@ namespace nsoftware.core
             }
             plain.j(padding);
             byte[] encrypted = this.currentContext.o.abf.b(plain.k());
-            ibp41iy output = this.CreateRecord(contentType, version);
+            Packet output = this.CreateRecord(contentType, version);
             output.f(encrypted.Length);
             output.a(encrypted);
             this.Write(output);
         }
 
-        private void Write(ibp41iy data)
+        private void Write(Packet data)
         {
             byte[] buffer = data.a();
             int count = data.j();
@@ -415,17 +415,17 @@ namespace nsoftware.core
             }
         }
 
-        private ibp41iy CreateRecord(byte contentType, short version)
+        private Packet CreateRecord(byte contentType, short version)
         {
-            ibp41iy record = new ibp41iy();
+            Packet record = new Packet();
             record.a(contentType);
             record.a(version);
             return record;
         }
 
-        private ibp41iy CreateHandshake(byte messageType)
+        private Packet CreateHandshake(byte messageType)
         {
-            ibp41iy message = new ibp41iy();
+            Packet message = new Packet();
             message.a(messageType);
             message.b(0);
             return message;
@@ -435,8 +435,8 @@ namespace nsoftware.core
         {
             for (int i = 0; i < records.c(); i++)
             {
-                ibp41iy raw = (ibp41iy) records.d(i);
-                ibp41iy record = raw;
+                Packet raw = (Packet) records.d(i);
+                Packet record = raw;
                 if (this.state == 20)
                 {
                     this.Deliver(record.a(), 0, record.j());
@@ -472,7 +472,7 @@ namespace nsoftware.core
                             }
                             else
                             {
-                                throw new ibp41gl(0x116, "SSL data packet with unknown Content Type");
+                                throw new LibraryException(0x116, "SSL data packet with unknown Content Type");
                             }
                             break;
                     }
@@ -480,20 +480,20 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessSsl2Record(ibp41iy record)
+        private void ProcessSsl2Record(Packet record)
         {
             record.b();
             int length = record.k(0) & 0x7fff;
             byte messageType = record.b();
             if (messageType != 1)
             {
-                throw new ibp41gl(0x116, "SSL 2.0 not supported");
+                throw new LibraryException(0x116, "SSL 2.0 not supported");
             }
             this.AddHandshakeMessage(messageType, record, 2, length);
             this.ProcessSsl2ClientHello(record);
         }
 
-        private void AddHandshakeMessage(byte messageType, ibp41iy data, int offset, int count)
+        private void AddHandshakeMessage(byte messageType, Packet data, int offset, int count)
         {
             if (messageType == 0)
             {
@@ -503,9 +503,9 @@ namespace nsoftware.core
             this.handshakeMessages.a(message);
         }
 
-        private ibp41iy DecryptRecord(ibp41iy record)
+        private Packet DecryptRecord(Packet record)
         {
-            ibp41iy result = new ibp41iy();
+            Packet result = new Packet();
             byte contentType = record.b();
             result.a(contentType);
             short version = record.f();
@@ -522,7 +522,7 @@ namespace nsoftware.core
                     if (decrypted[i] != (byte) padding)
                     {
                         this.SendAlert(2, 20);
-                        throw new ibp41gl(0x11e, "Invalid padding found in encrypted packet");
+                        throw new LibraryException(0x11e, "Invalid padding found in encrypted packet");
                     }
                 }
             }
@@ -535,15 +535,15 @@ namespace nsoftware.core
                 if (decrypted[dataLength + i] != mac[i])
                 {
                     this.SendAlert(2, 20);
-                    throw new ibp41gl(0x11e, "Invalid MAC found in encrypted packet");
+                    throw new LibraryException(0x11e, "Invalid MAC found in encrypted packet");
                 }
             }
             result.f(dataLength);
             result.a(decrypted, 0, dataLength);
-            return new ibp41iy(result.a(), 0, result.j());
+            return new Packet(result.a(), 0, result.j());
         }
 
-        private void KeepRemainder(ibp41iy data, int offset)
+        private void KeepRemainder(Packet data, int offset)
         {
             int remaining = data.j() - offset;
             if (remaining == 0)
@@ -556,7 +556,7 @@ namespace nsoftware.core
             }
         }
 
-        private ibp41iy ReadRecord(ibp41iy data, int offset)
+        private Packet ReadRecord(Packet data, int offset)
         {
             int available = data.j() - offset;
             if (available < 5)
@@ -565,7 +565,7 @@ namespace nsoftware.core
                 return null;
             }
             byte contentType = data.g(offset);
-            if (ibp41is.a(contentType))
+            if (TlsUtil.a(contentType))
             {
                 int length = data.k(offset + 3);
                 if (available < (length + 5))
@@ -574,7 +574,7 @@ namespace nsoftware.core
                     return null;
                 }
                 int count = length + 5;
-                return new ibp41iy(data.a(), offset, count);
+                return new Packet(data.a(), offset, count);
             }
             int ssl2Length = data.k(0) & 0x7fff;
             if (available < (ssl2Length + 2))
@@ -582,17 +582,17 @@ namespace nsoftware.core
                 this.KeepRemainder(data, offset);
                 return null;
             }
-            return new ibp41iy(data.a(), offset, ssl2Length + 2);
+            return new Packet(data.a(), offset, ssl2Length + 2);
         }
 
-        private ibp41d SplitRecords(ibp41iy data)
+        private ibp41d SplitRecords(Packet data)
         {
             ibp41d records = new ibp41d();
             int offset = 0;
             bool more = true;
             while (more)
             {
-                ibp41iy record = this.ReadRecord(data, offset);
+                Packet record = this.ReadRecord(data, offset);
                 if ((record != null) && (record.j() != 0))
                 {
                     records.Add(record);
@@ -606,7 +606,7 @@ namespace nsoftware.core
             return records;
         }
 
-        private void ProcessApplicationData(ibp41iy record)
+        private void ProcessApplicationData(Packet record)
         {
             record.f();
             if (this.connection != null)
@@ -620,7 +620,7 @@ namespace nsoftware.core
                     delivered = this.Deliver(this.undeliveredData, 0, this.undeliveredData.Length);
                     if (delivered < this.undeliveredData.Length)
                     {
-                        ibp41iy remaining = new ibp41iy();
+                        Packet remaining = new Packet();
                         remaining.a(this.undeliveredData, delivered, this.undeliveredData.Length - delivered);
                         remaining.a(buffer, offset, length);
                         this.undeliveredData = remaining.a();
@@ -656,12 +656,12 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessAlert(ibp41iy record)
+        private void ProcessAlert(Packet record)
         {
             record.h();
             byte level = record.b();
             byte description = record.b();
-            string text = ibp41is.a((int) description);
+            string text = TlsUtil.a((int) description);
             if (description == 0)
             {
                 this.FlushUndelivered();
@@ -670,7 +670,7 @@ namespace nsoftware.core
             }
             else if (level == 2)
             {
-                this.HandleError(new ibp41gl(0x11e, "Received fatal alert: " + text));
+                this.HandleError(new LibraryException(0x11e, "Received fatal alert: " + text));
             }
             else
             {
@@ -686,7 +686,7 @@ namespace nsoftware.core
             this.currentContext.a(this.pendingContext);
         }
 
-        private void ProcessHandshake(ibp41iy record)
+        private void ProcessHandshake(Packet record)
         {
             short version = record.f();
             int remaining = record.f();
@@ -764,7 +764,7 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessHelloRequest(ibp41iy record, int length)
+        private void ProcessHelloRequest(Packet record, int length)
         {
             this.Log("HelloRequest message received; server wants to renegotiate connection");
             if (this.state == 10)
@@ -773,7 +773,7 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessClientHello(ibp41iy record, int length)
+        private void ProcessClientHello(Packet record, int length)
         {
             this.Log("ClientHello message received");
             if ((this.state != 10) && (this.state != 2))
@@ -798,11 +798,11 @@ namespace nsoftware.core
             {
                 suites[i] = record.f();
             }
-            ibp41cf suite = ibp41cf.a(suites, this.certificate, this.cipherSuites, this.authenticateClients);
+            CipherSuite suite = CipherSuite.a(suites, this.certificate, this.cipherSuites, this.authenticateClients);
             if (suite == null)
             {
                 this.SendAlert(2, 40);
-                throw new ibp41gl(0x116, "Could not agree on a cipher suite");
+                throw new LibraryException(0x116, "Could not agree on a cipher suite");
             }
             this.Log("Choosing Cipher Suite " + suite);
             byte[] compressionMethods = record.e((int) record.b());
@@ -818,7 +818,7 @@ namespace nsoftware.core
             if (compression != 0)
             {
                 this.SendAlert(2, 40);
-                throw new ibp41gl(0x116, "Could not agree on a compression method");
+                throw new LibraryException(0x116, "Could not agree on a compression method");
             }
             this.pendingContext.aas = sessionId;
             this.pendingContext.n.a(suite.q());
@@ -828,13 +828,13 @@ namespace nsoftware.core
             this.SendServerReply(cached);
         }
 
-        private void ProcessSsl2ClientHello(ibp41iy record)
+        private void ProcessSsl2ClientHello(Packet record)
         {
             this.Log("ClientHello (SSL2) message received");
             short version = record.f();
             if (version < 0x300)
             {
-                throw new ibp41gl(0x116, "SSL2 not supported");
+                throw new LibraryException(0x116, "SSL2 not supported");
             }
             this.pendingContext = this.CreateContext();
             this.pendingContext.aar = version;
@@ -848,11 +848,11 @@ namespace nsoftware.core
             {
                 suites[i] = record.d();
             }
-            ibp41cf suite = ibp41cf.a(suites, this.certificate, this.cipherSuites, this.authenticateClients);
+            CipherSuite suite = CipherSuite.a(suites, this.certificate, this.cipherSuites, this.authenticateClients);
             if (suite == null)
             {
                 this.SendAlert(2, 40);
-                throw new ibp41gl(0x116, "Could not agree on a cipher suite");
+                throw new LibraryException(0x116, "Could not agree on a cipher suite");
             }
             this.Log("Choosing Cipher Suite " + suite);
             byte[] sessionId = record.e(sessionIdLength);
@@ -860,7 +860,7 @@ namespace nsoftware.core
             byte[] challenge = record.e(challengeLength);
             if (challengeLength < 0x10)
             {
-                throw new ibp41gl(0x116, "SSL2 ClientHello challenge too short");
+                throw new LibraryException(0x116, "SSL2 ClientHello challenge too short");
             }
             if ((challengeLength > 0x10) && (challengeLength < 0x20))
             {
@@ -922,7 +922,7 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessServerHello(ibp41iy record, int length)
+        private void ProcessServerHello(Packet record, int length)
         {
             this.Log("ServerHello message received");
             if (this.state != 0)
@@ -974,7 +974,7 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessCertificate(ibp41iy record, int length)
+        private void ProcessCertificate(Packet record, int length)
         {
             this.Log("Certificate message received");
             if (!((this.isClient && (this.state == 1)) || (!this.isClient && (this.state == 3))))
@@ -997,7 +997,7 @@ namespace nsoftware.core
             }
             if ((this.pendingContext.aaw.c() == 0) && !this.isClient && this.authenticateClients)
             {
-                throw new ibp41gl(0x114, "Client did not send any certificates and SSLAuthenticateClients is true");
+                throw new LibraryException(0x114, "Client did not send any certificates and SSLAuthenticateClients is true");
             }
             this.VerifyCertificate(this.pendingContext.c());
             if (!this.isClient)
@@ -1006,7 +1006,7 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessCertificateVerify(ibp41iy record, int length)
+        private void ProcessCertificateVerify(Packet record, int length)
         {
             this.Log("CertificateVerify message received");
             if (this.state != 4)
@@ -1022,17 +1022,17 @@ namespace nsoftware.core
             }
             else
             {
-                hash = ibp41jc.b("MD5SHA1", ibp41d4.r).ComputeHash(messages);
+                hash = CryptoHelper.b("MD5SHA1", ibp41d4.r).ComputeHash(messages);
             }
             if (this.pendingContext.b(hash, signature) == false)
             {
                 this.Log("Could not validate client certificate verify message");
-                throw new ibp41gl(0x114, "Could not verify certificate verify signature");
+                throw new LibraryException(0x114, "Could not verify certificate verify signature");
             }
             this.state = 8;
         }
 
-        private void ProcessServerKeyExchange(ibp41iy record, int length)
+        private void ProcessServerKeyExchange(Packet record, int length)
         {
             this.Log("ServerKeyExchange message received");
             if (this.state != 1)
@@ -1049,7 +1049,7 @@ namespace nsoftware.core
             this.ReadDiffieHellmanParameters(record, length);
         }
 
-        private void ProcessCertificateRequest(ibp41iy record, int length)
+        private void ProcessCertificateRequest(Packet record, int length)
         {
             this.Log("CertificateRequest message received");
             if (this.state != 1)
@@ -1076,9 +1076,9 @@ namespace nsoftware.core
             this.pendingContext.aap = true;
         }
 
-        private void ReadDiffieHellmanParameters(ibp41iy record, int length)
+        private void ReadDiffieHellmanParameters(Packet record, int length)
         {
-            ibp41gr keys = ibp41gr.b();
+            DiffieHellman keys = DiffieHellman.b();
             int start = record.e();
             keys.a(record.e((int) record.f()));
             keys.b(record.e((int) record.f()));
@@ -1093,7 +1093,7 @@ namespace nsoftware.core
             this.pendingContext.m = keys;
         }
 
-        private void ReadRsaParameters(ibp41iy record, int length)
+        private void ReadRsaParameters(Packet record, int length)
         {
             RSAParameters parameters = new RSAParameters();
             int start = record.e();
@@ -1131,7 +1131,7 @@ namespace nsoftware.core
             }
         }
 
-        private void ProcessFinished(ibp41iy record, int length)
+        private void ProcessFinished(Packet record, int length)
         {
             if (this.state != 8)
             {
@@ -1145,13 +1145,13 @@ namespace nsoftware.core
                 if (expected[i] != received[i])
                 {
                     this.SendAlert(2, 40);
-                    throw new ibp41gl(0x11e, "Could not verify the Finished message received");
+                    throw new LibraryException(0x11e, "Could not verify the Finished message received");
                 }
             }
             this.Log("Finished message received and verified successfully");
         }
 
-        private void ProcessClientKeyExchange(ibp41iy record, int length)
+        private void ProcessClientKeyExchange(Packet record, int length)
         {
             if ((this.state != 8) && (this.state != 4))
             {
@@ -1167,7 +1167,7 @@ namespace nsoftware.core
             this.ReadDiffieHellmanPublicKey(record, length);
         }
 
-        private void ReadRsaPreMasterSecret(ibp41iy record, int length)
+        private void ReadRsaPreMasterSecret(Packet record, int length)
         {
             this.Log("ClientKeyExchange message with rsa encrypted pre-master-secret received");
             int count = length;
@@ -1189,7 +1189,7 @@ namespace nsoftware.core
             this.Clear(preMasterSecret);
         }
 
-        private void ReadDiffieHellmanPublicKey(ibp41iy record, int length)
+        private void ReadDiffieHellmanPublicKey(Packet record, int length)
         {
             this.Log("ClientKeyExchange with client's diffie-hellman public key received");
             byte[] publicKey = record.e((int) record.f());
@@ -1201,12 +1201,12 @@ namespace nsoftware.core
             {
                 if (this.pendingContext.c() == null)
                 {
-                    throw new ibp41gl(0x114, "Client has no certificate and didn't provide DH keys");
+                    throw new LibraryException(0x114, "Client has no certificate and didn't provide DH keys");
                 }
-                throw new ibp41gl(0x116, "Certificates with Fixed Diffie-Hellman keys not supported at this time");
+                throw new LibraryException(0x116, "Certificates with Fixed Diffie-Hellman keys not supported at this time");
             }
             byte[] sharedSecret = this.pendingContext.m.c();
-            this.GenerateMasterSecret(ibp41ea.a(sharedSecret));
+            this.GenerateMasterSecret(HandshakeParameters.a(sharedSecret));
             this.Clear(sharedSecret);
         }
 
@@ -1214,11 +1214,11 @@ namespace nsoftware.core
         {
             string text = "Negotiated SSL parameters:";
             text = (text + " Protocol: " + (this.currentContext.e() ? "SSL3" : "TLS1")) + " Cipher: " + this.currentContext.n.abf.r() + " Cipher strength: " + (this.currentContext.n.abf.h() * 8);
-            ibp41cf suite = this.currentContext.n.abf;
+            CipherSuite suite = this.currentContext.n.abf;
             text = (text + " Hash: " + suite.e()) + " Hash Strength: " + ibp41i.b((long) suite.m(), 4) + " Key exchange: " + suite.p();
             text = text + " Key exchange strength: " + this.currentContext.b();
             this.Log(text);
-            this.handshakeMessages = new ibp41iy();
+            this.handshakeMessages = new Packet();
             this.state = 10;
             this.NotifyHandshakeEnd(null);
         }
@@ -1227,15 +1227,15 @@ namespace nsoftware.core
         {
             this.SendAlert(2, 10);
             this.Log("Unexpected " + messageName + " message received from peer. Aborting.");
-            throw new ibp41gl(0x114, messageName);
+            throw new LibraryException(0x114, messageName);
         }
 
         private void SendClientHello()
         {
             this.state = 0;
-            this.handshakeMessages = new ibp41iy();
+            this.handshakeMessages = new Packet();
             this.pendingContext = this.CreateContext();
-            ibp41iy message = this.CreateHandshake(1);
+            Packet message = this.CreateHandshake(1);
             this.pendingContext.aar = this.GetClientVersion();
             message.a(this.pendingContext.aar);
             message.a(this.pendingContext.aau);
@@ -1248,7 +1248,7 @@ namespace nsoftware.core
             {
                 message.j(0);
             }
-            int[] suites = ibp41cf.b(this.cipherSuites);
+            int[] suites = CipherSuite.b(this.cipherSuites);
             message.f(suites.Length * 2);
             for (int i = 0; i < suites.Length; i++)
             {
@@ -1256,7 +1256,7 @@ namespace nsoftware.core
             }
             message.j(1);
             message.j(0);
-            ibp41iy extensions = this.CreateExtensions();
+            Packet extensions = this.CreateExtensions();
             if (extensions.j() > 0)
             {
                 message.f(extensions.j());
@@ -1266,9 +1266,9 @@ namespace nsoftware.core
             this.Log("ClientHello message sent");
         }
 
-        private ibp41iy CreateExtensions()
+        private Packet CreateExtensions()
         {
-            ibp41iy extensions = new ibp41iy();
+            Packet extensions = new Packet();
             if (a(this.serverName))
             {
                 byte[] name = ibp41i.d(this.serverName);
@@ -1282,9 +1282,9 @@ namespace nsoftware.core
             return extensions;
         }
 
-        private void SendServerHello(ibp41ea context)
+        private void SendServerHello(HandshakeParameters context)
         {
-            ibp41iy message = this.CreateHandshake(2);
+            Packet message = this.CreateHandshake(2);
             message.a(context.aaq);
             message.a(context.aav);
             message.j(context.aas.Length);
@@ -1297,14 +1297,14 @@ namespace nsoftware.core
 
         private void SendServerHelloDone()
         {
-            ibp41iy message = this.CreateHandshake(14);
+            Packet message = this.CreateHandshake(14);
             this.SendHandshake(message);
             this.Log("ServerHelloDone message sent");
         }
 
         private void SendCertificateRequest()
         {
-            ibp41iy message = this.CreateHandshake(13);
+            Packet message = this.CreateHandshake(13);
             message.j(2);
             message.j(1);
             message.j(2);
@@ -1328,7 +1328,7 @@ namespace nsoftware.core
 
         private void SendChangeCipherSpec()
         {
-            ibp41iy body = new ibp41iy();
+            Packet body = new Packet();
             body.j(1);
             this.SendRecord(20, this.pendingContext.aaq, body);
             if (this.isClient)
@@ -1349,10 +1349,10 @@ namespace nsoftware.core
             this.Log("ChangeCipherSpec message sent. Switching write context");
         }
 
-        private void SendFinished(ibp41ea context)
+        private void SendFinished(HandshakeParameters context)
         {
             string label = context.a(true);
-            ibp41iy message = this.CreateHandshake(20);
+            Packet message = this.CreateHandshake(20);
             message.a(this.ComputeFinished(context, label));
             this.SendHandshake(message);
             this.Log("Finished message sent");
@@ -1360,7 +1360,7 @@ namespace nsoftware.core
 
         private void SendAlert(int level, int description)
         {
-            ibp41iy body = new ibp41iy();
+            Packet body = new Packet();
             body.j(level);
             body.j(description);
             short version = (this.pendingContext != null) ? this.pendingContext.aaq : this.currentContext.aaq;
@@ -1374,20 +1374,20 @@ namespace nsoftware.core
 
         private void SendCertificate()
         {
-            ibp41iy message = this.CreateHandshake(11);
+            Packet message = this.CreateHandshake(11);
             if (this.certificate == null)
             {
                 message.b(0);
             }
             else
             {
-                ibp41iy chainData = new ibp41iy();
+                Packet chainData = new Packet();
                 ibp41km[] chain = null;
                 try
                 {
                     chain = this.certificate.v();
                 }
-                catch (ibp41gl)
+                catch (LibraryException)
                 {
                     this.ReportError(0x117, "Could not get certificate chain for our certificate");
                     chain = new ibp41km[] { this.certificate };
@@ -1436,17 +1436,17 @@ namespace nsoftware.core
 
         private void SendRsaServerKeyExchange()
         {
-            RSAParameters parameters = ibp41ea.a();
-            byte[] modulus = ibp41ea.a(parameters.Modulus);
-            byte[] exponent = ibp41ea.a(parameters.Exponent);
+            RSAParameters parameters = HandshakeParameters.a();
+            byte[] modulus = HandshakeParameters.a(parameters.Modulus);
+            byte[] exponent = HandshakeParameters.a(parameters.Exponent);
             this.pendingContext.a(parameters);
-            ibp41iy keyData = new ibp41iy(modulus.Length + exponent.Length + 4);
+            Packet keyData = new Packet(modulus.Length + exponent.Length + 4);
             keyData.f(modulus.Length);
             keyData.a(modulus);
             keyData.f(exponent.Length);
             keyData.a(exponent);
             byte[] data = keyData.k();
-            ibp41iy message = this.CreateHandshake(12);
+            Packet message = this.CreateHandshake(12);
             message.a(data);
             byte[] signature = this.SignKeyExchange(data);
             message.f(signature.Length);
@@ -1457,12 +1457,12 @@ namespace nsoftware.core
 
         private void SendDiffieHellmanServerKeyExchange()
         {
-            ibp41gr keys = ibp41gr.a();
+            DiffieHellman keys = DiffieHellman.a();
             keys.a(this.pendingContext.n.abf.i());
-            byte[] prime = ibp41ea.a(keys.g());
+            byte[] prime = HandshakeParameters.a(keys.g());
             byte[] generator = keys.d();
-            byte[] publicKey = ibp41ea.a(keys.c3());
-            ibp41iy keyData = new ibp41iy((prime.Length + generator.Length) + publicKey.Length + 6);
+            byte[] publicKey = HandshakeParameters.a(keys.c3());
+            Packet keyData = new Packet((prime.Length + generator.Length) + publicKey.Length + 6);
             keyData.f(prime.Length);
             keyData.a(prime);
             keyData.f(generator.Length);
@@ -1470,7 +1470,7 @@ namespace nsoftware.core
             keyData.f(publicKey.Length);
             keyData.a(publicKey);
             byte[] data = keyData.k();
-            ibp41iy message = this.CreateHandshake(12);
+            Packet message = this.CreateHandshake(12);
             message.a(data);
             if (!this.pendingContext.n.abf.k())
             {
@@ -1506,7 +1506,7 @@ namespace nsoftware.core
             preMasterSecret[0] = (byte) (this.pendingContext.aar >> 8);
             preMasterSecret[1] = (byte) (this.pendingContext.aar & 0xff);
             this.GenerateMasterSecret(preMasterSecret);
-            ibp41iy message = this.CreateHandshake(0x10);
+            Packet message = this.CreateHandshake(0x10);
             this.pendingContext.a(preMasterSecret, message);
             this.SendHandshake(message);
             this.Log("ClientKeyExchange message with encrypted pre-master-secret sent");
@@ -1517,7 +1517,7 @@ namespace nsoftware.core
         {
             this.pendingContext.m.e();
             byte[] publicKey = this.pendingContext.m.c3();
-            ibp41iy message = this.CreateHandshake(0x10);
+            Packet message = this.CreateHandshake(0x10);
             if ((publicKey.Length & 1) != 0)
             {
                 message.f(publicKey.Length - 1);
@@ -1531,7 +1531,7 @@ namespace nsoftware.core
             this.SendHandshake(message);
             this.Log("ClientKeyExchange message with Diffie-Hellman public key sent");
             byte[] sharedSecret = this.pendingContext.m.c();
-            this.GenerateMasterSecret(ibp41ea.a(sharedSecret));
+            this.GenerateMasterSecret(HandshakeParameters.a(sharedSecret));
             this.Clear(sharedSecret);
         }
 
@@ -1539,7 +1539,7 @@ namespace nsoftware.core
         {
             if (this.certificate != null)
             {
-                ibp41iy message = this.CreateHandshake(15);
+                Packet message = this.CreateHandshake(15);
                 byte[] messages = this.GetHandshakeMessages();
                 byte[] hash = null;
                 if (this.pendingContext.e())
@@ -1548,7 +1548,7 @@ namespace nsoftware.core
                 }
                 else
                 {
-                    hash = ibp41jc.b("MD5SHA1", ibp41d4.r).ComputeHash(messages);
+                    hash = CryptoHelper.b("MD5SHA1", ibp41d4.r).ComputeHash(messages);
                 }
                 byte[] signature = this.pendingContext.c(hash);
                 message.f(signature.Length);
@@ -1557,7 +1557,7 @@ namespace nsoftware.core
             }
         }
 
-        private byte[] ComputeFinished(ibp41ea context, string label)
+        private byte[] ComputeFinished(HandshakeParameters context, string label)
         {
             byte[] masterSecret = context.aat;
             byte[] messages = this.GetHandshakeMessages();
@@ -1567,9 +1567,9 @@ namespace nsoftware.core
             }
             if (context.h())
             {
-                throw new ibp41gl(0x116, "TLS v1.2 not supported yet");
+                throw new LibraryException(0x116, "TLS v1.2 not supported yet");
             }
-            byte[] hash = ibp41jc.b("MD5SHA1", ibp41d4.r).ComputeHash(messages);
+            byte[] hash = CryptoHelper.b("MD5SHA1", ibp41d4.r).ComputeHash(messages);
             return this.currentContext.a(masterSecret, label, hash, 12);
         }
 
@@ -1577,16 +1577,16 @@ namespace nsoftware.core
         {
             HashAlgorithm md5 = HashAlgorithm.Create("MD5");
             HashAlgorithm sha1 = HashAlgorithm.Create("SHA1");
-            ibp41iy data = new ibp41iy();
+            Packet data = new Packet();
             data.a(messages);
             if (label != null)
             {
                 data.a(ibp41i.e(label));
             }
             data.a(masterSecret);
-            byte[] md5Hash = this.Hash(md5, masterSecret, ibp41cf.aag, this.Hash(md5, data.k(), ibp41cf.aae));
-            byte[] sha1Hash = this.Hash(sha1, masterSecret, ibp41cf.aah, this.Hash(sha1, data.k(), ibp41cf.aaf));
-            return ibp41is.a(md5Hash, sha1Hash);
+            byte[] md5Hash = this.Hash(md5, masterSecret, CipherSuite.aag, this.Hash(md5, data.k(), CipherSuite.aae));
+            byte[] sha1Hash = this.Hash(sha1, masterSecret, CipherSuite.aah, this.Hash(sha1, data.k(), CipherSuite.aaf));
+            return TlsUtil.a(md5Hash, sha1Hash);
         }
 
         private void GenerateMasterSecret(byte[] preMasterSecret)
@@ -1599,12 +1599,12 @@ namespace nsoftware.core
 
         private byte[] GenerateTlsMasterSecret(byte[] preMasterSecret)
         {
-            string label = ibp41is.aan;
+            string label = TlsUtil.aan;
             byte[] clientRandom = this.pendingContext.aau;
             a("client-random", clientRandom);
             byte[] serverRandom = this.pendingContext.aav;
             a("server-random", serverRandom);
-            byte[] seed = ibp41is.a(clientRandom, serverRandom);
+            byte[] seed = TlsUtil.a(clientRandom, serverRandom);
             return this.pendingContext.a(preMasterSecret, label, seed, 0x30);
         }
 
@@ -1614,7 +1614,7 @@ namespace nsoftware.core
             a("client-random", clientRandom);
             byte[] serverRandom = this.pendingContext.aav;
             a("server-random", serverRandom);
-            byte[] seed = ibp41is.a(clientRandom, serverRandom);
+            byte[] seed = TlsUtil.a(clientRandom, serverRandom);
             return this.pendingContext.a(preMasterSecret, "", seed, 0x30);
         }
 
@@ -1623,7 +1623,7 @@ namespace nsoftware.core
             algorithm.Initialize();
             algorithm.TransformBlock(first, 0, first.Length, first, 0);
             algorithm.TransformFinalBlock(second, 0, second.Length);
-            return ibp41jc.a(algorithm);
+            return CryptoHelper.a(algorithm);
         }
 
         private byte[] Hash(HashAlgorithm algorithm, byte[] first, byte[] second, byte[] third)
@@ -1632,12 +1632,12 @@ namespace nsoftware.core
             algorithm.TransformBlock(first, 0, first.Length, first, 0);
             algorithm.TransformBlock(second, 0, second.Length, second, 0);
             algorithm.TransformFinalBlock(third, 0, third.Length);
-            return ibp41jc.a(algorithm);
+            return CryptoHelper.a(algorithm);
         }
 
-        private ibp41ea CreateContext()
+        private HandshakeParameters CreateContext()
         {
-            ibp41ea context = new ibp41ea();
+            HandshakeParameters context = new HandshakeParameters();
             context.aao = this.isClient;
             context.aaq = 0x301;
             context.aax = this.certificate;
@@ -1655,7 +1655,7 @@ namespace nsoftware.core
                     context.aat = this.session.d();
                 }
             }
-            ibp41iy randomData = new ibp41iy();
+            Packet randomData = new Packet();
             randomData.b(ibp41o.a() / 0x3e8L);
             randomData.l(0x1c);
             if (this.isClient)
@@ -1669,15 +1669,15 @@ namespace nsoftware.core
             return context;
         }
 
-        private void DeriveKeys(ibp41ea context)
+        private void DeriveKeys(HandshakeParameters context)
         {
             byte[] masterSecret = context.aat;
-            ibp41cf suite = context.n.abf;
-            string label = context.e() ? "" : ibp41is.d;
-            byte[] seed = ibp41is.a(context.aav, context.aau);
+            CipherSuite suite = context.n.abf;
+            string label = context.e() ? "" : TlsUtil.d;
+            byte[] seed = TlsUtil.a(context.aav, context.aau);
             byte[] keyBlock = context.a(masterSecret, label, seed, 0x100);
             a("Key Block", keyBlock);
-            ibp41iy keys = new ibp41iy(keyBlock);
+            Packet keys = new Packet(keyBlock);
             byte[] clientMacKey = keys.e(suite.m());
             a("Client MAC Key", clientMacKey);
             byte[] serverMacKey = keys.e(suite.m());
@@ -1686,10 +1686,10 @@ namespace nsoftware.core
             byte[] serverKey = keys.e(suite.h());
             if (suite.i())
             {
-                seed = ibp41is.a(context.aau, context.aav);
-                clientKey = context.a(clientKey, ibp41is.e, seed, suite.g());
-                serverKey = context.a(serverKey, ibp41is.f, seed, suite.g());
-                keys = new ibp41iy(context.a(ibp41d4.b, ibp41is.g, seed, 2 * suite.s()));
+                seed = TlsUtil.a(context.aau, context.aav);
+                clientKey = context.a(clientKey, TlsUtil.e, seed, suite.g());
+                serverKey = context.a(serverKey, TlsUtil.f, seed, suite.g());
+                keys = new Packet(context.a(ibp41d4.b, TlsUtil.g, seed, 2 * suite.s()));
             }
             byte[] clientIv = keys.e(suite.s());
             byte[] serverIv = keys.e(suite.s());
@@ -1704,27 +1704,27 @@ namespace nsoftware.core
 
         private bool VerifyCertificate(ibp41km cert)
         {
-            uint status = ibp41is.j;
+            uint status = TlsUtil.j;
             string statusText = "OK";
             int validity = cert.aa();
             if (validity != 0)
             {
                 statusText = "A required certificate is not within its validity period.";
-                status = ibp41is.k;
+                status = TlsUtil.k;
             }
             try
             {
                 CertificateChainVerifier verifier = new CertificateChainVerifier();
                 if (verifier.Verify(cert) != 0)
                 {
-                    status = ibp41is.l;
+                    status = TlsUtil.l;
                     statusText = "A certification chain processed correctly but terminated in a root certificate not trusted by the trust provider.";
                 }
             }
             catch (Exception ex)
             {
                 this.ReportError(280, "Error verifying certificate chain: " + ex);
-                status = ibp41is.l;
+                status = TlsUtil.l;
                 statusText = "The certification chain could not be verified.";
             }
             if (this.isClient)
@@ -1736,7 +1736,7 @@ namespace nsoftware.core
                 }
             }
             string side = this.isClient ? "Server" : "Client";
-            if (status != ibp41is.j)
+            if (status != TlsUtil.j)
             {
                 string message = ("Error verifying " + side + " certificate: " + ibp41i.a((long) status, 4, true)) + " " + statusText;
                 this.Log(message);
@@ -1748,7 +1748,7 @@ namespace nsoftware.core
             {
                 this.SendAlert(2, 0x2e);
                 this.Log(side + " certificate validation failed. Aborting connection...");
-                throw new ibp41gl(280, side + " certificate validation failed. Connection aborted.");
+                throw new LibraryException(280, side + " certificate validation failed. Connection aborted.");
             }
             return accepted;
         }
@@ -1781,13 +1781,13 @@ namespace nsoftware.core
             return false;
         }
 
-        private void AppendMac(byte[] content, ibp41iy output, long sequence, byte contentType)
+        private void AppendMac(byte[] content, Packet output, long sequence, byte contentType)
         {
             byte[] mac = this.ComputeMac(this.currentContext.o, content, 0, content.Length, sequence, contentType);
             output.a(mac);
         }
 
-        private byte[] ComputeMac(ibp41fo cipherState, byte[] buffer, int offset, int count, long sequence, byte contentType)
+        private byte[] ComputeMac(CipherState cipherState, byte[] buffer, int offset, int count, long sequence, byte contentType)
         {
             if (this.currentContext.f())
             {
@@ -1796,9 +1796,9 @@ namespace nsoftware.core
             return this.ComputeSsl3Mac(cipherState, buffer, offset, count, sequence, contentType);
         }
 
-        private byte[] ComputeTlsMac(ibp41fo cipherState, byte[] buffer, int offset, int count, long sequence, byte contentType)
+        private byte[] ComputeTlsMac(CipherState cipherState, byte[] buffer, int offset, int count, long sequence, byte contentType)
         {
-            ibp41iy data = new ibp41iy();
+            Packet data = new Packet();
             data.a(sequence);
             data.a(contentType);
             data.a(this.currentContext.aaq);
@@ -1807,10 +1807,10 @@ namespace nsoftware.core
             return cipherState.abf.a(data.k());
         }
 
-        private byte[] ComputeSsl3Mac(ibp41fo cipherState, byte[] buffer, int offset, int count, long sequence, byte contentType)
+        private byte[] ComputeSsl3Mac(CipherState cipherState, byte[] buffer, int offset, int count, long sequence, byte contentType)
         {
-            ibp41iy data = new ibp41iy();
-            ibp41cf suite = cipherState.abf;
+            Packet data = new Packet();
+            CipherSuite suite = cipherState.abf;
             byte[] macSecret = suite.t();
             data.a(macSecret);
             data.a(suite.v());
@@ -1820,7 +1820,7 @@ namespace nsoftware.core
             data.a(buffer, offset, count);
             string hashName = suite.e();
             byte[] inner = ComputeHash(hashName, data.k());
-            byte[] outer = ibp41is.a(macSecret, suite.d(), inner);
+            byte[] outer = TlsUtil.a(macSecret, suite.d(), inner);
             return ComputeHash(hashName, outer);
         }
 
@@ -1829,37 +1829,37 @@ namespace nsoftware.core
             return HashAlgorithm.Create(hashName).ComputeHash(data);
         }
 
-        private void VerifyKeyExchangeSignature(byte[] parameters, ibp41iy record)
+        private void VerifyKeyExchangeSignature(byte[] parameters, Packet record)
         {
-            byte[] hash = ibp41is.a(this.pendingContext.aau, this.pendingContext.aav, parameters);
+            byte[] hash = TlsUtil.a(this.pendingContext.aau, this.pendingContext.aav, parameters);
             HashAlgorithm algorithm = null;
             if (this.pendingContext.n.abf.l())
             {
-                algorithm = ibp41jc.b("MD5SHA1", ibp41d4.r);
+                algorithm = CryptoHelper.b("MD5SHA1", ibp41d4.r);
             }
             else
             {
-                algorithm = ibp41jc.b("SHA1", ibp41d4.r);
+                algorithm = CryptoHelper.b("SHA1", ibp41d4.r);
             }
             hash = algorithm.ComputeHash(hash);
             byte[] signature = record.e((int) record.f());
             if (!this.pendingContext.b(hash, signature))
             {
                 this.SendAlert(1, 40);
-                throw new ibp41gl(0x114, "Failed to verify key exchange signature");
+                throw new LibraryException(0x114, "Failed to verify key exchange signature");
             }
         }
 
         private byte[] SignKeyExchange(byte[] parameters)
         {
-            byte[] hash = ibp41is.a(this.pendingContext.aau, this.pendingContext.aav, parameters);
+            byte[] hash = TlsUtil.a(this.pendingContext.aau, this.pendingContext.aav, parameters);
             if (this.pendingContext.n.abf.l())
             {
-                hash = ibp41jc.b("MD5SHA1", ibp41d4.r).ComputeHash(hash);
+                hash = CryptoHelper.b("MD5SHA1", ibp41d4.r).ComputeHash(hash);
             }
             else
             {
-                hash = ibp41jc.b("SHA1", ibp41d4.r).ComputeHash(hash);
+                hash = CryptoHelper.b("SHA1", ibp41d4.r).ComputeHash(hash);
             }
             return this.pendingContext.c(hash);
         }
@@ -1904,7 +1904,7 @@ namespace nsoftware.core
             }
             if (!this.ab())
             {
-                throw new ibp41gl(0x116, "No supported protocol versions enabled");
+                throw new LibraryException(0x116, "No supported protocol versions enabled");
             }
             return 0x300;
         }
@@ -1913,7 +1913,7 @@ namespace nsoftware.core
         {
             if (version < 0x300)
             {
-                throw new ibp41gl(0x116, "SSL 2.0 not supported");
+                throw new LibraryException(0x116, "SSL 2.0 not supported");
             }
             if (version > 0x301)
             {
@@ -1926,7 +1926,7 @@ namespace nsoftware.core
             if ((version == 0x300) && !this.ab())
             {
                 this.SendAlert(2, 40);
-                throw new ibp41gl(0x114, "Client wants SSL3 protocol and it's disabled, or both SSL3 and TLS1 are disabled");
+                throw new LibraryException(0x114, "Client wants SSL3 protocol and it's disabled, or both SSL3 and TLS1 are disabled");
             }
             return version;
         }
@@ -1987,10 +1987,10 @@ namespace nsoftware.core
                 store.a(ibp41i.e("Root"));
                 store.a(0);
                 ibp41d names = new ibp41d();
-                IEnumerator enumerator = ibp41gj.b(this.roots);
+                IEnumerator enumerator = SystemHelper.b(this.roots);
                 while (enumerator.MoveNext())
                 {
-                    names.Add(ibp41gj.a(this.roots, enumerator.Current));
+                    names.Add(SystemHelper.a(this.roots, enumerator.Current));
                 }
                 return names;
             }
@@ -2004,7 +2004,7 @@ namespace nsoftware.core
             {
                 if (!this.roots.ContainsKey(subject))
                 {
-                    ibp41gj.a(this.roots, subject, (object) this.EncodeName(subject));
+                    SystemHelper.a(this.roots, subject, (object) this.EncodeName(subject));
                 }
             }
 
@@ -2103,7 +2103,7 @@ namespace nsoftware.core
 
             private string ResolveOid(string name)
             {
-                string oid = (string) ibp41gj.a(this.attributeOids, name);
+                string oid = (string) SystemHelper.a(this.attributeOids, name);
                 if (oid == null)
                 {
                     oid = name;
@@ -2127,20 +2127,20 @@ namespace nsoftware.core
             private void InitOids()
             {
                 this.attributeOids = new Hashtable();
-                ibp41gj.a(this.attributeOids, "E", OidEmail);
-                ibp41gj.a(this.attributeOids, "DC", OidDomainComponent);
-                ibp41gj.a(this.attributeOids, "CN", OidCommonName);
-                ibp41gj.a(this.attributeOids, "C", OidCountry);
-                ibp41gj.a(this.attributeOids, "L", OidLocality);
-                ibp41gj.a(this.attributeOids, "S", OidState);
-                ibp41gj.a(this.attributeOids, "STREET", OidStreet);
-                ibp41gj.a(this.attributeOids, "O", OidOrganization);
-                ibp41gj.a(this.attributeOids, "OU", OidOrganizationalUnit);
-                ibp41gj.a(this.attributeOids, "T", OidTitle);
-                ibp41gj.a(this.attributeOids, "PostalCode", OidPostalCode);
-                ibp41gj.a(this.attributeOids, "SERIALNUMBER", OidSerialNumber);
-                ibp41gj.a(this.attributeOids, "UNSTRUCTUREDNAME", OidUnstructuredName);
-                ibp41gj.a(this.attributeOids, "UNSTRUCTUREDADDRESS", OidUnstructuredName);
+                SystemHelper.a(this.attributeOids, "E", OidEmail);
+                SystemHelper.a(this.attributeOids, "DC", OidDomainComponent);
+                SystemHelper.a(this.attributeOids, "CN", OidCommonName);
+                SystemHelper.a(this.attributeOids, "C", OidCountry);
+                SystemHelper.a(this.attributeOids, "L", OidLocality);
+                SystemHelper.a(this.attributeOids, "S", OidState);
+                SystemHelper.a(this.attributeOids, "STREET", OidStreet);
+                SystemHelper.a(this.attributeOids, "O", OidOrganization);
+                SystemHelper.a(this.attributeOids, "OU", OidOrganizationalUnit);
+                SystemHelper.a(this.attributeOids, "T", OidTitle);
+                SystemHelper.a(this.attributeOids, "PostalCode", OidPostalCode);
+                SystemHelper.a(this.attributeOids, "SERIALNUMBER", OidSerialNumber);
+                SystemHelper.a(this.attributeOids, "UNSTRUCTUREDNAME", OidUnstructuredName);
+                SystemHelper.a(this.attributeOids, "UNSTRUCTUREDADDRESS", OidUnstructuredName);
             }
 
             public static string OidCommonName = "2.5.4.3";

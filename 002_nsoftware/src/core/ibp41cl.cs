@@ -47,8 +47,8 @@ namespace nsoftware.core
       ibp41fs t = i_rgbHash.e(m_x.d(r)); 
       ibp41fs u = s.d(t).c(m_q);
 
-      byte[] qR = ibp41jc.a(r);
-      byte[] qS = ibp41jc.a(u);
+      byte[] qR = CryptoHelper.a(r);
+      byte[] qS = CryptoHelper.a(u);
       byte[] sig = new byte[qR.Length + qS.Length]; 
       System.Array.Copy(qR, 0, sig, 0, qR.Length);
       System.Array.Copy(qS, 0, sig, qR.Length, qS.Length);
@@ -66,7 +66,7 @@ namespace nsoftware.core
         {
           rand.GetBytes(randomSeed);
           m_seed = new ibp41fs(1, randomSeed);
-          byte[] nextSeed = ibp41jc.a(m_seed.e(ibp41fs.hg).c(TWO_POW_160));
+          byte[] nextSeed = CryptoHelper.a(m_seed.e(ibp41fs.hg).c(TWO_POW_160));
           byte[] seedHash = m_sha.ComputeHash(randomSeed);
           byte[] nextHash = m_sha.ComputeHash(nextSeed);
           byte[] uint160 = new byte[20];
@@ -90,7 +90,7 @@ namespace nsoftware.core
           int i;
           for (i = 0; i <= n; i ++)
           {
-            byte[] quintbytes = ibp41jc.a(m_seed.e(ibp41fs.a((long)offset)).e(ibp41fs.a((long)i)).c(TWO_POW_160));
+            byte[] quintbytes = CryptoHelper.a(m_seed.e(ibp41fs.a((long)offset)).e(ibp41fs.a((long)i)).c(TWO_POW_160));
             ibp41fs W = new ibp41fs(1, m_sha.ComputeHash(quintbytes));
             if (i == 0)
             {
@@ -144,12 +144,12 @@ namespace nsoftware.core
         parametryzuj();
 
       DSAParameters parms = new DSAParameters();
-      parms.P = ibp41jc.a(m_p);
-      parms.Q = ibp41jc.a(m_q);
-      parms.G = ibp41jc.a(m_G);
-      parms.Y = ibp41jc.a(m_y);
+      parms.P = CryptoHelper.a(m_p);
+      parms.Q = CryptoHelper.a(m_q);
+      parms.G = CryptoHelper.a(m_G);
+      parms.Y = CryptoHelper.a(m_y);
       if (includePrivateParameters)
-        parms.X = ibp41jc.a(m_x);
+        parms.X = CryptoHelper.a(m_x);
 
       return parms;
     }
@@ -163,8 +163,8 @@ namespace nsoftware.core
         throw new CryptographicException("Specified DSA parameters are invalid.");
       
       // enforce FIPS 186-2 on sizing of p and q
-      if (m_enforceFips && !ibp41jc.a(LegalKeySizesValue, p.m())){
-        ibp41jc.a(LegalKeySizesValue);
+      if (m_enforceFips && !CryptoHelper.a(LegalKeySizesValue, p.m())){
+        CryptoHelper.a(LegalKeySizesValue);
       }
       m_p = p;
       m_q = q; 
@@ -524,8 +524,8 @@ namespace nsoftware.core
       m_m.TransformFinalBlock(emptyArray, 0, emptyArray.Length);
       m_s.TransformFinalBlock(emptyArray, 0, emptyArray.Length);
 
-      byte[] m = ibp41jc.a(m_m);
-      byte[] s = ibp41jc.a(m_s);
+      byte[] m = CryptoHelper.a(m_m);
+      byte[] s = CryptoHelper.a(m_s);
 
       HashValue = new byte[HashSizeValue];
 
@@ -615,7 +615,7 @@ namespace nsoftware.core
         for (int i = 0; i < password.Length; i++) { password[i] = passwordBytes[i % passwordBytes.Length]; }
       }
 
-      ibp41hy buffer = new ibp41hy();
+      ByteBuffer buffer = new ByteBuffer();
       buffer.e(salt);
       buffer.e(password);
       byte[] input = buffer.f();
@@ -629,7 +629,7 @@ namespace nsoftware.core
         hash.Initialize();
         hash.TransformBlock(diversifier, 0, diversifier.Length, diversifier, 0);
         hash.TransformFinalBlock(input, 0, input.Length);
-        byte[] block = ibp41jc.a(hash);
+        byte[] block = CryptoHelper.a(hash);
         for (int j = 1; j < iterations; j++){
           hash.Initialize ();
           block = hash.ComputeHash (block);
@@ -657,7 +657,7 @@ namespace nsoftware.core
           System.Array.Copy (block, 0, result, previous.Length, block.Length);
         }
 
-        buffer = new ibp41hy();
+        buffer = new ByteBuffer();
         buffer.e(result);
         return buffer.b(0,length);
       }
@@ -706,7 +706,7 @@ namespace nsoftware.core
 
       HashAlgorithm hash = HashAlgorithm.Create(m_hashName);
       byte[] counterBytes = new byte[4];
-      int hashLength = ibp41jc.b(hash);
+      int hashLength = CryptoHelper.b(hash);
       int counter = 0;
       int written = 0;
 
@@ -720,7 +720,7 @@ namespace nsoftware.core
         
         hash.TransformBlock(seed, 0, seed.Length, null, 0);
         hash.TransformFinalBlock(counterBytes, 0, 4);
-        byte[] digest = ibp41jc.a(hash);
+        byte[] digest = CryptoHelper.a(hash);
         if(hashLength <= length - written)
           System.Array.Copy(digest, 0, mask, written, hashLength);
         else

@@ -11,7 +11,7 @@ using System;
 using System.Diagnostics;
 
 namespace nsoftware.core {
-	internal class ibp41cq : ibp41hm {
+	internal class ibp41cq : TimedComponent {
 		private ibp41jb fieldFormatter = new ibp41jb();
 		/// <summary>
 		/// When true, a text check that fails inside c is passed to the virtual a(error) and the
@@ -162,7 +162,7 @@ namespace nsoftware.core {
 			ach=c(value, 8, 0, "Reference Code");
 		}
 		public void d(int value) {
-			if (value != 10) throw new ibp41gl(-1, "Invalid Blocking Factor (Must be 10).");
+			if (value != 10) throw new LibraryException(-1, "Invalid Blocking Factor (Must be 10).");
 			aci=value;
 		}
 		/// <summary>
@@ -198,14 +198,14 @@ namespace nsoftware.core {
 			// Any length from 40 to 94 is accepted, because the bank name, merchant name and
 			// reference code at the end are optional.
 			if (line.Length > 94 || line.Length < 40) 
-				throw new ibp41gl(-1, "File Header Record invalid length.");
+				throw new LibraryException(-1, "File Header Record invalid length.");
 			length = line.Length;
 			field = a(line, 0, 1);
 			if (!field.Equals("1"))
-				throw new ibp41gl(-1, "This is not a File Header Record (Parsed record type: " + field + ".");
+				throw new LibraryException(-1, "This is not a File Header Record (Parsed record type: " + field + ".");
 			field = a(line, 1, 2);
 			if (!field.Equals("01"))
-				throw new ibp41gl(-1, "Unknown or invalid Priority Code.");
+				throw new LibraryException(-1, "Unknown or invalid Priority Code.");
 			// Position 3, where the builder writes a blank, is not read or checked.
 			v(a(line, 4, 9));
 			u(a(line, 13, 10));
@@ -214,13 +214,13 @@ namespace nsoftware.core {
 			an(a(line, 33, 1));
 			field = a(line, 34, 3);
 			if (!field.Equals("094"))
-				throw new ibp41gl(-1, "Invalid Record Size. Expecting '094' but received '" + field + "'.");
+				throw new LibraryException(-1, "Invalid Record Size. Expecting '094' but received '" + field + "'.");
 			// The two digits are parsed with int.Parse and then passed to d(int), which rejects
 			// anything other than 10.
 			d(b(line, 37, 2, "Blocking Factor"));
 			field = a(line, 39, 1);
 			if (!field.Equals("1"))
-				throw new ibp41gl(-1, "Invalid format code. Expecting '1', but received '" + field + "'.");
+				throw new LibraryException(-1, "Invalid format code. Expecting '1', but received '" + field + "'.");
 			remaining = 0;
 			// Each trailing field is read only as far as the line goes. For a 50-character line,
 			// remaining is 10, so 10 characters of bank name are read from position 40. The
@@ -291,14 +291,14 @@ namespace nsoftware.core {
 					serviceClass=value;
 					break;
 				default:
-					throw new ibp41gl(-1, "Invalid or unsupported Service Class.");
+					throw new LibraryException(-1, "Invalid or unsupported Service Class.");
 			}
 		}
 		/// <summary>
 		/// Only codes 0 to 9 can be stored, although j has names for codes up to 23.
 		/// </summary>
 		public void o(int value) {
-			if (value < 0 || value >= 10) throw new ibp41gl(-1, "Invalid or unsupported Standard Entry Class.");
+			if (value < 0 || value >= 10) throw new LibraryException(-1, "Invalid or unsupported Standard Entry Class.");
 			standardEntryClass=value;
 		}
 		public void k(int value) {
@@ -341,7 +341,7 @@ namespace nsoftware.core {
 					serviceCode = "225";
 					break;
 				default:
-					throw new ibp41gl(-1, "Invalid ServiceClass specified.");
+					throw new LibraryException(-1, "Invalid ServiceClass specified.");
 			}
 			record.a("5");
 			record.d(serviceCode);
@@ -362,10 +362,10 @@ namespace nsoftware.core {
 		public void ae(string line) {
 			string field;
 			int index;
-			if (line.Length != 94) throw new ibp41gl(-1, "Batch Header Record invalid length.");
+			if (line.Length != 94) throw new LibraryException(-1, "Batch Header Record invalid length.");
 			field = a(line, 0, 1);
 			if (!field.Equals("5"))
-				throw new ibp41gl(-1, "This is not a Batch Header Record (Parsed record type: " + field + ".");
+				throw new LibraryException(-1, "This is not a Batch Header Record (Parsed record type: " + field + ".");
 			n(b(line, 1, 3, "Service Class Code"));
 			w(a(line, 4, 16));
 			aa(a(line, 20, 20));
@@ -380,7 +380,7 @@ namespace nsoftware.core {
 				}
 			}
 			// The loop ends with index 10 only when no code matched and break never ran.
-			if (index == 10) throw new ibp41gl(-1, "Invalid or unsupported Standard Entry Class.");
+			if (index == 10) throw new LibraryException(-1, "Invalid or unsupported Standard Entry Class.");
 			o(a(line, 53, 10));
 			ar(a(line, 63, 6));
 			j(a(line, 69, 6));
@@ -482,8 +482,8 @@ namespace nsoftware.core {
 			// addenda record must be present, and the amount must be zero.
 			if (ab() == 9) {
 				CheckCorTransactionType();
-				if (bh() == 0) throw new ibp41gl(-1, "COR (Notification of Change) detail records must be followed by an addenda record containing the corrected data.");
-				if (bw() != 0) throw new ibp41gl(-1, "COR detail records must have a zero dollar transaction amount.");
+				if (bh() == 0) throw new LibraryException(-1, "COR (Notification of Change) detail records must be followed by an addenda record containing the corrected data.");
+				if (bw() != 0) throw new LibraryException(-1, "COR detail records must have a zero dollar transaction amount.");
 			}
 			record.a("6");
 			// The first 54 characters are the same for all classes: "6", type 2, routing 9,
@@ -511,7 +511,7 @@ namespace nsoftware.core {
 			else {
 				// Together with the later check for counts above 1, a non-CTX detail record can
 				// have only 0 or 1 addenda records.
-				if (bh() > 9) throw new ibp41gl(-1, "Detail Addenda Count exceeds maximum value for non-CTX records. (0-9 is the valid range).");
+				if (bh() > 9) throw new LibraryException(-1, "Detail Addenda Count exceeds maximum value for non-CTX records. (0-9 is the valid range).");
 				fieldFormatter.a(record, aa(), 22);
 				// WEB (class 2) uses the two discretionary characters for the payment type: "R "
 				// when recurring, "S " otherwise.
@@ -519,7 +519,7 @@ namespace nsoftware.core {
 					record.d(bc() ? "R " : "S ");
 				else
 					fieldFormatter.a(record, b2(), 2);
-				if (bh() > 1) throw new ibp41gl(-1, "Only one addenda record allowed for this Standard Entry Class.");
+				if (bh() > 1) throw new LibraryException(-1, "Only one addenda record allowed for this Standard Entry Class.");
 				record.c(bh());
 				fieldFormatter.a(record, be(), 15);
 			}
@@ -533,10 +533,10 @@ namespace nsoftware.core {
 			string field;
 			int indicator;
 			string paymentType;
-			if (line.Length != 94) throw new ibp41gl(-1, "Detail Record invalid length.");
+			if (line.Length != 94) throw new LibraryException(-1, "Detail Record invalid length.");
 			field = a(line, 0, 1);
 			if (!field.Equals("6"))
-				throw new ibp41gl(-1, "This is not a Detail Record (Parsed record type: " + field + ".");
+				throw new LibraryException(-1, "This is not a Detail Record (Parsed record type: " + field + ".");
 			h(b(line, 1, 2, "Detail Record Transaction Type"));
 			i(a(line, 3, 9));
 			p(a(line, 12, 17));
@@ -549,11 +549,11 @@ namespace nsoftware.core {
 				ai(a(line, 58, 16));
 				q(a(line, 76, 2));
 				indicator = b(line, 78, 1, "Detail Addenda Record Indicator");
-				if (indicator > 1) throw new ibp41gl(-1, "Invalid Addenda Record Indicator.");
+				if (indicator > 1) throw new LibraryException(-1, "Invalid Addenda Record Indicator.");
 				// The indicator and the count must agree. For example, count 3 with indicator 0 is
 				// rejected, and so is count 0 with indicator 1.
-				if (indicator == 0 && bh() > 0) throw new ibp41gl(-1, "Number of Addenda Records and Addenda Record Indicator are mismatched.");
-				if (indicator == 1 && bh() == 0) throw new ibp41gl(-1, "Number of Addenda Records and Addenda Record Indicator are mismatched.");
+				if (indicator == 0 && bh() > 0) throw new LibraryException(-1, "Number of Addenda Records and Addenda Record Indicator are mismatched.");
+				if (indicator == 1 && bh() == 0) throw new LibraryException(-1, "Number of Addenda Records and Addenda Record Indicator are mismatched.");
 			}
 			else {
 				ai(a(line, 54, 22));
@@ -564,7 +564,7 @@ namespace nsoftware.core {
 					else if (paymentType.Equals("S "))
 						c(false);
 					else
-						throw new ibp41gl(-1, "Invalid value returned for Detail Payment Type Code.");
+						throw new LibraryException(-1, "Invalid value returned for Detail Payment Type Code.");
 				}
 				else {
 					q(a(line, 76, 2));
@@ -572,10 +572,10 @@ namespace nsoftware.core {
 				// For non-CTX records the single indicator digit at position 78 becomes the
 				// addenda count, so a digit from 2 to 9 is rejected on the next line.
 				i(b(line, 78, 1, "Detail Addenda Record Indicator"));
-				if (bh() > 1) throw new ibp41gl(-1, "Only one addenda record allowed for this Standard Entry Class.");
+				if (bh() > 1) throw new LibraryException(-1, "Only one addenda record allowed for this Standard Entry Class.");
 				if (ab() == 9) {
 					CheckCorTransactionType();
-					if (bh() == 0) throw new ibp41gl(-1, "COR (Notification of Change) detail records should always be followed by a single addenda record containing a correction to the original transaction. No such addenda record was found.");
+					if (bh() == 0) throw new LibraryException(-1, "COR (Notification of Change) detail records should always be followed by a single addenda record containing a correction to the original transaction. No such addenda record was found.");
 				}
 			}
 			// The trace number is the last 15 characters, positions 79 to 93, for every class.
@@ -629,7 +629,7 @@ namespace nsoftware.core {
 		public void m(int value) {
 			// Addenda types 98 and 99 choose the return or change layout. Every other type from 0
 			// to 99 uses the payment-information layout.
-			if (value < 0 || value > 99) throw new ibp41gl(-1, "Invalid Addenda Type.");
+			if (value < 0 || value > 99) throw new LibraryException(-1, "Invalid Addenda Type.");
 			addendaType=value;
 		}
 		public void x(string value) {
@@ -660,7 +660,7 @@ namespace nsoftware.core {
 		public string ah() {
 			ibp41fr record;
 			if (ab() == 9) {
-				if (b0() != 98) throw new ibp41gl(-1, "Addenda record type for the COR standard entry class must be 98, indicating Notification of Change.");
+				if (b0() != 98) throw new LibraryException(-1, "Addenda record type for the COR standard entry class must be 98, indicating Notification of Change.");
 				if (ab() == 9) CheckChangeCode(a9());
 			}
 			record=new ibp41fr();
@@ -689,10 +689,10 @@ namespace nsoftware.core {
 		}
 		public void k(string line) {
 			string field;
-			if (line.Length != 94) throw new ibp41gl(-1, "Batch Header Record invalid length.");
+			if (line.Length != 94) throw new LibraryException(-1, "Batch Header Record invalid length.");
 			field=a(line, 0, 1);
 			if (!field.Equals("7"))
-				throw new ibp41gl(-1, "This is not a Batch Header Record (Parsed record type: " + field + ".");
+				throw new LibraryException(-1, "This is not a Batch Header Record (Parsed record type: " + field + ".");
 			m(b(line, 1, 2, "Addenda Type Code"));
 			// The type code read at positions 1 and 2 decides which layout is used for the rest of
 			// the line.
@@ -712,7 +712,7 @@ namespace nsoftware.core {
 			// The COR checks run after every field has been stored, so a rejected line still
 			// leaves its values in the object.
 			if (ab() == 9) {
-				if (b0() != 98) throw new ibp41gl(-1, "Addenda record type for the COR standard entry class should be 98. Record type " + b0() + " was parsed.");
+				if (b0() != 98) throw new LibraryException(-1, "Addenda record type for the COR standard entry class should be 98. Record type " + b0() + " was parsed.");
 				CheckChangeCode(a9());
 			}
 		}
@@ -783,7 +783,7 @@ namespace nsoftware.core {
 					serviceCode = "225";
 					break;
 				default:
-					throw new ibp41gl(-1, "Invalid ServiceClass specified.");
+					throw new LibraryException(-1, "Invalid ServiceClass specified.");
 			}
 			record.a("8");
 			record.d(serviceCode);
@@ -807,10 +807,10 @@ namespace nsoftware.core {
 		/// </summary>
 		public void s(string line) {
 			string field;
-			if (line.Length != 94) throw new ibp41gl(-1, "Batch Control Record invalid length.");
+			if (line.Length != 94) throw new LibraryException(-1, "Batch Control Record invalid length.");
 			field=a(line, 0, 1);
 			if (!field.Equals("8"))
-				throw new ibp41gl(-1, "This is not a Batch Control Record (Parsed record type: " + field + ".");
+				throw new LibraryException(-1, "This is not a Batch Control Record (Parsed record type: " + field + ".");
 			n(b(line, 1, 3, "Service Class Code"));
 			f(b(line, 4, 6, "Entry Count"));
 			ap(a(line, 10, 10));
@@ -867,10 +867,10 @@ namespace nsoftware.core {
 			string field;
 			// A 55-character line is accepted because 1+6+6+8+10+12+12 is 55, which is the record
 			// without its 39 reserved characters at the end.
-			if (line.Length != 94 && line.Length != 55) throw new ibp41gl(-1, "File Control Record invalid length.");
+			if (line.Length != 94 && line.Length != 55) throw new LibraryException(-1, "File Control Record invalid length.");
 			field=a(line, 0, 1);
 			if (!field.Equals("9"))
-				throw new ibp41gl(-1, "This is not a File Control Record (Parsed record type: " + field + ".");
+				throw new LibraryException(-1, "This is not a File Control Record (Parsed record type: " + field + ".");
 			g(b(line, 1, 6, "Batch Count"));
 			l(b(line, 7, 6, "Block Count"));
 			f(b(line, 13, 8, "Entry Count"));
@@ -951,7 +951,7 @@ namespace nsoftware.core {
 				case 36:
 					break;
 				default:
-					throw new ibp41gl(-1, "COR (Notification of Change) detail records must be sent with transaction type 21, 26, 31, or 36.");
+					throw new LibraryException(-1, "COR (Notification of Change) detail records must be sent with transaction type 21, 26, 31, or 36.");
 			}
 		}
 		/// <summary>
@@ -983,7 +983,7 @@ namespace nsoftware.core {
 				code.Equals("C68") || 
 				code.Equals("C69")
 				) return;
-			throw new ibp41gl(-1, "Addenda Return (change) Code must be in the range C01 to C13 for Notification of Change records, and C61-C69 for Refused Notification of Change records.");
+			throw new LibraryException(-1, "Addenda Return (change) Code must be in the range C01 to C13 for Notification of Change records, and C61-C69 for Refused Notification of Change records.");
 		}
 		/// <summary>
 		/// Maps a numeric standard entry class to its three-letter code. Values outside 0 to 23
@@ -1040,7 +1040,7 @@ namespace nsoftware.core {
 				case 23:
 					return "XCK";
 				default: 
-					throw new ibp41gl(-1, "Unknown Standard Entry Class.");
+					throw new LibraryException(-1, "Unknown Standard Entry Class.");
 			}
 		}
 		/// <summary>
@@ -1059,7 +1059,7 @@ namespace nsoftware.core {
 				return int.Parse(a(line, start, length));
 			}
 			catch (System.Exception) {
-				throw new ibp41gl(-1, "Error parsing record: " + fieldName + " is not numeric.");
+				throw new LibraryException(-1, "Error parsing record: " + fieldName + " is not numeric.");
 			}
 		}
 		internal long a(string line, int start, int length, string fieldName) {
@@ -1067,7 +1067,7 @@ namespace nsoftware.core {
 				return long.Parse(a(line, start, length));
 			}
 			catch (System.Exception) {
-				throw new ibp41gl(-1, "Error parsing record: " + fieldName + " is not numeric.");
+				throw new LibraryException(-1, "Error parsing record: " + fieldName + " is not numeric.");
 			}
 		}
 		/// <summary>
@@ -1076,13 +1076,13 @@ namespace nsoftware.core {
 		/// </summary>
 		internal int a(int value, int max, string fieldName) {
 			if (!(value >= 0 && value <= max)) {
-				throw new ibp41gl(-1, "Invalid " + fieldName + ". Valid range is 0-" + max + ".");
+				throw new LibraryException(-1, "Invalid " + fieldName + ". Valid range is 0-" + max + ".");
 			}
 			return value;
 		}
 		internal long a(long value, long max, string fieldName) {
 			if (!(value >= 0 && value <= max)) {
-				throw new ibp41gl(-1, "Invalid " + fieldName + ". Valid range is 0-" + max + ".");
+				throw new LibraryException(-1, "Invalid " + fieldName + ". Valid range is 0-" + max + ".");
 			}
 			return value;
 		}
@@ -1095,7 +1095,7 @@ namespace nsoftware.core {
 			if (value.Length == 0) return "";
 			// This length check sits outside the try block, so a value that is too long always
 			// throws, even when deferErrors is set.
-			if (value.Length > maxLength) throw new ibp41gl(-1, "Error setting " + (fieldName.Length > 0 ? fieldName : "property") + ". Maximum length for this property is: " + maxLength + ".");
+			if (value.Length > maxLength) throw new LibraryException(-1, "Error setting " + (fieldName.Length > 0 ? fieldName : "property") + ". Maximum length for this property is: " + maxLength + ".");
 			try {
 				if (fieldName.Length == 0) fieldName="This property";
 				// Kind 0 requires printable characters. Kind 2 uses fieldFormatter.c, kinds 4 and
@@ -1103,28 +1103,28 @@ namespace nsoftware.core {
 				// also reject lower-case letters, and any other kind is not checked.
 				switch (kind) {
 					case 0:
-						if (!IsPrintable(value)) throw new ibp41gl(-1, fieldName + " contains non-printable characters.");
+						if (!IsPrintable(value)) throw new LibraryException(-1, fieldName + " contains non-printable characters.");
 						break;
 					case 2:
-						if (!fieldFormatter.c(value)) throw new ibp41gl(-1, fieldName + " must be numeric. (Dollar amounts must be formatted without a period).");
+						if (!fieldFormatter.c(value)) throw new LibraryException(-1, fieldName + " must be numeric. (Dollar amounts must be formatted without a period).");
 						break;
 					case 4:
-						if (!fieldFormatter.d(value)) throw new ibp41gl(-1, fieldName + " must contain only alpha-characters.");
+						if (!fieldFormatter.d(value)) throw new LibraryException(-1, fieldName + " must contain only alpha-characters.");
 						break;
 					case 1:
-						if (!fieldFormatter.a(value)) throw new ibp41gl(-1, fieldName + " must be alpha-numeric.");
+						if (!fieldFormatter.a(value)) throw new LibraryException(-1, fieldName + " must be alpha-numeric.");
 						break;
 					case 5:
-						if (!fieldFormatter.d(value)) throw new ibp41gl(-1, fieldName + " must contain only alpha-characters.");
-						if (!HasNoLowerCase(value)) throw new ibp41gl(-1, fieldName + " cannot contain lower-case letters.");
+						if (!fieldFormatter.d(value)) throw new LibraryException(-1, fieldName + " must contain only alpha-characters.");
+						if (!HasNoLowerCase(value)) throw new LibraryException(-1, fieldName + " cannot contain lower-case letters.");
 						break;
 					case 3:
-						if (!fieldFormatter.a(value)) throw new ibp41gl(-1, fieldName + " must be alpha-numeric.");
-						if (!HasNoLowerCase(value)) throw new ibp41gl(-1, fieldName + " cannot contain lower-case letters.");
+						if (!fieldFormatter.a(value)) throw new LibraryException(-1, fieldName + " must be alpha-numeric.");
+						if (!HasNoLowerCase(value)) throw new LibraryException(-1, fieldName + " cannot contain lower-case letters.");
 						break;
 				}
 			}
-			catch (ibp41gl error) {
+			catch (LibraryException error) {
 				// When deferred, the error goes to the virtual a(error) and the trimmed value is
 				// returned and stored anyway.
 				if (deferErrors) a(error);
@@ -1135,7 +1135,7 @@ namespace nsoftware.core {
 		/// <summary>
 		/// This base version ignores the error and returns 0.
 		/// </summary>
-		public virtual long a(ibp41gl error) {
+		public virtual long a(LibraryException error) {
 			return 0L;
 		}
 		/// <summary>

@@ -86,7 +86,7 @@ namespace nsoftware.core {
 
 		internal void c(int value) {
 			if (!(value == 2 || value == 1)) {
-				throw new ibp41gl(202, "KeyType must be either 1 or 2.");
+				throw new LibraryException(202, "KeyType must be either 1 or 2.");
 			}
 			keyType = value;
 		}
@@ -177,7 +177,7 @@ namespace nsoftware.core {
 				if (!ok) {
 					dh();
 					string message = String.Format("Error enumerating certificate stores: {0}", nsoftware.Sys.Internal.Public.ibp41v.b());
-					throw new ibp41gl(279, message);
+					throw new LibraryException(279, message);
 				}
 			} else {
 				return ListRegistryStores(Registry.CurrentUser);
@@ -192,7 +192,7 @@ namespace nsoftware.core {
 				if (!ok) {
 					dh();
 					string message = String.Format("Error enumerating certificate stores: {0}", nsoftware.Sys.Internal.Public.ibp41v.b());
-					throw new ibp41gl(279, message);
+					throw new LibraryException(279, message);
 				}
 				return output.ToString();
 			} else {
@@ -257,7 +257,7 @@ namespace nsoftware.core {
 						a(cert.r(), cert.w(), cert.i(), cert.o(), cert.u());
 					}
 				} catch (Exception ex) {
-					throw new ibp41gl(271, "Cannot open certificate store: " + ex.Message);
+					throw new LibraryException(271, "Cannot open certificate store: " + ex.Message);
 				}
 			}
 			return output.ToString();
@@ -269,13 +269,13 @@ namespace nsoftware.core {
 				store = new ibp41fc();
 			} else {
 				if (storeType == 2 || storeType == 3) {
-					store = new ibp41a7();
+					store = new Pkcs12CertStore();
 				} else if (storeType >= 6) {
 					store = new ibp41kq();
 				} else if (storeType == 0 || storeType == 1) {
 					store = new ibp41iv();
 				} else {
-					throw new ibp41gl(271, "Store type not supported.");
+					throw new LibraryException(271, "Store type not supported.");
 				}
 			}
 			store.c8(storeType, storeName, storePassword);
@@ -288,7 +288,7 @@ namespace nsoftware.core {
 
 			if (certificate == null) {
 				message = "A certificate must be specified prior to this operation.";
-				throw new ibp41gl(272, message);
+				throw new LibraryException(272, message);
 			}
 			output = new StringWriter();
 			if (ibp41d4.q) {
@@ -302,7 +302,7 @@ namespace nsoftware.core {
 					try {
 						keyList = nsoftware.Sys.Internal.Public.ibp41ab.i(context);
 					} catch (nsoftware.Sys.Internal.Public.ibp41f err) {
-						throw new ibp41gl(err, 274, err.Message);
+						throw new LibraryException(err, 274, err.Message);
 					}
 
 					nint group = nsoftware.Sys.Internal.Public.ibp41ab.h(keyList);

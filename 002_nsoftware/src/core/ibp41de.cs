@@ -96,7 +96,7 @@ internal class ibp41de {
 				else if (this.bin_stream_r == null) ret = this.offset + this.entry_length - 1 < this.encoding.Length;
 				else ret = this.offset + this.entry_length - 1 < this.offset_limit;
 			}
-		} catch (ibp41gl e) {
+		} catch (LibraryException e) {
 			if (e.b() != 447) throw;
 			ret = false;
 		}
@@ -108,7 +108,7 @@ internal class ibp41de {
 
 	internal void narrowToEntry() {
 		this.getType();
-		if (this.offset + this.entry_length > this.encoding.Length) throw new ibp41gl(447, "No more data.");
+		if (this.offset + this.entry_length > this.encoding.Length) throw new LibraryException(447, "No more data.");
 		byte[] newbuf = new byte[this.entry_length];
 		nsoftware.core.j2cs.ibp41o.a(this.encoding, this.offset, newbuf, 0, this.entry_length);
 		this.encoding = newbuf;
@@ -139,7 +139,7 @@ internal class ibp41de {
 	internal int getInteger() {
 		this.getType();
 		int res;
-		if (this.entry_length > 4) throw new ibp41gl(446, "Error decoding.");
+		if (this.entry_length > 4) throw new LibraryException(446, "Error decoding.");
 		res = (this.peekUnsigned() & 128) != 0 ? -1 : 0;
 		for (int i = 0; i < this.entry_length; i++) res = (res << 8) | this.readUnsigned();
 		return res;
@@ -158,7 +158,7 @@ internal class ibp41de {
 	}
 
 	protected internal virtual void finish() {
-		if (!this.atEnd()) throw new ibp41gl(446, "Error decoding.");
+		if (!this.atEnd()) throw new LibraryException(446, "Error decoding.");
 		if (this.parent_indef) {
 			this.offset += 2;
 			if (this.bin_stream_r != null) {
@@ -166,7 +166,7 @@ internal class ibp41de {
 					this.read();
 					this.read();
 				} catch (System.Exception e) {
-					throw new ibp41gl(e);
+					throw new LibraryException(e);
 				}
 			}
 		}
@@ -179,21 +179,21 @@ internal class ibp41de {
 		try {
 			return this.bin_stream_r.ca();
 		} catch (System.Exception e) {
-			throw new ibp41gl(e);
+			throw new LibraryException(e);
 		}
 	}
 
 	internal byte[] getEncoding() {
 		this.getType();
 		if (!this.indef) {
-			if (this.offset + this.entry_length > (this.bin_stream_r != null ? this.offset_limit : this.encoding.Length)) throw new ibp41gl(447, "No more data.");
+			if (this.offset + this.entry_length > (this.bin_stream_r != null ? this.offset_limit : this.encoding.Length)) throw new LibraryException(447, "No more data.");
 			byte[] value = new byte[this.entry_length];
 			if (this.bin_stream_r != null) {
 				for (int i = 0; i < this.entry_length; i++) {
 					try {
 						value[i] = (byte)this.read();
 					} catch (System.Exception e) {
-						throw new ibp41gl(e);
+						throw new LibraryException(e);
 					}
 				}
 			} else {
@@ -202,17 +202,17 @@ internal class ibp41de {
 			this.offset += this.entry_length;
 			return value;
 		} else {
-			if ((this.entry_type | 32) == 0) throw new ibp41gl(446, "Error decoding.");
+			if ((this.entry_type | 32) == 0) throw new LibraryException(446, "Error decoding.");
 			this.offset -= 2;
 			if (this.bin_stream_r != null) {
 				try {
 					this.bin_stream_r.b9(-2L);
 				} catch (System.Exception e) {
-					throw new ibp41gl(e);
+					throw new LibraryException(e);
 				}
 			}
 			ibp41de wrapped = this.getSubBERDecoder();
-			ibp41hy baos = new ibp41hy();
+			ByteBuffer baos = new ByteBuffer();
 			while (wrapped.hasMore()) baos.e(wrapped.getEncoding());
 			wrapped.finish();
 			return baos.f();
@@ -221,7 +221,7 @@ internal class ibp41de {
 
 	internal byte[] getBitString() {
 		byte[] encoding = this.getEncoding();
-		if (this.entry_length == 0 || encoding[0] > 7) throw new ibp41gl(446, "Error decoding.");
+		if (this.entry_length == 0 || encoding[0] > 7) throw new LibraryException(446, "Error decoding.");
 		return encoding;
 	}
 
@@ -234,18 +234,18 @@ internal class ibp41de {
 		int loopme = 1;
 		int[] subidentifiers = new int[ibp41de.max_objid_size];
 		this.getType();
-		if (this.entry_length == 0) throw new ibp41gl(446, "Error decoding.");
+		if (this.entry_length == 0) throw new LibraryException(446, "Error decoding.");
 		int entrylength = this.entry_length;
 		while (entrylength > 0) {
 			subid = 0;
 			int c;
 			do {
 				c = this.readUnsigned();
-				if ((subid & 0xFE000000L) != 0L) throw new ibp41gl(446, "Error decoding: subidentifier too loong.");
+				if ((subid & 0xFE000000L) != 0L) throw new LibraryException(446, "Error decoding: subidentifier too loong.");
 				subid = (subid << 7) + (c & -129);
 				entrylength--;
 			} while ((c & 128) != 0);
-			if (loopme == ibp41de.max_objid_size) throw new ibp41gl(446, "Error decoding: MaxObjID value (" + ibp41de.max_objid_size + ") has been reached.");
+			if (loopme == ibp41de.max_objid_size) throw new LibraryException(446, "Error decoding: MaxObjID value (" + ibp41de.max_objid_size + ") has been reached.");
 			subidentifiers[loopme++] = subid;
 		}
 		int[] retValue = new int[loopme];
@@ -258,20 +258,20 @@ internal class ibp41de {
 
 	internal void fromNull() {
 		this.getType();
-		if (this.entry_length != 0) throw new ibp41gl(446, "Error decoding: malformed NULL.");
+		if (this.entry_length != 0) throw new LibraryException(446, "Error decoding: malformed NULL.");
 	}
 
 	internal int peekByte() {
 		try {
 			return this.peekUnsigned();
-		} catch (ibp41gl) {
+		} catch (LibraryException) {
 			return -1;
 		}
 	}
 
 	internal void getType() {
 		this.entry_type = this.readUnsigned();
-		if ((this.entry_type & 31) == 31) throw new ibp41gl(305, "Unsupported version.");
+		if ((this.entry_type & 31) == 31) throw new LibraryException(305, "Unsupported version.");
 		this.getLength();
 	}
 
@@ -283,7 +283,7 @@ internal class ibp41de {
 			length = (byte)(length & -129);
 			this.indef = length == 0;
 			if (this.indef) return;
-			if (length > 4) throw new ibp41gl(446, "Error decoding.");
+			if (length > 4) throw new LibraryException(446, "Error decoding.");
 			this.entry_length = 0;
 			for (int i = 0; i < length; i++) this.entry_length = (this.entry_length << 8) | this.readUnsigned();
 		} else {
@@ -302,11 +302,11 @@ internal class ibp41de {
 				try {
 					return (this.read() & 255);
 				} catch (System.Exception) {
-					throw new ibp41gl(447, "No more data.");
+					throw new LibraryException(447, "No more data.");
 				}
 			}
 		} else {
-			if (this.offset >= this.offset_limit) throw new ibp41gl(447, "No more data.");
+			if (this.offset >= this.offset_limit) throw new LibraryException(447, "No more data.");
 			return (this.encoding[this.offset] & 255);
 		}
 	}
@@ -320,11 +320,11 @@ internal class ibp41de {
 				try {
 					return (this.read() & 255);
 				} catch (System.Exception) {
-					throw new ibp41gl(447, "No more data.");
+					throw new LibraryException(447, "No more data.");
 				}
 			}
 		} else {
-			if (this.offset >= this.offset_limit) throw new ibp41gl(447, "No more data.");
+			if (this.offset >= this.offset_limit) throw new LibraryException(447, "No more data.");
 			return (this.encoding[this.offset++] & 255);
 		}
 	}
@@ -365,7 +365,7 @@ internal class ibp41de {
 			this.bin_stream_w.ci(data);
 			this.st_l += length;
 		} catch (System.IO.IOException e) {
-			throw new ibp41gl((System.Exception)e);
+			throw new LibraryException((System.Exception)e);
 		}
 	}
 
@@ -402,7 +402,7 @@ internal class ibp41de {
 		try {
 			selfEncTL(this.bin_stream_w, type, tmp_tl);
 		} catch (System.IO.IOException e) {
-			throw new ibp41gl((System.Exception)e);
+			throw new LibraryException((System.Exception)e);
 		}
 		while (tmp_tl > 0) {
 			this.bin_stream_w.cm((byte)((uint)value >> 24));
@@ -412,12 +412,12 @@ internal class ibp41de {
 	}
 
 	internal void toTagged(byte[] in_t, int ivntt) {
-		if (in_t == null) throw new ibp41gl(445, "Error encoding.");
+		if (in_t == null) throw new LibraryException(445, "Error encoding.");
 		try {
 			selfEncTL(this.bin_stream_w, ivntt, in_t.Length);
 			this.bin_stream_w.ci(in_t);
 		} catch (System.IO.IOException e) {
-			throw new ibp41gl((System.Exception)e);
+			throw new LibraryException((System.Exception)e);
 		}
 	}
 
@@ -426,7 +426,7 @@ internal class ibp41de {
 	 */
 	internal void toTaggedBitString(byte[] in_t, int ivntt) {
 		bool outif = (!(in_t != null && in_t.Length != 0) || (in_t[0] > 7));
-		if (outif) throw new ibp41gl(445, "Error encoding.");
+		if (outif) throw new LibraryException(445, "Error encoding.");
 		this.toTagged(in_t, ivntt);
 	}
 
@@ -437,7 +437,7 @@ internal class ibp41de {
 		try {
 			selfEncTL(this.bin_stream_w, ivntt, 0);
 		} catch (System.IO.IOException e) {
-			throw new ibp41gl((System.Exception)e);
+			throw new LibraryException((System.Exception)e);
 		}
 	}
 
@@ -481,7 +481,7 @@ internal class ibp41de {
 			selfEncTL(this.bin_stream_w, type, bytestream.Length);
 			this.bin_stream_w.ci(bytestream);
 		} catch (System.IO.IOException e) {
-			throw new ibp41gl((System.Exception)e);
+			throw new LibraryException((System.Exception)e);
 		}
 	}
 
@@ -529,7 +529,7 @@ internal class ibp41de {
 				if (!this.definite_length && this.eoc_inline) bos.ci(new byte[2]);
 				return bos.a();
 			} catch (System.IO.IOException e) {
-				throw new ibp41gl((System.Exception)e);
+				throw new LibraryException((System.Exception)e);
 			}
 		}
 		return this.bin_stream_w.a();

@@ -9,7 +9,7 @@ namespace nsoftware.core {
 			IntPtr hStore = nsoftware.Sys.Internal.Public.ibp41i.a(CERT_STORE_PROV_SYSTEM, 0, IntPtr.Zero, flags, storeName);
 			if (hStore == IntPtr.Zero) {
 				string err = "Cannot open certificate store: " + ibp41v.b();
-				throw new ibp41gl(271, err);
+				throw new LibraryException(271, err);
 			}
 			return hStore;
 		}

@@ -6,7 +6,7 @@ namespace nsoftware.core {
 	///  Messaging protocol layer which encapsulates byte streams.
 	/// </summary>
 	///
-	internal class ibp41dw : ibp41hm, ibp41go {
+	internal class ibp41dw : TimedComponent, ibp41go {
 		static ibp41dw() {
 			isWindowsXP = false;
 			alwaysCheckCloseNotify = false;
@@ -151,7 +151,7 @@ namespace nsoftware.core {
 					try {
 						credentials = ibp41l.a(credentialKind, isClient, authenticatePeer, credentialFlag, credentialOptions, credentialName, credentialSource, certificateProvider == null ? IntPtr.Zero : certificateProvider.h(), credentials);
 					} catch (Sys.Internal.Public.ibp41f ex) {
-						throw new ibp41gl(ex, 273, ex.Message);
+						throw new LibraryException(ex, 273, ex.Message);
 					}
 				}
 				if (isClient) {
@@ -162,7 +162,7 @@ namespace nsoftware.core {
 			}
 
 			catch (Exception ex1) {
-				throw new ibp41gl(ex1);
+				throw new LibraryException(ex1);
 			}
 		}
 		public void p(byte[] data, int offset, int count) {
@@ -234,7 +234,7 @@ namespace nsoftware.core {
 						try {
 							encrypted = ibp41k.a(sendBuffer, headerSize, trailerSize, chunk, context);
 						} catch (Sys.Internal.Public.ibp41f ex) {
-							throw new ibp41gl(ex, 283, ex.Message);
+							throw new LibraryException(ex, 283, ex.Message);
 						}
 						channel.cq(sendBuffer, 0, encrypted, 1, chunk);
 						if (mode == 2) {
@@ -308,7 +308,7 @@ namespace nsoftware.core {
 				message = String.Format("Error during handshake: {0}", ibp41v.a(status));
 				handshaking = false;
 				AbortHandshake();
-				CompleteHandshake(new ibp41gl(276, message));
+				CompleteHandshake(new LibraryException(276, message));
 			}
 			bufferLength = plainLength;
 			ibp41k.a(receiveBuffer, inputBuffers, ref bufferLength);
@@ -322,13 +322,13 @@ namespace nsoftware.core {
 						if (result != 0) {
 							message = "Can't find " + peerRole + " certificate. Error " + result.ToString("X8");
 							events.a9(message);
-							ReportError(new ibp41gl(280, message));
+							ReportError(new LibraryException(280, message));
 						} else {
 							result = VerifyCertificate(certificate, verifyingClient ? "" : targetName, verifyingClient ? (uint) 1 : (uint) 2, ref certificateStatus, ref subjectName, ref issuerName);
 							if(result != 0) {
 								message = "Error verifying " + peerRole + " certificate: " + result.ToString("X8");
 								events.a9(message);
-								ReportError(new ibp41gl(280, message));
+								ReportError(new LibraryException(280, message));
 							}
 						}
 
@@ -397,7 +397,7 @@ namespace nsoftware.core {
 				renegotiate = true;
 			} else if (status != 0) {
 				string message = "Error decrypting data: " + ibp41v.a(status);
-				throw new ibp41gl(284, message);
+				throw new LibraryException(284, message);
 			}
 
 			ibp41k.a(receiveBuffer, buffers, ref plainLength, ref bufferLength);
@@ -414,7 +414,7 @@ namespace nsoftware.core {
 					chain = Sys.Internal.Public.ibp41ab.a(certificate, chainOptions);
 				} catch (Sys.Internal.Public.ibp41f exi) {
 					result = 274;
-					Fail(new ibp41gl(exi));
+					Fail(new LibraryException(exi));
 					return result;
 				}
 
@@ -423,7 +423,7 @@ namespace nsoftware.core {
 				if (!verified) {
 					result = 275;
 					string message = "Cannot verify certificate chain: " + ibp41v.b();
-					Fail(new ibp41gl(275, message));
+					Fail(new LibraryException(275, message));
 					return result;
 				}
 				result = (int)chainStatus.b;
@@ -510,11 +510,11 @@ namespace nsoftware.core {
 			}
 		}
 		private void ReportError(Exception error) {
-			ibp41gl exc;
-			if (error is ibp41gl) {
-				exc = (ibp41gl)error;
+			LibraryException exc;
+			if (error is LibraryException) {
+				exc = (LibraryException)error;
 			} else {
-				exc = new ibp41gl(error);
+				exc = new LibraryException(error);
 			}
 			if (channel != null) {
 				channel.cs(exc);
@@ -647,12 +647,12 @@ namespace nsoftware.core {
 			throw error;
 		}
 		private void CompleteHandshake(Exception error) {
-			ibp41gl rtx = null;
+			LibraryException rtx = null;
 			if (error != null) {
-				if (error is ibp41gl) {
-					rtx = (ibp41gl) error;
+				if (error is LibraryException) {
+					rtx = (LibraryException) error;
 				} else {
-					rtx = new ibp41gl(error);
+					rtx = new LibraryException(error);
 				}
 			}
 			if (events != null) {

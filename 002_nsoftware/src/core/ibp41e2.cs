@@ -6,7 +6,7 @@ using nsoftware.core.j2cs;
 namespace nsoftware.core {
 	
 	
-	internal class ibp41e2 : ibp41hm
+	internal class ibp41e2 : TimedComponent
 	{
 	    public ibp41e2(System.Object owner, System.Object lockObject) : base(lockObject)
 	    {
@@ -189,7 +189,7 @@ namespace nsoftware.core {
 	                a(message, false);
 	                return message.sr;
 	            }
-	            catch (ibp41gl)
+	            catch (LibraryException)
 	            {
 	                return ibp41d4.b;
 	            }
@@ -218,7 +218,7 @@ namespace nsoftware.core {
 	        }
 	        else
 	        {
-	            throw new ibp41gl(202, "MIMEPart index was outside the bounds of the array.");
+	            throw new LibraryException(202, "MIMEPart index was outside the bounds of the array.");
 	        }
 	    }
 	    
@@ -239,7 +239,7 @@ namespace nsoftware.core {
 	                    }
 	                    catch (System.IO.IOException)
 	                    {
-	                        throw new ibp41gl(303, "Could not open file \"" + ibp41i.b(message.sr) + "\".");
+	                        throw new LibraryException(303, "Could not open file \"" + ibp41i.b(message.sr) + "\".");
 	                    }
 	                    break;
 	                
@@ -270,7 +270,7 @@ namespace nsoftware.core {
 	                }
 	                catch (System.IO.IOException)
 	                {
-	                    throw new ibp41gl(306, "Could not create temporary file.");
+	                    throw new LibraryException(306, "Could not create temporary file.");
 	                }
 	            }
 	            else
@@ -303,7 +303,7 @@ namespace nsoftware.core {
 	            }
 	            catch (System.IO.IOException)
 	            {
-	                throw new ibp41gl(304, "Could not write to file.");
+	                throw new LibraryException(304, "Could not write to file.");
 	            }
 	            if (toFile)
 	            {
@@ -365,7 +365,7 @@ namespace nsoftware.core {
 	        ibp41jj reader = new ibp41jj(progressStream, ibp41d4.m);
 	        if (headerBytes.Length == 0)
 	        {
-	            ibp41hy buffer = new ibp41hy();
+	            ByteBuffer buffer = new ByteBuffer();
 	            buffer.a(reader.g());
 	            buffer.e(ibp41d4.l);
 	            headerBytes = buffer.f();
@@ -374,7 +374,7 @@ namespace nsoftware.core {
 	        ParseHeaders(message);
 	        if (!versionHeaderFound && requireVersionHeader)
 	        {
-	            throw new ibp41gl(281, "Unknown MIME type.");
+	            throw new LibraryException(281, "Unknown MIME type.");
 	        }
 	        message.u = reader.f();
 	        if (e().Length == 0)
@@ -395,14 +395,14 @@ namespace nsoftware.core {
 	            {
 	                reader.a(ibp41d4.m);
 	                byte[] line = reader.g();
-	                if (ibp41hy.c(line, ibp41i.f("--")))
+	                if (ByteBuffer.c(line, ibp41i.f("--")))
 	                {
 	                    break;
 	                }
 	                ibp41au part = f();
-	                if (ibp41hy.c(line, ibp41d4.l))
+	                if (ByteBuffer.c(line, ibp41d4.l))
 	                {
-	                    ibp41hy buffer = new ibp41hy();
+	                    ByteBuffer buffer = new ByteBuffer();
 	                    buffer.a(line, 2, line.Length - 2);
 	                    buffer.e(ibp41d4.l);
 	                    headerBytes = buffer.f();
@@ -416,7 +416,7 @@ namespace nsoftware.core {
 	                reader.a(ibp41i.e(boundary));
 	                if (!reader.d())
 	                {
-	                    throw new ibp41gl(282, "No MIME-boundary found.");
+	                    throw new LibraryException(282, "No MIME-boundary found.");
 	                }
 	                part.v = reader.f() - part.u - boundaryLength;
 	                c(part);
@@ -428,7 +428,7 @@ namespace nsoftware.core {
 	        }
 	        catch (System.IO.IOException ex)
 	        {
-	            throw new ibp41gl(ex);
+	            throw new LibraryException(ex);
 	        }
 	    }
 	    
@@ -454,7 +454,7 @@ namespace nsoftware.core {
 	                encoder.f(1);
 	                encoder.e(2);
 	            }
-	            catch (ibp41gl)
+	            catch (LibraryException)
 	            {
 	            }
 	            b(boundaryPrefix + ibp41i.a(encoder.m()));
@@ -530,7 +530,7 @@ namespace nsoftware.core {
 	                }
 	                catch (System.IO.IOException)
 	                {
-	                    throw new ibp41gl(4, "Could not open file \"" + part.l() + "\" for read.");
+	                    throw new LibraryException(4, "Could not open file \"" + part.l() + "\" for read.");
 	                }
 	            }
 	            else
@@ -568,7 +568,7 @@ namespace nsoftware.core {
 	            }
 	            catch (System.IO.IOException)
 	            {
-	                throw new ibp41gl(304, "Could not write to file.");
+	                throw new LibraryException(304, "Could not write to file.");
 	            }
 	        }
 	        finally
@@ -621,7 +621,7 @@ namespace nsoftware.core {
 	        }
 	        catch (System.IO.IOException)
 	        {
-	            throw new ibp41gl(304, "Could not write to file.");
+	            throw new LibraryException(304, "Could not write to file.");
 	        }
 	    }
 	    
@@ -636,7 +636,7 @@ namespace nsoftware.core {
 	        {
 	            if (currentAction != 0)
 	            {
-	                throw new ibp41gl(284, "Busy performing current action.");
+	                throw new LibraryException(284, "Busy performing current action.");
 	            }
 	            currentAction = action;
 	        }
@@ -719,7 +719,7 @@ namespace nsoftware.core {
 	        }
 	        catch (System.IO.IOException)
 	        {
-	            throw new ibp41gl(303, "Could not open file.");
+	            throw new LibraryException(303, "Could not open file.");
 	        }
 	        finally
 	        {

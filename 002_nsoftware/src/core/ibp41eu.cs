@@ -55,7 +55,7 @@ internal class ibp41eu : ibp41c3
 		for (int index = 0; index < expected.Length; index++)
 		{
 			if (expected[index] != actual[index])
-				throw new ibp41gl(127, "The Adler-32 checksum is incorrect.");
+				throw new LibraryException(127, "The Adler-32 checksum is incorrect.");
 		}
 		return;
 	}

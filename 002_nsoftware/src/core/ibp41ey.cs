@@ -145,20 +145,20 @@ namespace nsoftware.core {
 						xml.d(a0());
 						break;
 					case '6':
-						if (!inBatch) throw new ibp41gl(-1, "Detail Record found outside of a batch.");
+						if (!inBatch) throw new LibraryException(-1, "Detail Record found outside of a batch.");
 						t(line);
 						AddDetail();
 						xml.d(bz());
 						inDetail = true;
 						break;
 					case '7':
-						if (!inDetail) throw new ibp41gl(-1, "Addenda Record found without a Detail Record.");
+						if (!inDetail) throw new LibraryException(-1, "Addenda Record found without a Detail Record.");
 						k(line);
 						batchEntries++;
 						xml.d(af());
 						break;
 					case '8':
-						if (!inBatch) throw new ibp41gl(-1, "Batch Control Record found outside of a batch.");
+						if (!inBatch) throw new LibraryException(-1, "Batch Control Record found outside of a batch.");
 						s(line);
 						EndBatch();
 						inBatch = false;
@@ -170,7 +170,7 @@ namespace nsoftware.core {
 						xml.d(bx());
 						break;
 					default:
-						throw new ibp41gl(-1, "Unknown record type: " + type + ".");
+						throw new LibraryException(-1, "Unknown record type: " + type + ".");
 				}
 			}
 			if (inDetail) xml.d("</DetailRecord>");
@@ -187,7 +187,7 @@ namespace nsoftware.core {
 				document.LoadXml(ReadInput());
 			}
 			catch (XmlException ex) {
-				throw new ibp41gl(-1, "Invalid XML input: " + ex.Message);
+				throw new LibraryException(-1, "Invalid XML input: " + ex.Message);
 			}
 			ibp41fr ach = new ibp41fr();
 			bool inBatch = false;
@@ -208,7 +208,7 @@ namespace nsoftware.core {
 						AppendRecord(ach, b3(), ref records);
 						break;
 					case 2:
-						if (!inBatch) throw new ibp41gl(-1, "DetailRecord found outside of a batch.");
+						if (!inBatch) throw new LibraryException(-1, "DetailRecord found outside of a batch.");
 						SetFields(2, record);
 						AddDetail();
 						AppendRecord(ach, bb(), ref records);
@@ -221,9 +221,9 @@ namespace nsoftware.core {
 						}
 						break;
 					case 3:
-						throw new ibp41gl(-1, "AddendaRecord found outside of a DetailRecord.");
+						throw new LibraryException(-1, "AddendaRecord found outside of a DetailRecord.");
 					case 4:
-						if (!inBatch) throw new ibp41gl(-1, "BatchControlRecord found outside of a batch.");
+						if (!inBatch) throw new LibraryException(-1, "BatchControlRecord found outside of a batch.");
 						SetFields(4, record);
 						EndBatch();
 						inBatch = false;
@@ -235,7 +235,7 @@ namespace nsoftware.core {
 						AppendRecord(ach, bv(), ref records);
 						break;
 					default:
-						throw new ibp41gl(-1, "Unknown record element: " + record.LocalName + ".");
+						throw new LibraryException(-1, "Unknown record element: " + record.LocalName + ".");
 				}
 			}
 			for (int count = records; count % aci != 0; count++) {
@@ -292,7 +292,7 @@ namespace nsoftware.core {
 		/// <summary>
 		/// Errors the record model defers are reported through the error event.
 		/// </summary>
-		public override long a(ibp41gl error) {
+		public override long a(LibraryException error) {
 			bz(error.b(), error.a());
 			return 0L;
 		}
@@ -320,7 +320,7 @@ namespace nsoftware.core {
 					return text.f();
 				}
 				catch (IOException ex) {
-					throw new ibp41gl(-1, "Cannot read input file: " + ex.Message);
+					throw new LibraryException(-1, "Cannot read input file: " + ex.Message);
 				}
 			}
 			return inputString;
@@ -343,7 +343,7 @@ namespace nsoftware.core {
 					File.WriteAllBytes(outputFile, result.c());
 				}
 				catch (IOException ex) {
-					throw new ibp41gl(-1, "Cannot write output file: " + ex.Message);
+					throw new LibraryException(-1, "Cannot write output file: " + ex.Message);
 				}
 			}
 			else outputString = result.f();
@@ -442,7 +442,7 @@ namespace nsoftware.core {
 		}
 		private void Check(string record, string field, long found, long expected) {
 			if (verifyMode == 0 && found != expected)
-				throw new ibp41gl(-1, "Invalid " + record + ": " + field + " is " + found + ", but the records add up to " + expected + ".");
+				throw new LibraryException(-1, "Invalid " + record + ": " + field + " is " + found + ", but the records add up to " + expected + ".");
 		}
 
 		/// <summary>
@@ -521,7 +521,7 @@ namespace nsoftware.core {
 			for (int index = 0; index < 10; index++) {
 				if (j(index).Equals(code)) return index;
 			}
-			throw new ibp41gl(-1, "Invalid or unsupported Standard Entry Class.");
+			throw new LibraryException(-1, "Invalid or unsupported Standard Entry Class.");
 		}
 	}
 }

@@ -7,10 +7,10 @@ namespace nsoftware.core{
 		public ibp41ez(ibp41gf owner, System.Net.Sockets.Socket s, Object value) : base(owner, s, value) {
 			this.owner = owner;
 		}
-		public override void ak(ibp41gl e) { owner.f(e); }
-		public override void al(ibp41gl e) { owner.d(e); }
+		public override void ak(LibraryException e) { owner.f(e); }
+		public override void al(LibraryException e) { owner.d(e); }
 		public override void am(byte[] e, bool a) { owner.d(e, a); }
-		public override void an(ibp41gl e) { owner.b(e); }
+		public override void an(LibraryException e) { owner.b(e); }
 		public override void ao() { owner.cy(); }
 		public override void ap(int e, byte[] a) { owner.bv(e, a); }
 

@@ -12,15 +12,15 @@ namespace nsoftware.core {
     private bool secure;
     private string value;
     public static ibp41f a(string text) {
-      nsoftware.core.j2cs.ibp41d attributes = ibp41jz.a(text);
+      nsoftware.core.j2cs.ibp41d attributes = HeaderAttribute.a(text);
       if (attributes.c() > 0) {
-        ibp41jz first = (ibp41jz) attributes.b(0);
+        HeaderAttribute first = (HeaderAttribute) attributes.b(0);
         string cookieName = first.b();
         string cookieValue = first.a();
-        string cookieExpires = ibp41jz.a(attributes, "expires");
-        string cookieDomain = ibp41jz.a(attributes, "domain");
-        string cookiePath = ibp41jz.a(attributes, "path");
-        bool cookieSecure = ibp41jz.b(attributes, "secure");
+        string cookieExpires = HeaderAttribute.a(attributes, "expires");
+        string cookieDomain = HeaderAttribute.a(attributes, "domain");
+        string cookiePath = HeaderAttribute.a(attributes, "path");
+        bool cookieSecure = HeaderAttribute.b(attributes, "secure");
         return new ibp41f(cookieName, cookieValue, cookieExpires, cookieDomain, cookiePath, cookieSecure);
       }
       return null;

@@ -69,7 +69,7 @@ internal class ibp41f9
                 left -= counts[len];
                 if (left < 0)
                 {
-                    throw new ibp41gl(127, "Invalid Huffman code lengths in compressed data.");
+                    throw new LibraryException(127, "Invalid Huffman code lengths in compressed data.");
                 }
             }
             short[] offsets = new short[16];
@@ -209,7 +209,7 @@ internal class ibp41f9
                     int complement = Need(16);
                     if (length != (~complement & 0xffff))
                     {
-                        throw new ibp41gl(127, "Invalid stored block length in compressed data.");
+                        throw new LibraryException(127, "Invalid stored block length in compressed data.");
                     }
                     storedRemaining = length;
                     mode = ModeStored;
@@ -224,7 +224,7 @@ internal class ibp41f9
                     mode = ModeCodes;
                     break;
                 default:
-                    throw new ibp41gl(127, "Invalid block type in compressed data.");
+                    throw new LibraryException(127, "Invalid block type in compressed data.");
             }
             lastBlock = (header & 1) != 0;
             return true;
@@ -244,7 +244,7 @@ internal class ibp41f9
         int codeCount = Need(4) + 4;
         if (literalCount > 286 || distanceCount > 30)
         {
-            throw new ibp41gl(127, "Invalid code counts in compressed data.");
+            throw new LibraryException(127, "Invalid code counts in compressed data.");
         }
         int[] lengths = new int[320];
         for (int i = 0; i < codeCount; i++)
@@ -269,7 +269,7 @@ internal class ibp41f9
             {
                 if (index == 0)
                 {
-                    throw new ibp41gl(127, "Invalid repeat in compressed data.");
+                    throw new LibraryException(127, "Invalid repeat in compressed data.");
                 }
                 value = lengths[index - 1];
                 repeat = 3 + Need(2);
@@ -284,7 +284,7 @@ internal class ibp41f9
             }
             if (index + repeat > total)
             {
-                throw new ibp41gl(127, "Invalid repeat in compressed data.");
+                throw new LibraryException(127, "Invalid repeat in compressed data.");
             }
             while (repeat-- > 0)
             {
@@ -293,7 +293,7 @@ internal class ibp41f9
         }
         if (lengths[256] == 0)
         {
-            throw new ibp41gl(127, "Missing end of block code in compressed data.");
+            throw new LibraryException(127, "Missing end of block code in compressed data.");
         }
         literals = new HuffmanCode(lengths, 0, literalCount);
         distances = new HuffmanCode(lengths, literalCount, distanceCount);
@@ -323,7 +323,7 @@ internal class ibp41f9
             first <<= 1;
             value <<= 1;
         }
-        throw new ibp41gl(127, "Invalid Huffman code in compressed data.");
+        throw new LibraryException(127, "Invalid Huffman code in compressed data.");
     }
 
     private bool CopyStored()
@@ -369,13 +369,13 @@ internal class ibp41f9
                 symbol -= 257;
                 if (symbol >= 29)
                 {
-                    throw new ibp41gl(127, "Invalid length code in compressed data.");
+                    throw new LibraryException(127, "Invalid length code in compressed data.");
                 }
                 int length = LengthBase[symbol] + Need(LengthExtra[symbol]);
                 int distanceSymbol = DecodeSymbol(distances);
                 if (distanceSymbol >= 30)
                 {
-                    throw new ibp41gl(127, "Invalid distance code in compressed data.");
+                    throw new LibraryException(127, "Invalid distance code in compressed data.");
                 }
                 int distance = DistanceBase[distanceSymbol] + Need(DistanceExtra[distanceSymbol]);
                 window.a(length, distance);

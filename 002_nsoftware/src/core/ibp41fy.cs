@@ -6,7 +6,7 @@ using nsoftware.Sys.Internal.Signatures;
 using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
-  internal class ibp41fy : ibp41hm {
+  internal class ibp41fy : TimedComponent {
   public ibp41fy(Object context, Object owner) : base(owner) {
   }
     public void a(int mode) {
@@ -38,7 +38,7 @@ namespace nsoftware.core {
         return new nsoftware.core.j2cs.ibp41b(decompressor);
       }
       catch (IOException ex) {
-        throw new ibp41gl(ex);
+        throw new LibraryException(ex);
       }
     }
     public Stream a(Stream output) {
@@ -70,7 +70,7 @@ namespace nsoftware.core {
         return data;
       }
       catch (IOException ex) {
-        throw new ibp41gl(ex);
+        throw new LibraryException(ex);
       }
     }
     public byte[] a(byte[] input) {
@@ -78,7 +78,7 @@ namespace nsoftware.core {
         MemoryStream data = new MemoryStream(input);
         Stream decompressor = b(data);
         byte[] chunk = new byte[2000];
-        ibp41hy buffer = new ibp41hy();
+        ByteBuffer buffer = new ByteBuffer();
         int n;
         while ((n = decompressor.Read(chunk, 0, chunk.Length)) != 0) {
           if (n > 0) buffer.c(chunk, 0, n);
@@ -88,7 +88,7 @@ namespace nsoftware.core {
         return buffer.f();
       }
       catch (IOException ex) {
-        throw new ibp41gl(ex);
+        throw new LibraryException(ex);
       }
     }
   }

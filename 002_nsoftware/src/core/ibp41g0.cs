@@ -44,19 +44,19 @@ internal class ibp41g0 : ibp41d4 {
 	// Mapping of OIDs to X500Symbols
 	protected internal static Hashtable DN_X500_STYLE = new Hashtable();
 	static ibp41g0() {
-		ibp41gj.a(DN_X500_STYLE, Oids.EmailAddress, "E");
-		ibp41gj.a(DN_X500_STYLE, Oids.CommonName, "CN");
-		ibp41gj.a(DN_X500_STYLE, Oids.Country, "C");
-		ibp41gj.a(DN_X500_STYLE, Oids.Locality, "L");
-		ibp41gj.a(DN_X500_STYLE, Oids.State, "S");
-		ibp41gj.a(DN_X500_STYLE, Oids.Street, "STREET");
-		ibp41gj.a(DN_X500_STYLE, Oids.Organization, "O");
-		ibp41gj.a(DN_X500_STYLE, Oids.OrganizationalUnit, "OU");
-		ibp41gj.a(DN_X500_STYLE, Oids.Title, "T");
-		ibp41gj.a(DN_X500_STYLE, Oids.PostalCode, "PostalCode");
+		SystemHelper.a(DN_X500_STYLE, Oids.EmailAddress, "E");
+		SystemHelper.a(DN_X500_STYLE, Oids.CommonName, "CN");
+		SystemHelper.a(DN_X500_STYLE, Oids.Country, "C");
+		SystemHelper.a(DN_X500_STYLE, Oids.Locality, "L");
+		SystemHelper.a(DN_X500_STYLE, Oids.State, "S");
+		SystemHelper.a(DN_X500_STYLE, Oids.Street, "STREET");
+		SystemHelper.a(DN_X500_STYLE, Oids.Organization, "O");
+		SystemHelper.a(DN_X500_STYLE, Oids.OrganizationalUnit, "OU");
+		SystemHelper.a(DN_X500_STYLE, Oids.Title, "T");
+		SystemHelper.a(DN_X500_STYLE, Oids.PostalCode, "PostalCode");
 	}
 	public static string oidToOpenSSLSymbol(string oid) {
-		return (string)ibp41gj.a(DN_X500_STYLE, oid);
+		return (string)SystemHelper.a(DN_X500_STYLE, oid);
 	}
 	public static byte[] readFile(string filename) {
 		nsoftware.core.j2cs.ibp41e fis = null;
@@ -64,7 +64,7 @@ internal class ibp41g0 : ibp41d4 {
 			fis = new nsoftware.core.j2cs.ibp41e(filename);
 		} catch (System.IO.IOException) {
 			string str = "Could not open file (" + filename + ").";
-			throw new ibp41gl(303, str);
+			throw new LibraryException(303, str);
 		}
 		nsoftware.core.j2cs.ibp41f file = new nsoftware.core.j2cs.ibp41f(filename);
 		byte[] ret = new byte[(int)(file.c())];
@@ -73,7 +73,7 @@ internal class ibp41g0 : ibp41d4 {
 		try {
 			while ((read = fis.cb(ret, offset, ret.Length - offset)) > 0 && offset < ret.Length) offset += read;
 		} catch (System.IO.IOException) {
-			throw new ibp41gl(305, "Could not read file contents (" + filename + ").");
+			throw new LibraryException(305, "Could not read file contents (" + filename + ").");
 		} finally {
 			try {
 				fis.cl();
@@ -81,7 +81,7 @@ internal class ibp41g0 : ibp41d4 {
 		}
 		if (offset < ret.Length) {
 			string str = "Could not read file contents: reached unexpected EOF (" + filename + ").";
-			throw new ibp41gl(305, str);
+			throw new LibraryException(305, str);
 		}
 		return ret;
 	}
@@ -97,13 +97,13 @@ internal class ibp41g0 : ibp41d4 {
 		string str;
 		if (data == null || data.Length == 0) {
 			str = "The certificate could not be decoded: certificate data is empty.";
-			throw new ibp41gl(280, str);
+			throw new LibraryException(280, str);
 		}
 		data = stripPemArmor(data);
 		IntPtr tmp_h = nsoftware.Sys.Internal.Public.ibp41i.a(65537, data, data.Length);
 		if (tmp_h == IntPtr.Zero) {
 			str = "The certificate could not be decoded: " + nsoftware.Sys.Internal.Public.ibp41v.b();
-			throw new ibp41gl(280, str);
+			throw new LibraryException(280, str);
 		}
 		return tmp_h;
 	}
@@ -122,12 +122,12 @@ internal class ibp41g0 : ibp41d4 {
 				bytes = new byte[24];
 				if (zeroIv) srin = new byte[8];
 				ee = new ibp41da(); 		// DES-EDE3-CBC
-				ibp41jc.a(ee, CipherMode.CBC);
+				CryptoHelper.a(ee, CipherMode.CBC);
 			} else {
 				string str = "Cannot open certificate store: unknown algorithm identifer \"" + cipher + "\".";
-				throw new ibp41gl(271, str);
+				throw new LibraryException(271, str);
 			}
-			ibp41jc.a(ee, PaddingMode.None);
+			CryptoHelper.a(ee, PaddingMode.None);
 			try {
 				ibp41a6 ma = new ibp41a6();
 				ma.b(password);
@@ -136,8 +136,8 @@ internal class ibp41g0 : ibp41d4 {
 				ICryptoTransform ct = ee.CreateDecryptor(bytes, zeroIv ? srin : iv);
 				cipherText = ct.TransformFinalBlock(cipherText, 0, cipherText.Length);
 			} catch (System.Exception e) {
-				string str = "Cannot open certificate store: could not decrypt data (" + ibp41gl.c(e) + ").";
-				throw new ibp41gl(271, str);
+				string str = "Cannot open certificate store: could not decrypt data (" + LibraryException.c(e) + ").";
+				throw new LibraryException(271, str);
 			}
 		}
 		return cipherText;

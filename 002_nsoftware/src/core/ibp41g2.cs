@@ -57,13 +57,13 @@ namespace nsoftware.core {
 			int tag = decoder.t() & ~ 32;
 
 			if (tag != (ug & ~ 32)) {
-				throw new ibp41gl(222, "ASN type mismatch. Expected: " + ug + " Found: " + decoder.y());
+				throw new LibraryException(222, "ASN type mismatch. Expected: " + ug + " Found: " + decoder.y());
 			}
 		}
 		
 		protected internal void  c(ibp41de decoder) {
 			if (decoder.y() != ug) {
-				throw new ibp41gl(222, "ASN type mismatch. Expected: " + ug + " Found: " + decoder.y());
+				throw new LibraryException(222, "ASN type mismatch. Expected: " + ug + " Found: " + decoder.y());
 			}
 		}
 		

@@ -9,7 +9,7 @@ using nsoftware.Sys.Internal.Public;
 
 namespace nsoftware.core
 {
-	internal class ibp41gf : ibp41hm, ibp41k3, ibp41ci, ibp41ls, ibp41hr
+	internal class ibp41gf : TimedComponent, ibp41k3, ibp41ci, ibp41ls, ibp41hr
 	{
 		protected internal int ar = 0;
 		private int state = 0;
@@ -25,9 +25,9 @@ namespace nsoftware.core
 		protected internal string jz = "";
 		private string boundHost = "";
 		protected internal ibp41kh kb = null;
-		protected internal ibp41ar kc = new ibp41ar();
+		protected internal FirewallSettings kc = new FirewallSettings();
 		private byte[] firewallData = ibp41d4.b;
-		private ibp41hy proxyResponse = new ibp41hy();
+		private ByteBuffer proxyResponse = new ByteBuffer();
 		private byte[] proxyStatusLine = ibp41d4.b;
 		private bool firewallListener = false;
 		private static string httpVersion;
@@ -76,8 +76,8 @@ namespace nsoftware.core
 			kb = new ibp41ez(this, socket, context);
 			if (socket != null)
 			{
-				remoteHost = ibp41gj.b(socket);
-				remotePort = ibp41gj.a(socket);
+				remoteHost = SystemHelper.b(socket);
+				remotePort = SystemHelper.a(socket);
 			}
 		}
 		public virtual void a(object owner)
@@ -383,7 +383,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -398,7 +398,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -413,7 +413,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -428,7 +428,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -443,7 +443,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -458,7 +458,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -473,7 +473,7 @@ namespace nsoftware.core
 			{
 				if (kc == null)
 				{
-					kc = new ibp41ar();
+					kc = new FirewallSettings();
 				}
 				if (!setting.a())
 				{
@@ -529,7 +529,7 @@ namespace nsoftware.core
 			}
 			finally
 			{
-				if (ibp41gj.a() == base.h)
+				if (SystemHelper.a() == base.h)
 				{
 					kb.j();
 					eventRelay.b();
@@ -569,7 +569,7 @@ namespace nsoftware.core
 				}
 				else
 				{
-					throw new ibp41gl(211, "Action impossible in control's present state.");
+					throw new LibraryException(211, "Action impossible in control's present state.");
 				}
 			}
 		}
@@ -595,7 +595,7 @@ namespace nsoftware.core
 			{
 				if ((state == 1) || (state == 2))
 				{
-					throw new ibp41gl(212, "Action impossible while connected.");
+					throw new LibraryException(212, "Action impossible while connected.");
 				}
 				sslStartMode = value;
 			}
@@ -650,7 +650,7 @@ namespace nsoftware.core
 		{
 			if ((certificate != null) && !certificate.u())
 			{
-				throw new ibp41gl(223, "SSLCert must have a private key.");
+				throw new LibraryException(223, "SSLCert must have a private key.");
 			}
 			kh = certificate;
 		}
@@ -799,7 +799,7 @@ namespace nsoftware.core
 				}
 				else
 				{
-					throw new ibp41gl(211, "Action impossible in control's present state.");
+					throw new LibraryException(211, "Action impossible in control's present state.");
 				}
 			}
 		}
@@ -816,7 +816,7 @@ namespace nsoftware.core
 				else
 				{
 					string msg = "Cannot change the LocalHost at this time. A connection is in progress.";
-					throw new ibp41gl(107, msg);
+					throw new LibraryException(107, msg);
 				}
 			}
 		}
@@ -840,7 +840,7 @@ namespace nsoftware.core
 				else
 				{
 					string msg = "Cannot change the LocalPort at this time. A connection is in progress.";
-					throw new ibp41gl(106, msg);
+					throw new LibraryException(106, msg);
 				}
 			}
 		}
@@ -864,7 +864,7 @@ namespace nsoftware.core
 				else
 				{
 					string msg = "Cannot change the RemoteHost at this time. A connection is in progress.";
-					throw new ibp41gl(101, msg);
+					throw new LibraryException(101, msg);
 				}
 			}
 		}
@@ -885,7 +885,7 @@ namespace nsoftware.core
 				else
 				{
 					string msg = "Cannot change the RemotePort at this time. A connection is in progress.";
-					throw new ibp41gl(100, msg);
+					throw new LibraryException(100, msg);
 				}
 			}
 		}
@@ -914,11 +914,11 @@ namespace nsoftware.core
 				{
 					if (state == 1)
 					{
-						throw new ibp41gl(1105, "Already connecting. If you want to reconnect, close the current connection first.");
+						throw new LibraryException(1105, "Already connecting. If you want to reconnect, close the current connection first.");
 					}
 					if (state == 2)
 					{
-						throw new ibp41gl(104, "Already connected. If you want to reconnect, close the current connection first.");
+						throw new LibraryException(104, "Already connected. If you want to reconnect, close the current connection first.");
 					}
 					if (flushOnClose)
 					{
@@ -992,7 +992,7 @@ namespace nsoftware.core
 			{
 				kb.a(connect, blocking);
 			}
-			catch (ibp41gl E)
+			catch (LibraryException E)
 			{
 				state = 0;
 				throw E;
@@ -1005,7 +1005,7 @@ namespace nsoftware.core
 					{
 						c5();
 					}
-					catch (ibp41gl E)
+					catch (LibraryException E)
 					{
 						state = 0;
 						kb.a(false, false);
@@ -1087,7 +1087,7 @@ namespace nsoftware.core
 				{
 					if (state != 2)
 					{
-						throw new ibp41gl(1117, "Action impossible while not connected.");
+						throw new LibraryException(1117, "Action impossible while not connected.");
 					}
 					int count = length > chunkSize ? chunkSize : length;
 					kb.b(data, offset, count, flags);
@@ -1218,12 +1218,12 @@ namespace nsoftware.core
 						}
 						else if (proxyStatusLine[9] == 52) //4 (fail)
 						{
-							throw new ibp41gl(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.b((byte[])proxyStatusLine) + ".");
+							throw new LibraryException(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.b((byte[])proxyStatusLine) + ".");
 						}
 					}
 					catch (System.Exception E) 
 					{
-						throw new ibp41gl(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.b((byte[])proxyStatusLine) + ".");
+						throw new LibraryException(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.b((byte[])proxyStatusLine) + ".");
 					}
 				}
 			}
@@ -1241,7 +1241,7 @@ namespace nsoftware.core
 				}
 				catch (System.Exception e)
 				{
-					throw new ibp41gl(118, "Firewall error. Only resolved ip addresses are accepted.");
+					throw new LibraryException(118, "Firewall error. Only resolved ip addresses are accepted.");
 				}
 			}
 			byte[] user = nsoftware.core.j2cs.ibp41i.f(kc.d());
@@ -1274,7 +1274,7 @@ namespace nsoftware.core
 				{
 					msg = reply[1] + ": <not known>";
 				}
-				throw new ibp41gl(118, "Firewall error. " + msg + ".");
+				throw new LibraryException(118, "Firewall error. " + msg + ".");
 			}
 		}
 
@@ -1284,7 +1284,7 @@ namespace nsoftware.core
 			{
 				sendSocks4Request();
 			}
-			catch (ibp41gl E)
+			catch (LibraryException E)
 			{
 				if (E.b() == 118)
 				{
@@ -1435,7 +1435,7 @@ namespace nsoftware.core
 					remaining = 17;
 					break;
 				default:
-					throw new ibp41gl(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.e(proxyStatusLine) + ".");
+					throw new LibraryException(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.e(proxyStatusLine) + ".");
 			}
 			if (firewallListener)
 			{
@@ -1483,7 +1483,7 @@ namespace nsoftware.core
 				}
 				catch (System.Exception E)
 				{
-					throw new ibp41gl(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.e(proxyStatusLine) + ".");
+					throw new LibraryException(118, "Firewall error. " + nsoftware.core.j2cs.ibp41i.e(proxyStatusLine) + ".");
 				}
 				if ((jz.Length == 0))
 				{
@@ -1519,11 +1519,11 @@ namespace nsoftware.core
 					else if (reply[1] == 0xFF)
 					{
 						socksStep = 0;
-						throw new ibp41gl(118, "Firewall error. Authentication method not accepted by server.");
+						throw new LibraryException(118, "Firewall error. Authentication method not accepted by server.");
 					}
 					else
 					{
-						throw new ibp41gl(118, "Firewall error. Authentication method not accepted by server.");
+						throw new LibraryException(118, "Firewall error. Authentication method not accepted by server.");
 					}
 					break;
 				case 2:
@@ -1534,7 +1534,7 @@ namespace nsoftware.core
 					}
 					else
 					{
-						throw new ibp41gl(118, "Firewall error. User " + kc.d() + " not accepted.");
+						throw new LibraryException(118, "Firewall error. User " + kc.d() + " not accepted.");
 					}
 					break;
 				case 3:
@@ -1554,7 +1554,7 @@ namespace nsoftware.core
 						{
 							msg = reply[1] + ": Unassigned";
 						}
-						throw new ibp41gl(118, "Firewall error." + msg + ".");
+						throw new LibraryException(118, "Firewall error." + msg + ".");
 					}
 					break;
 				case 4:
@@ -1570,7 +1570,7 @@ namespace nsoftware.core
 			kb.b(modeFlag);
 		}
 		
-		internal void f(ibp41gl error)
+		internal void f(LibraryException error)
 		{
 			if (error != null)
 			{
@@ -1613,7 +1613,7 @@ namespace nsoftware.core
 					}
 				}
 			}
-			catch (ibp41gl E)
+			catch (LibraryException E)
 			{
 				((ibp41d4)this).d(E);
 				if (connectMode == 1)
@@ -1624,7 +1624,7 @@ namespace nsoftware.core
 				{
 					kb.a(false, false);
 				}
-				catch (ibp41gl E2)
+				catch (LibraryException E2)
 				{
 				}
 			}
@@ -1668,7 +1668,7 @@ namespace nsoftware.core
 						object current = kb.c();
 						while (((current == kb.c()) && (state != 3)))
 						{
-							ibp41gj.a(x, 100);
+							SystemHelper.a(x, 100);
 							if (state == 2)
 							{
 								d(data, complete);
@@ -1693,7 +1693,7 @@ namespace nsoftware.core
 						}
 					}
 				}
-				catch (ibp41gl E)
+				catch (LibraryException E)
 				{
 					((ibp41d4)this).d(E);
 					if (connectMode == 1)
@@ -1704,14 +1704,14 @@ namespace nsoftware.core
 					{
 						kb.a(false, false);
 					}
-					catch (ibp41gl E2)
+					catch (LibraryException E2)
 					{
 					}
 				}
 			}
 		}
 		
-		internal void d(ibp41gl error)
+		internal void d(LibraryException error)
 		{
 			if (error != null)
 			{
@@ -1723,7 +1723,7 @@ namespace nsoftware.core
 			{
 				if (base.u == null)
 				{
-					e(new ibp41gl(0, "Could not establish connection."));
+					e(new LibraryException(0, "Could not establish connection."));
 				}
 				else
 				{
@@ -1740,7 +1740,7 @@ namespace nsoftware.core
 			}
 		}
 		
-		internal void b(ibp41gl error)
+		internal void b(LibraryException error)
 		{
 			if (state == 2)
 			{
@@ -1783,7 +1783,7 @@ namespace nsoftware.core
 				}
 				catch (System.Exception E)
 				{
-					throw new ibp41gl(E);
+					throw new LibraryException(E);
 				}
 				if (timeout > 0)
 				{
@@ -1792,7 +1792,7 @@ namespace nsoftware.core
 					{
 						if (state == 0)
 						{
-							throw new ibp41gl(32000, "Remote host disconnected during SSL negotiation.");
+							throw new LibraryException(32000, "Remote host disconnected during SSL negotiation.");
 						}
 						@as((int)(stop-nsoftware.core.j2cs.ibp41o.a()));
 					}
@@ -1848,10 +1848,10 @@ namespace nsoftware.core
 					e(null);
 					kb.b(modeFlag);
 					kb.f(acceptData);
-					ibp41gj.a(x);
+					SystemHelper.a(x);
 				}
 			}
-			catch (ibp41gl E)
+			catch (LibraryException E)
 			{
 				((ibp41d4)this).d(E);
 				e(E);
@@ -1859,7 +1859,7 @@ namespace nsoftware.core
 				{
 					kb.a(false, false);
 				}
-				catch (ibp41gl E2)
+				catch (LibraryException E2)
 				{
 				}
 			}
@@ -1867,10 +1867,10 @@ namespace nsoftware.core
 		
 		internal void ce()
 		{
-			ibp41gj.a(x);
+			SystemHelper.a(x);
 			while ((base.u == null) && (!eventRelay.a()))
 			{
-				ibp41gj.a(x, 100);
+				SystemHelper.a(x, 100);
 			}
 		}
 		
@@ -1883,7 +1883,7 @@ namespace nsoftware.core
 				{
 					a(false, false);
 				}
-				catch (ibp41gl E)
+				catch (LibraryException E)
 				{
 				}
 			}
@@ -1896,7 +1896,7 @@ namespace nsoftware.core
 		
 		public virtual void a9(string message)
 		{
-			if (base.h != null && ibp41gj.a() != base.h)
+			if (base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.a(message);
 				ce();
@@ -1914,7 +1914,7 @@ namespace nsoftware.core
 		
 		public virtual void ba(byte[] certificate, string subject, string issuer, string status, bool[] accept)
 		{
-			if (base.h != null && ibp41gj.a() != base.h)
+			if (base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.a(certificate, subject, issuer, status, accept);
 				ce();
@@ -1949,9 +1949,9 @@ namespace nsoftware.core
 			}
 		}
 		
-		internal void a(ibp41gl error)
+		internal void a(LibraryException error)
 		{
-			if (base.h != null && ibp41gj.a() != base.h)
+			if (base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.c(error);
 				ce();
@@ -1971,7 +1971,7 @@ namespace nsoftware.core
 					{
 						a(false, false);
 					}
-					catch (ibp41gl E)
+					catch (LibraryException E)
 					{
 					}
 				}
@@ -1983,9 +1983,9 @@ namespace nsoftware.core
 			}
 		}
 		
-		internal void a(ibp41gl error, object first, object second)
+		internal void a(LibraryException error, object first, object second)
 		{
-			if (base.h != null && ibp41gj.a() != base.h)
+			if (base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.a(error, first, second);
 				ce();
@@ -2012,7 +2012,7 @@ namespace nsoftware.core
 					{
 						a(false, false);
 					}
-					catch (ibp41gl E)
+					catch (LibraryException E)
 					{
 					}
 				}
@@ -2024,9 +2024,9 @@ namespace nsoftware.core
 			}
 		}
 		
-		public void a(string message, ibp41gl error)
+		public void a(string message, LibraryException error)
 		{
-			if (fireStatusFromMainThread && base.h != null && ibp41gj.a() != base.h)
+			if (fireStatusFromMainThread && base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.a(message, error);
 				ce();
@@ -2044,9 +2044,9 @@ namespace nsoftware.core
 			}
 		}
 		
-		public void e(ibp41gl error)
+		public void e(LibraryException error)
 		{
-			if (base.h != null && ibp41gj.a() != base.h)
+			if (base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.a(error);
 				ce();
@@ -2070,9 +2070,9 @@ namespace nsoftware.core
 			}
 		}
 		
-		public void c(ibp41gl error)
+		public void c(LibraryException error)
 		{
-			if (base.h != null && ibp41gj.a() != base.h)
+			if (base.h != null && SystemHelper.a() != base.h)
 			{
 				eventRelay.b(error);
 				ce();

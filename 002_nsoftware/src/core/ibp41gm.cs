@@ -54,7 +54,7 @@ namespace nsoftware.core {
 			}
 			else {
 				lock(x) {
-					if (currentAction != 0) throw new ibp41gl(143, "Busy performing other action.");
+					if (currentAction != 0) throw new LibraryException(143, "Busy performing other action.");
 					ai();
 					currentAction = action;
 				}
@@ -130,7 +130,7 @@ namespace nsoftware.core {
 		
 		internal void  j(int index) {
 			if (index < 0 || index >= formVars.c()) {
-				throw new ibp41gl(202, "Invalid FormVarIndex.");
+				throw new LibraryException(202, "Invalid FormVarIndex.");
 			}
 			
 			if (formVars.b(index) == null)
@@ -147,7 +147,7 @@ namespace nsoftware.core {
 
 		public void  i(int count) {
 			if (count < 0) {
-				throw new ibp41gl(202, "Invalid FormVarCount.");
+				throw new LibraryException(202, "Invalid FormVarCount.");
 			}
 			formVars.c(count);
 		}
@@ -193,7 +193,7 @@ namespace nsoftware.core {
 		public override void  co(int direction, long bytes, byte[] text) {
 			if (direction == 1)
 				if (events != null)
-					events.a(direction, bytes, ((ibp41e5)this).n[direction].a(bytes), text);
+					events.a(direction, bytes, ((ProtocolClient)this).n[direction].a(bytes), text);
 		}
 		
 		public override void  bw(int direction) {

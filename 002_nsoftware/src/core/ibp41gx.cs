@@ -96,8 +96,8 @@ namespace nsoftware.core {
         
         public void Add(ibp41gd entry) {
             lock (lockObject) {
-                ibp41gj.a(sessions, entry.GetCacheKey(), entry);
-                if (ibp41gj.a(sessions) > maxSize)
+                SystemHelper.a(sessions, entry.GetCacheKey(), entry);
+                if (SystemHelper.a(sessions) > maxSize)
                     Purge();
 
             }
@@ -108,10 +108,10 @@ namespace nsoftware.core {
         public ibp41gd Get(byte[] sessionId) {
             lock (lockObject) {
                 String key = ibp41gd.ToCacheKey(sessionId);
-                ibp41gd entry = (ibp41gd)ibp41gj.a(sessions, key);
+                ibp41gd entry = (ibp41gd)SystemHelper.a(sessions, key);
                 if (entry != null) {
                     if (!entry.IsValid()) {
-                        ibp41gj.a(sessions, key, null);
+                        SystemHelper.a(sessions, key, null);
                         entry = null;
                     }
                 }
@@ -127,20 +127,20 @@ namespace nsoftware.core {
             nsoftware.core.j2cs.ibp41d expired = new nsoftware.core.j2cs.ibp41d();
             ibp41gd oldest = null; // cache entry to be removed (the oldest one)
 
-            IEnumerator keys = ibp41gj.b(sessions);
+            IEnumerator keys = SystemHelper.b(sessions);
             while (keys.MoveNext()) {
                 String key = (String)keys.Current;
-                ibp41gd entry = (ibp41gd)ibp41gj.a(sessions, key);
+                ibp41gd entry = (ibp41gd)SystemHelper.a(sessions, key);
                 if (!entry.IsValid()) {
                     expired.Add(key);
                 }
                 if (entry.IsOlderThan(oldest)) oldest = entry; // cache entry to be removed
             }
             if (oldest != null) { // remove the oldest entry
-                ibp41gj.a(sessions, oldest.GetCacheKey(), null);
+                SystemHelper.a(sessions, oldest.GetCacheKey(), null);
             }
             for (int i = 0; i < expired.c(); i++) {
-                ibp41gj.a(sessions, (String)expired.d(i), null);
+                SystemHelper.a(sessions, (String)expired.d(i), null);
             }
         }
 

@@ -89,7 +89,7 @@ internal class ibp41hc
         ibp41o.a(window, start - length, buffer, offset, length);
         filled -= copied;
         if (filled < 0)
-            throw new ibp41gl(199, "window not filled");
+            throw new LibraryException(199, "window not filled");
         return copied;
     }
     private byte[] window = new byte[WindowSize];

@@ -57,11 +57,11 @@ namespace nsoftware.core {
 				if (ibp41v.a() == NTE_BAD_KEYSET) {
 					if (!nsoftware.Sys.Internal.Public.ibp41i.amt(ref provider, containerName, providerName, providerType, CRYPT_NEWKEYSET | flags)) {
 						err = String.Format("Could not create new keyset: {0}", ibp41v.b());
-						throw new ibp41gl(221, err);
+						throw new LibraryException(221, err);
 					}
 				} else {
 					err = String.Format("Could not acquire CSP: {0}", ibp41v.b());
-					throw new ibp41gl(221, err);
+					throw new LibraryException(221, err);
 				}
 			}
 		}

@@ -12,7 +12,7 @@ internal class ibp41hh
 				this.b[this.c++] = new ibp41kk((int)weights[index], index);
 		}
 		if (this.c < 2)
-			throw new ibp41gl(132, "Trivial heap exception.");
+			throw new LibraryException(132, "Trivial heap exception.");
 		for (int index = this.c/2-1; index >= 0; index--)
 			this.SiftDown(index);
 		return;
@@ -20,7 +20,7 @@ internal class ibp41hh
 	public ibp41kk a()
 	{
 		if (this.c < 1)
-			throw new ibp41gl(199, "extract attempted of empty heap");
+			throw new LibraryException(199, "extract attempted of empty heap");
 		ibp41kk top = this.b[0];
 		this.b[0] = this.b[this.c-1];
 		this.c --;
@@ -30,7 +30,7 @@ internal class ibp41hh
 	public void a(ibp41kk node)
 	{
 		if (this.c == this.b.Length)
-			throw new ibp41gl(199, "heap too large");
+			throw new LibraryException(199, "heap too large");
 		this.c++;
 		int position = this.c-1;
 		while (position > 0 && this.b[((position-1)/2)].ro > node.ro)

@@ -129,20 +129,20 @@ namespace nsoftware.core {
     public void g(int value) {
       if (!(value >= 0 && value < 68)) {
         string message = "Invalid Gateway (Please see help file for valid values).";
-        throw new ibp41gl(503, message);
+        throw new LibraryException(503, message);
       }
 
       az("");
       a1("application/x-www-form-urlencoded");
       if (value == 2)
-        throw new ibp41gl(503, "This gateway is no longer in service. Please use gwTransFirst (50) instead.");
+        throw new LibraryException(503, "This gateway is no longer in service. Please use gwTransFirst (50) instead.");
       if (value == 11)
-        throw new ibp41gl(503, "This gateway is no longer in service. PayReady merchants have been switched to gwAuthorizeNet (1) accounts.");
+        throw new LibraryException(503, "This gateway is no longer in service. PayReady merchants have been switched to gwAuthorizeNet (1) accounts.");
       switch (value) {
         case 7:
         case 5:
         case 15:
-          throw new ibp41gl(503, "This gateway is no longer in service.");
+          throw new LibraryException(503, "This gateway is no longer in service.");
       }
       gateway = value;
       r();
@@ -156,7 +156,7 @@ namespace nsoftware.core {
       if (!(value < 0 ? false : value < 7))
       {
         string message = "Invalid Transaction Type (Please see help file for valid values).";
-        throw new ibp41gl(503, message);
+        throw new LibraryException(503, message);
       }
 
       transactionType = value;
@@ -198,7 +198,7 @@ namespace nsoftware.core {
               d("authamount", amount);
 
             if (ah().Length == 0)
-              throw new ibp41gl(593, "The Innovative gateway requires an AuthCode for credits.");
+              throw new LibraryException(593, "The Innovative gateway requires an AuthCode for credits.");
             RunTransaction(3, originalId, amount);
             break;
           }
@@ -247,13 +247,13 @@ namespace nsoftware.core {
           case 67: {
             if (originalId.Length > 0) {
               if (ah().Length == 0)
-                throw new ibp41gl(511, "You must set an ApprovalCode for Protx credit transactions.");
+                throw new LibraryException(511, "You must set an ApprovalCode for Protx credit transactions.");
               d("RelatedTXAuthNo", ah());
               d("RelatedVPSTxID", originalId);
               if (agd.IndexOf((object) "RelatedSecurityKey") == -1)
-                throw new ibp41gl(511, "'RelatedSecurityKey' Special Field must be set.");
+                throw new LibraryException(511, "'RelatedSecurityKey' Special Field must be set.");
               if (agd.IndexOf((object) "RelatedVendorTXCode") == -1)
-                throw new ibp41gl(511, "'RelatedVendorTXCode' Special Field must be set. (InvoiceNumber)");
+                throw new LibraryException(511, "'RelatedVendorTXCode' Special Field must be set. (InvoiceNumber)");
               ibp41fq.a[ac()].g[3] = "REFUND";
               RunWithApprovalCode(3, "", amount, false);
               r();
@@ -320,7 +320,7 @@ namespace nsoftware.core {
               d("authamount", ad());
 
             if (ah().Length == 0)
-              throw new ibp41gl(593, "The Innovative gateway requires an AuthCode for voids.");
+              throw new LibraryException(593, "The Innovative gateway requires an AuthCode for voids.");
             RunTransaction(4, originalId, ad());
             r();
             break;
@@ -346,7 +346,7 @@ namespace nsoftware.core {
           case 67: {
             j("");
             if (agd.IndexOf((object) "SecurityKey") == -1)
-              throw new ibp41gl(511, "'SecurityKey' Special Field must be set.");
+              throw new LibraryException(511, "'SecurityKey' Special Field must be set.");
             RunWithApprovalCode(4, originalId, "", true);
             r();
             break;
@@ -436,7 +436,7 @@ namespace nsoftware.core {
           case 67: {
             j("");
             if (agd.IndexOf((object) "SecurityKey") == -1)
-              throw new ibp41gl(511, "'SecurityKey' Special Field must be set.");
+              throw new LibraryException(511, "'SecurityKey' Special Field must be set.");
             RunWithApprovalCode(2, originalId, amount, true);
             r();
             break;
@@ -488,7 +488,7 @@ namespace nsoftware.core {
 
     private void RunWithApprovalCode(int type, string originalId, string amount, bool requireApprovalCode) {
       if (requireApprovalCode && authCode.Length == 0) {
-        throw new ibp41gl(593, "This gateway requires the ApprovalCode from the original transaction in the AuthCode property.");
+        throw new LibraryException(593, "This gateway requires the ApprovalCode from the original transaction in the AuthCode property.");
       }
 
       if (!requireApprovalCode)
@@ -518,7 +518,7 @@ namespace nsoftware.core {
       ((ibp41d4) this).u = null;
       if (gateway == 0) {
         string message = "Must specify gateway";
-        throw new ibp41gl(510, message);
+        throw new LibraryException(510, message);
       }
 
       f(w());
@@ -566,7 +566,7 @@ namespace nsoftware.core {
           try {
             e(bz());
           }
-          catch (ibp41gl connectError) {
+          catch (LibraryException connectError) {
             ((ibp41gf) this).j(false);
             throw connectError;
           }
@@ -580,7 +580,7 @@ namespace nsoftware.core {
         else
           @as();
       }
-      catch (ibp41gl error) {
+      catch (LibraryException error) {
         base.c.aia = ibp41i.a(bn());
         if (ac() == 29 || ac() == 46)
           bm(bn());
@@ -674,12 +674,12 @@ namespace nsoftware.core {
         else if (ibp41i.b(setting.c(), "Refund"))
           ibp41fq.a[36].g[3] = "CreditCardRefund";
         else
-          throw new ibp41gl(202, "Unknown config setting.");
+          throw new LibraryException(202, "Unknown config setting.");
 
         return "";
       }
       else if (setting.a("ProtxUseDirectRefund")) {
-        throw new ibp41gl(593, "This setting has been depreciated. Call Credit() with an empty TransactionId for direct refunds with the Protx gateway.");
+        throw new LibraryException(593, "This setting has been depreciated. Call Credit() with an empty TransactionId for direct refunds with the Protx gateway.");
       }
       else if (setting.a("ProtxUseAbort")) {
         if (setting.a())
@@ -718,7 +718,7 @@ namespace nsoftware.core {
 
     public void a(bool value) {
       if (value && ibp41fq.a[ac()].c[27].Equals("NULL"))
-        throw new ibp41gl(202, "This gateway does not support TestMode.");
+        throw new LibraryException(202, "This gateway does not support TestMode.");
 
       testMode = value;
     }
@@ -768,7 +768,7 @@ namespace nsoftware.core {
       if (gateway > 0 && gateway < 68) {
         for (int index = 0; index < ibp41fq.a[gateway].f * 2; index += 2) {
           if (index > 20)
-            throw new ibp41gl(503, "Internal error indexing special fields.");
+            throw new LibraryException(503, "Internal error indexing special fields.");
           d(ibp41fq.a[gateway].e[index], ibp41fq.a[gateway].e[index + 1]);
         }
       }
@@ -858,7 +858,7 @@ namespace nsoftware.core {
                 string[] types = ibp41fq.a[ac()].g;
                 if (ibp41i.b(types[w()], "NULL")) {
                   string message = "Invalid transaction type for this Gateway. Please see help file.";
-                  throw new ibp41gl(511, message);
+                  throw new LibraryException(511, message);
                 }
 
                 f(names[index], types[w()]);
@@ -872,7 +872,7 @@ namespace nsoftware.core {
                 string[] cardTypes = ibp41fq.a[ac()].h;
                 if (ibp41i.b(cardTypes[card.d()], "NULL")) {
                   string message = "Invalid credit card type for this Gateway. Please see help file.";
-                  throw new ibp41gl(511, message);
+                  throw new LibraryException(511, message);
                 }
 
                 f(names[index], cardTypes[card.d()]);
@@ -922,7 +922,7 @@ namespace nsoftware.core {
         default:
         {
           string message = "Invalid transaction type for this Gateway. Please see help file.";
-          throw new ibp41gl(511, message);
+          throw new LibraryException(511, message);
         }
       }
 
@@ -1108,7 +1108,7 @@ namespace nsoftware.core {
         passwordField = "";
 
       if (ibp41fq.a[ac()].h[card.d()].Equals("NULL"))
-        throw new ibp41gl(511, "Invalid card type for this gateway. Please see help file.");
+        throw new LibraryException(511, "Invalid card type for this gateway. Please see help file.");
 
       nsoftware.core.j2cs.ibp41a request = new nsoftware.core.j2cs.ibp41a();
       request.a(header);
@@ -1140,7 +1140,7 @@ namespace nsoftware.core {
         }
         default:
         {
-          throw new ibp41gl(511, "Invalid transaction type for this Gateway. Please see help file.");
+          throw new LibraryException(511, "Invalid transaction type for this Gateway. Please see help file.");
         }
       }
 
@@ -1158,13 +1158,13 @@ namespace nsoftware.core {
     protected internal void f(int type) {
       string message = "Invalid transaction type for this gateway.";
       if (!(type >= 0 && type < 7))
-        throw new ibp41gl(593, message);
+        throw new LibraryException(593, message);
 
       if (ibp41fq.a[ac()].g[0] == null)
-        throw new ibp41gl(593, message);
+        throw new LibraryException(593, message);
 
       if (ibp41fq.a[ac()].g[type].Equals("NULL"))
-        throw new ibp41gl(593, message);
+        throw new LibraryException(593, message);
 
     }
 
@@ -1181,8 +1181,8 @@ namespace nsoftware.core {
           values = values + element.b() + "=" + parser.t() + "\n";
         }
       }
-      catch (ibp41gl) {
-        throw new ibp41gl(513, "Empty or invaliud response returned from server.");
+      catch (LibraryException) {
+        throw new LibraryException(513, "Empty or invaliud response returned from server.");
       }
 
       if (w() == 0 || w() == 1) {
@@ -1209,7 +1209,7 @@ namespace nsoftware.core {
         request.a(followUpTemplate);
       }
       else
-        throw new ibp41gl(511, "Invalid transaction type for this gateway.");
+        throw new LibraryException(511, "Invalid transaction type for this gateway.");
 
       ReplaceToken(request, "TRANSID", w() == 4 ? transactionRef : "");
       ReplaceToken(request, "VOICEAUTH", w() == 5 ? voiceAuth : "");
@@ -1334,8 +1334,8 @@ namespace nsoftware.core {
       base.f = new ibp41ai(0);
       base.g = new ibp41ai(0);
       base.i = null;
-      ibp41hy data = new ibp41hy();
-      ibp41hy avsData = new ibp41hy();
+      ByteBuffer data = new ByteBuffer();
+      ByteBuffer avsData = new ByteBuffer();
       nsoftware.core.j2cs.ibp41a wrapped = new nsoftware.core.j2cs.ibp41a();
       data.b(ibp41i.a(response).Trim());
       ibp41il parser = new ibp41il(null, base.x);
@@ -1355,11 +1355,11 @@ namespace nsoftware.core {
             try {
               base.i.j("/response/Errors/Error/ErrorText");
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
               try {
                 base.i.j("/response/Messages/Message/Description");
               }
-              catch (ibp41gl) {
+              catch (LibraryException) {
               }
 
             }
@@ -1368,40 +1368,40 @@ namespace nsoftware.core {
             try {
               base.i.j("/response/ResponseCode");
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             base.c.ahy = base.i.t();
             try {
               base.i.j("/response/AuthCode");
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             base.c.ahw = base.i.t();
             try {
               base.i.j("/response/AVSResultCode");
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             base.c.ahx = base.i.t();
             try {
               base.i.j("/response/CVVResultCode");
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             base.c.ahz = base.i.t();
             try {
               base.i.j("/response/TransID");
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             base.c.aig = base.i.t();
           }
-          catch (ibp41gl) {
+          catch (LibraryException) {
             base.i = null;
             parsedXml = false;
           }
@@ -1423,20 +1423,20 @@ namespace nsoftware.core {
           try {
             ParseDelimited(data.d(), delimiter, true);
           }
-          catch (ibp41gl) {
+          catch (LibraryException) {
           }
 
           if (age.Length == 0)
             break;
 
-          ibp41hy hashData = new ibp41hy();
+          ByteBuffer hashData = new ByteBuffer();
           hashData.a(age);
           hashData.e(ibp41i.e(m()));
           hashData.e(ibp41i.e(base.c.a()));
           hashData.e(ibp41i.e(ad()));
           string hash = ibp41i.b(ibp41i.a(8, ibp41i.a(6, hashData.f())));
           if (!ibp41i.b(hash, base.g.b(37))) {
-            throw new ibp41gl(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
+            throw new LibraryException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
           }
 
           break;
@@ -1544,7 +1544,7 @@ namespace nsoftware.core {
           data.a(ibp41i.e(rawResponse));
           int index = data.d().IndexOf('?');
           if (index == -1)
-            throw new ibp41gl(512, "Truncated response from Gateway.");
+            throw new LibraryException(512, "Truncated response from Gateway.");
 
           data.a(data.d(index + 1));
           ParseNameValue(data.d());
@@ -1553,7 +1553,7 @@ namespace nsoftware.core {
         case 3: {
           ParseDelimited(data.d(), ',', false);
           if (base.g.a() == 0 || base.g.b(0).Length < 5) {
-            throw new ibp41gl(512, "Truncated response from Gateway.");
+            throw new LibraryException(512, "Truncated response from Gateway.");
           }
 
           switch (base.g.b(0)[1]) {
@@ -1907,8 +1907,8 @@ namespace nsoftware.core {
             parser.q(data.d());
             parser.j("/ogone/ncresponse");
           }
-          catch (ibp41gl) {
-            throw new ibp41gl(513, "Unable to parse response: Invalid XML");
+          catch (LibraryException) {
+            throw new LibraryException(513, "Unable to parse response: Invalid XML");
           }
 
           data.c();
@@ -1964,14 +1964,14 @@ namespace nsoftware.core {
               base.i.j("/success/transaction");
               base.c.aig = base.i.t();
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             try {
               base.i.j("/success/message");
               base.c.aif = base.i.t();
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
           }
@@ -1980,7 +1980,7 @@ namespace nsoftware.core {
               base.i.j("/failure/error/transaction");
               base.c.aig = base.i.t();
             }
-            catch (ibp41gl) {
+            catch (LibraryException) {
             }
 
             if (base.i.i("/failure/error")) {
@@ -1988,14 +1988,14 @@ namespace nsoftware.core {
                 base.i.j("/failure/error/code");
                 base.c.aib = base.i.u();
               }
-              catch (ibp41gl) {
+              catch (LibraryException) {
               }
 
               try {
                 base.i.j("/failure/error/message");
                 base.c.aic = base.i.t();
               }
-              catch (ibp41gl) {
+              catch (LibraryException) {
               }
 
             }
@@ -2004,14 +2004,14 @@ namespace nsoftware.core {
                 base.i.j("/failure/code");
                 base.c.aib = base.i.u();
               }
-              catch (ibp41gl) {
+              catch (LibraryException) {
               }
 
               try {
                 base.i.j("/failure/errormessage");
                 base.c.aic = base.i.t();
               }
-              catch (ibp41gl) {
+              catch (LibraryException) {
               }
 
             }
@@ -2025,7 +2025,7 @@ namespace nsoftware.core {
           break;
         }
         default: {
-          throw new ibp41gl(503, "Invalid Gateway or Gateway not specified.");
+          throw new LibraryException(503, "Invalid Gateway or Gateway not specified.");
         }
       }
 
@@ -2042,7 +2042,7 @@ namespace nsoftware.core {
 
     }
 
-    private void ParseUserRequestFields(ibp41hy data) {
+    private void ParseUserRequestFields(ByteBuffer data) {
       ibp41ed fields = new ibp41ed(base.x);
       fields.e(false);
       string text = data.d();
@@ -2084,7 +2084,7 @@ namespace nsoftware.core {
       return ibp41fq.a[gateway].d;
     }
 
-    private void ParseQuotedPairs(ibp41hy data) {
+    private void ParseQuotedPairs(ByteBuffer data) {
       int separator = data.d(ibp41d4.l);
       if (separator == -1)
         separator = data.d(ibp41d4.j);
@@ -2173,7 +2173,7 @@ namespace nsoftware.core {
         case 19: {
           if (bk().Length == 0) {
             string message = "For this gateway, Referer must be set to a website that can post requests for the merchant account.";
-            throw new ibp41gl(511, message);
+            throw new LibraryException(511, message);
           }
 
           break;
@@ -2186,7 +2186,7 @@ namespace nsoftware.core {
         case 47: {
           if (ad().IndexOf(".") != -1) {
             string message = "For this gateway the TransactionAmount must be formatted as the number of pennies with no decimal point.";
-            throw new ibp41gl(511, message);
+            throw new LibraryException(511, message);
           }
 
           break;
@@ -2199,7 +2199,7 @@ namespace nsoftware.core {
         case 39: {
           if (ad().IndexOf(".") != -1) {
             string message = "For this gateway the TransactionAmount must be formatted as the number of pennies with no decimal point.";
-            throw new ibp41gl(511, message);
+            throw new LibraryException(511, message);
           }
 
           if (issueNumber.Length > 0)
@@ -2265,7 +2265,7 @@ namespace nsoftware.core {
         }
         case 56: {
           if (ibp41fq.a[56].g[w()].Equals("NULL"))
-            throw new ibp41gl(511, "Invalid Transaction Type for this gateway.");
+            throw new LibraryException(511, "Invalid Transaction Type for this gateway.");
 
           gatewayUrl += ibp41fq.a[56].g[w()];
           break;
@@ -2475,7 +2475,7 @@ namespace nsoftware.core {
         }
         default: {
           string message = "Error Indexing FieldVals.";
-          throw new ibp41gl(508, message);
+          throw new LibraryException(508, message);
         }
       }
 
@@ -2542,7 +2542,7 @@ namespace nsoftware.core {
       try {
         g(name, value);
       }
-      catch (ibp41gl) {
+      catch (LibraryException) {
       }
 
     }
@@ -2620,7 +2620,7 @@ namespace nsoftware.core {
         }
         case 5: {
           if (authCode.Length == 0)
-            throw new ibp41gl(511, "A Voice authorization code must be supplied in the AuthCode config setting.");
+            throw new LibraryException(511, "A Voice authorization code must be supplied in the AuthCode config setting.");
 
           request.a("      <ccAuthService run=\"true\">\n");
           b(request, "authType", "verbal");
@@ -2645,7 +2645,7 @@ namespace nsoftware.core {
           break;
         }
         default: {
-          throw new ibp41gl(511, "Invalid TransactionType.");
+          throw new LibraryException(511, "Invalid TransactionType.");
         }
       }
 
@@ -2668,10 +2668,10 @@ namespace nsoftware.core {
 
     private void ParseFixedResponse(string response) {
       if (response.Length == 0)
-        throw new ibp41gl(513, "No response received from server.");
+        throw new LibraryException(513, "No response received from server.");
 
       if (response.Length < 57)
-        throw new ibp41gl(512, "Server response truncated.");
+        throw new LibraryException(512, "Server response truncated.");
 
       base.c.ahy = ibp41i.a(response, 1, 2);
       base.c.ahw = ibp41i.a(response, 2, 8);

@@ -62,7 +62,7 @@ internal class ibp41hp {
 			} catch {  }
 			return dt;
 		} catch (Exception) { }
-		throw new ibp41gl(202, "Date string is in an unknown format.");
+		throw new LibraryException(202, "Date string is in an unknown format.");
 	}
 
 	public ibp41hp() :
@@ -76,7 +76,7 @@ internal class ibp41hp {
 		try {
 			return time.ToString(format, formatProvider);
 		} catch (Exception) { }
-		throw new ibp41gl(202, "Could not understand date format string.");
+		throw new LibraryException(202, "Could not understand date format string.");
 	}
 
 	public DateTime getTime() {

@@ -5,7 +5,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core
 {
-  internal class ibp41hu : ibp41e5
+  internal class ibp41hu : ProtocolClient
   {
     internal static string ny = "1.0";
     internal static string nz = "1.1";
@@ -114,10 +114,10 @@ namespace nsoftware.core
     private string requestMethod = "";
     private long transferredDataLimit = 65536;
     protected internal byte[] a9 = null;
-    protected internal ibp41hy pb = null;
+    protected internal ByteBuffer pb = null;
     private j2cs.ibp41d cookies = new j2cs.ibp41d();
-    private ibp41hy responseHeaders = new ibp41hy();
-    private ibp41hy transferredData = new ibp41hy();
+    private ByteBuffer responseHeaders = new ByteBuffer();
+    private ByteBuffer transferredData = new ByteBuffer();
     protected internal ibp41h1 be = new ibp41h1();
     private ibp41ch events = null;
     private int maxCookies = -1;
@@ -274,11 +274,11 @@ namespace nsoftware.core
     {
       if (urlServer.Length == 0)
       {
-        throw new ibp41gl(152, "No server specified in URL.");
+        throw new LibraryException(152, "No server specified in URL.");
       }
       else if (!kt && !ibp41i.b(urlScheme, "http"))
       {
-        throw new ibp41gl(153, "Specified URLScheme is invalid.");
+        throw new LibraryException(153, "Specified URLScheme is invalid.");
       }
       if (be.h())
       {
@@ -304,7 +304,7 @@ namespace nsoftware.core
       }
       else
       {
-        throw new ibp41gl(153, "Specified URLScheme is invalid.");
+        throw new LibraryException(153, "Specified URLScheme is invalid.");
       }
       if (be.d().Length > 0)
       {
@@ -490,7 +490,7 @@ namespace nsoftware.core
               }
               catch (IOException ex)
               {
-                throw new ibp41gl(ex, 151, "Cannot upload PostData: " + ibp41gl.c(ex));
+                throw new LibraryException(ex, 151, "Cannot upload PostData: " + LibraryException.c(ex));
               }
               finally
               {
@@ -514,7 +514,7 @@ namespace nsoftware.core
               }
               catch (IOException ex)
               {
-                throw new ibp41gl(ex, 151, "Cannot upload UploadStream: " + ibp41gl.c(ex));
+                throw new LibraryException(ex, 151, "Cannot upload UploadStream: " + LibraryException.c(ex));
               }
             }
             else if (nx != null && nx.Length > 0)
@@ -527,7 +527,7 @@ namespace nsoftware.core
               }
               catch (IOException ex)
               {
-                throw new ibp41gl(ex, 151, "Cannot upload AttachedFile: " + ibp41gl.c(ex));
+                throw new LibraryException(ex, 151, "Cannot upload AttachedFile: " + LibraryException.c(ex));
               }
               finally
               {
@@ -592,7 +592,7 @@ namespace nsoftware.core
           message = message + " \"" + line + "\"";
         }
         message += ".";
-        throw new ibp41gl(151, message);
+        throw new LibraryException(151, message);
       }
     }
     protected internal string a8(string line)
@@ -646,16 +646,16 @@ namespace nsoftware.core
       string status = ay(statusLine);
       if (wwwAuthenticate.Length > 0 && base.l == AuthNone)
       {
-        throw new ibp41gl(160, "Server requires authentication and AuthScheme was set to authNone.");
+        throw new LibraryException(160, "Server requires authentication and AuthScheme was set to authNone.");
       }
       else if (proxyAuthenticate.Length > 0 && be.k() == AuthNone)
       {
-        throw new ibp41gl(160, "Server requires proxy authentication and proxy AuthScheme was set to authNone.");
+        throw new LibraryException(160, "Server requires proxy authentication and proxy AuthScheme was set to authNone.");
       }
       else if (range.Length > 0 && !status.Equals("206"))
       {
         string message = "Range operation is not supported by server. Set range to empty to retrieve the entire page.";
-        throw new ibp41gl(155, message);
+        throw new LibraryException(155, message);
       }
       else if (!status.StartsWith("2"))
       {
@@ -680,7 +680,7 @@ namespace nsoftware.core
           nw = null;
         }
         string message = "HTTP protocol error. " + ibp41i.a(statusLine, statusLine.IndexOf(' ') + 1) + ".";
-        throw new ibp41gl(151, message);
+        throw new LibraryException(151, message);
       }
     }
     private int parseNonNegative(string text, int radix)
@@ -698,7 +698,7 @@ namespace nsoftware.core
       {
       }
       string message = "HTTP protocol error. Value " + text + " not valid.";
-      throw new ibp41gl(151, message);
+      throw new LibraryException(151, message);
     }
     internal static string a(string header, string name)
     {
@@ -805,9 +805,9 @@ namespace nsoftware.core
           catch (FormatException)
           {
             string message = "Http protocol error. Cannot parse reponse code in \"" + statusLine + "\".";
-            this.d(new ibp41gl(151, message));
+            this.d(new LibraryException(151, message));
           }
-          catch (ibp41gl ex)
+          catch (LibraryException ex)
           {
             this.d(ex);
           }
@@ -820,7 +820,7 @@ namespace nsoftware.core
         case StateHeaders:
           if (line.Length > 0)
           {
-            ibp41hy headerBuffer = responseHeaders.c(line);
+            ByteBuffer headerBuffer = responseHeaders.c(line);
             headerBuffer.e(ibp41d4.l);
             string header = ibp41i.a(line);
             string name = ibp41do.b(header);
@@ -839,7 +839,7 @@ namespace nsoftware.core
                   redirectLocation = value;
                 }
               }
-              catch (ibp41gl)
+              catch (LibraryException)
               {
               }
             }
@@ -915,14 +915,14 @@ namespace nsoftware.core
                 base.n[1].po = bytesRemaining;
                 transferMode = TransferContentLength;
               }
-              catch (ibp41gl ex)
+              catch (LibraryException ex)
               {
                 this.g(ex);
                 try
                 {
                   j(false);
                 }
-                catch (ibp41gl)
+                catch (LibraryException)
                 {
                 }
                 this.d(ex);
@@ -956,7 +956,7 @@ namespace nsoftware.core
                 break;
               }
             }
-            catch (ibp41gl ex)
+            catch (LibraryException ex)
             {
               this.g(ex);
             }
@@ -993,9 +993,9 @@ namespace nsoftware.core
                   {
                     try
                     {
-                      ((ibp41e5) this).b(0L);
+                      ((ProtocolClient) this).b(0L);
                     }
-                    catch (ibp41gl ex)
+                    catch (LibraryException ex)
                     {
                       this.d(ex);
                       this.g(ex);
@@ -1040,13 +1040,13 @@ namespace nsoftware.core
                   setReadMode(ibp41d4.b, bytesRemaining);
                 }
               }
-              catch (ibp41gl ex)
+              catch (LibraryException ex)
               {
                 try
                 {
                   a(false, false);
                 }
-                catch (ibp41gl)
+                catch (LibraryException)
                 {
                 }
                 this.d(ex);
@@ -1057,7 +1057,7 @@ namespace nsoftware.core
           {
             if (line.Length > 0)
             {
-              ibp41hy headerBuffer = responseHeaders.c(line);
+              ByteBuffer headerBuffer = responseHeaders.c(line);
               headerBuffer.e(ibp41d4.l);
               string header = ibp41i.a(line);
               string name = ibp41do.b(header);
@@ -1090,12 +1090,12 @@ namespace nsoftware.core
                 {
                   if (!(line[offset++] == 31 && line[offset++] == 139 && line[offset++] == 8))
                   {
-                    throw new ibp41gl(102, "The GZIP header is invalid.");
+                    throw new LibraryException(102, "The GZIP header is invalid.");
                   }
                   int flags = line[offset++];
                   if ((flags & 208) != 0)
                   {
-                    throw new ibp41gl(102, "The GZIP header is invalid.");
+                    throw new LibraryException(102, "The GZIP header is invalid.");
                   }
                   offset += 4;
                   offset++;
@@ -1158,7 +1158,7 @@ namespace nsoftware.core
                   bytesReceived += received;
                   co(1, bytesReceived, ibp41d4.b);
                 }
-                catch (ibp41gl ex)
+                catch (LibraryException ex)
                 {
                   od = OutputNone;
                   this.d(ex);
@@ -1359,7 +1359,7 @@ namespace nsoftware.core
       }
       if (currentAction != ActionIdle)
       {
-        throw new ibp41gl(143, "Busy performing other action.");
+        throw new LibraryException(143, "Busy performing other action.");
       }
       currentAction = action;
       try
@@ -1382,12 +1382,12 @@ namespace nsoftware.core
             if (wwwAuthenticate.Length > 0 && authorization.Length == 0)
             {
               string message = "Server requires authentication but valid authorization credentials could not be found.";
-              this.d(new ibp41gl(160, message));
+              this.d(new LibraryException(160, message));
             }
             else if (proxyAuthenticate.Length > 0 && be.nh.Length == 0)
             {
               string message = "Server requires proxy authentication but valid proxy authorization credentials could not be found.";
-              this.d(new ibp41gl(160, message));
+              this.d(new LibraryException(160, message));
             }
             else
             {
@@ -1414,9 +1414,9 @@ namespace nsoftware.core
               }
             }
           }
-          catch (ibp41gl ex)
+          catch (LibraryException ex)
           {
-            this.d(new ibp41gl((Exception) ex));
+            this.d(new LibraryException((Exception) ex));
           }
           if (statusLine.Length == 0 && wasConnected && base.d == null)
           {
@@ -1491,7 +1491,7 @@ namespace nsoftware.core
           {
             a(false, false);
             string message = "Attempting to redirect to identical URL.  Aborting connection.";
-            throw new ibp41gl(151, message);
+            throw new LibraryException(151, message);
           }
           scheme[0] = urlScheme;
           server[0] = urlServer;
@@ -1703,7 +1703,7 @@ namespace nsoftware.core
     {
       if (enabled)
       {
-        pb = new ibp41hy();
+        pb = new ByteBuffer();
       }
       else
       {
@@ -1891,7 +1891,7 @@ namespace nsoftware.core
     }
     public void az(string value)
     {
-      otherHeaders = ibp41e5.a(value);
+      otherHeaders = ProtocolClient.a(value);
     }
     public string bv()
     {
@@ -1923,7 +1923,7 @@ namespace nsoftware.core
     {
       if (index < 0 || index >= cookies.c())
       {
-        throw new ibp41gl(156, "Invalid cookie index.");
+        throw new LibraryException(156, "Invalid cookie index.");
       }
       if (cookies.b(index) == null)
       {

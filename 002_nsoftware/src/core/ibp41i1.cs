@@ -9,18 +9,18 @@ namespace nsoftware.core {
 			this.owner = owner;
 		}
 
-		internal void a(ibp41gl e) {
+		internal void a(LibraryException e) {
 			pending = PendingCall.EventE;
 			target = e;
 		}
 
-		internal void a(String s, ibp41gl e) {
+		internal void a(String s, LibraryException e) {
 			pending = PendingCall.TextEvent;
 			text = s;
 			target = e;
 		}
 
-		internal void b(ibp41gl e) {
+		internal void b(LibraryException e) {
 			pending = PendingCall.EventC;
 			target = e;
 		}
@@ -39,14 +39,14 @@ namespace nsoftware.core {
 			third = s;
 		}
 
-		internal void a(ibp41gl e, Object data, Object s) {
+		internal void a(LibraryException e, Object data, Object s) {
 			pending = PendingCall.Objects;
 			target = e;
 			data1 = data;
 			data2 = s;
 		}
 		
-		internal void c(ibp41gl e) {
+		internal void c(LibraryException e) {
 			pending = PendingCall.Reset;
 			target = e;
 			data1 = null;
@@ -86,7 +86,7 @@ namespace nsoftware.core {
 		ibp41gf owner;
 
 		private int pending;
-		private ibp41gl target;
+		private LibraryException target;
 		private String text;
 		private Object data1;
 		private Object data2;

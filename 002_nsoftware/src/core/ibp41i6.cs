@@ -104,7 +104,7 @@ namespace nsoftware.core {
           t();
           break;
         default:
-          throw new ibp41gl(101, "Invalid action.");
+          throw new LibraryException(101, "Invalid action.");
       }
     }
 
@@ -171,7 +171,7 @@ namespace nsoftware.core {
         case FormatHex:
           return a(data, encodeOption);
         default:
-          throw new ibp41gl(102, "Unsupported format.");
+          throw new LibraryException(102, "Unsupported format.");
       }
     }
 
@@ -186,7 +186,7 @@ namespace nsoftware.core {
         case FormatHex:
           return DecodeHex(data);
         default:
-          throw new ibp41gl(102, "Cannot decode this format.");
+          throw new LibraryException(102, "Cannot decode this format.");
       }
     }
 
@@ -259,7 +259,7 @@ namespace nsoftware.core {
         output.WriteByte((byte) (block >> 10));
         output.WriteByte((byte) (block >> 2));
       } else if (count == 1) {
-        throw new ibp41gl(103, "Invalid Base64 data.");
+        throw new LibraryException(103, "Invalid Base64 data.");
       }
       return output.ToArray();
     }
@@ -385,7 +385,7 @@ namespace nsoftware.core {
           continue;
         }
         if (HexValue(data[i + 1]) < 0) {
-          throw new ibp41gl(103, "Invalid hex data.");
+          throw new LibraryException(103, "Invalid hex data.");
         }
         output.WriteByte(parseHexDigit(data, i));
         i += 2;
@@ -405,7 +405,7 @@ namespace nsoftware.core {
       int high = (offset < data.Length) ? HexValue(data[offset]) : -1;
       int low = (offset + 1 < data.Length) ? HexValue(data[offset + 1]) : -1;
       if (high < 0 || low < 0) {
-        throw new ibp41gl(103, "Invalid hex digit.");
+        throw new LibraryException(103, "Invalid hex digit.");
       }
       return (byte) ((high << 4) | low);
     }

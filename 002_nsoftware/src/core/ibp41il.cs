@@ -5,7 +5,7 @@ using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
 
-class ibp41il : ibp41hm
+class ibp41il : TimedComponent
 {
 	private int state = 0;
 	private char lastChar = '\0';
@@ -453,7 +453,7 @@ class ibp41il : ibp41hm
 	public void j(String path)
 	{
 		if(!h(path))
-			throw new ibp41gl(207, "Invalid XPath.");
+			throw new LibraryException(207, "Invalid XPath.");
 	}
 
 	///<summary>
@@ -472,7 +472,7 @@ class ibp41il : ibp41hm
 		if(path == null || path.Equals("") || path.Equals("."))
 			return false;
 		if(afs == null)
-			throw new ibp41gl(210, "DOM tree unavailable (set BuildDOM to true and reparse).");
+			throw new LibraryException(210, "DOM tree unavailable (set BuildDOM to true and reparse).");
 		ibp41ha node = l(path);
 		if(node != null)
 		{
@@ -711,7 +711,7 @@ class ibp41il : ibp41hm
 			{
 				qname = ResolveAttributeName(attributeName);
 			}
-			catch(ibp41gl)
+			catch(LibraryException)
 			{
 				qname = new ibp41iu(attributeName);
 			}
@@ -803,7 +803,7 @@ class ibp41il : ibp41hm
 		{
 			///<var>Validate nesting of closing elements</var>
 			if(afl.b() || !name.Equals(afl.a()))
-				throw new ibp41gl(201, "Unbalanced element tag.");
+				throw new LibraryException(201, "Unbalanced element tag.");
 			afl.c(afl.c() - 1);
 			///<var>Report the end of the element's namespace declarations</var>
 			ibp41d scope = (ibp41d)afm.d(afm.c() - 1);
@@ -918,7 +918,7 @@ class ibp41il : ibp41hm
 		if(mapping == null)
 		{
 			///<var>Fire error event</var>
-			ibp41gl error = new ibp41gl(202, "Unknown element prefix (can't find namespace).");
+			LibraryException error = new LibraryException(202, "Unknown element prefix (can't find namespace).");
 			if((prefixErrorFlags & 2) != 0)
 				throw error;
 			g(error);
@@ -948,7 +948,7 @@ class ibp41il : ibp41hm
 		if(mapping == null)
 		{
 			///<var>Fire error event</var>
-			ibp41gl error = new ibp41gl(203, "Unknown attribute prefix (can't find namespace).");
+			LibraryException error = new LibraryException(203, "Unknown attribute prefix (can't find namespace).");
 			if((prefixErrorFlags & 1) != 0)
 				throw error;
 			g(error);
@@ -969,7 +969,7 @@ class ibp41il : ibp41hm
 	///
 	private ibp41iu GetCachedName(String name)
 	{
-		return (ibp41iu)ibp41gj.a(afo, name);
+		return (ibp41iu)SystemHelper.a(afo, name);
 	}
 
 	///<summary>
@@ -996,15 +996,15 @@ class ibp41il : ibp41hm
 		String key = name;
 		if(uri != null && uri.Length > 0)
 			key = key + ":" + uri;
-		ibp41iu qname = (ibp41iu)ibp41gj.a(afo, key);
+		ibp41iu qname = (ibp41iu)SystemHelper.a(afo, key);
 		if(qname == null)
 		{
 			///<var>Allocate a qualified name</var>
 			qname = new ibp41iu(prefix, localName, uri, name);
-			ibp41gj.a(afo, key, qname);
+			SystemHelper.a(afo, key, qname);
 			///<var>Also cache it under the name alone</var>
 			if(uri != null && uri.Length > 0)
-				ibp41gj.a(afo, name, qname);
+				SystemHelper.a(afo, name, qname);
 		}
 		return qname;
 	}
@@ -1398,7 +1398,7 @@ class ibp41il : ibp41hm
 			{
 				///<var>Attribute with '=' but no value</var>
 				if(checkMarkup)
-					throw new ibp41gl(204, "Invalid XML markup.");
+					throw new LibraryException(204, "Invalid XML markup.");
 				EndAttribute();
 				if(lastChar == '/')
 				{
@@ -1566,7 +1566,7 @@ class ibp41il : ibp41hm
 		case 18:
 		{
 			if(checkMarkup)
-				throw new ibp41gl(204, "Invalid XML markup.");
+				throw new LibraryException(204, "Invalid XML markup.");
 			if(ch == '>')
 			{
 				state = 0;
@@ -1663,7 +1663,7 @@ class ibp41il : ibp41hm
 					break;
 			}
 			if(ch != '>')
-				throw new ibp41gl(204, "Invalid XML: extra characters in comment declaration.");
+				throw new LibraryException(204, "Invalid XML: extra characters in comment declaration.");
 			state = 8;
 			break;
 		}

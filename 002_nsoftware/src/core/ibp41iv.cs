@@ -31,7 +31,7 @@ namespace nsoftware.core
 			}
 			catch (Exception ex)
 			{
-				throw new ibp41gl(271, "Cannot open certificate store: " + ex.Message);
+				throw new LibraryException(271, "Cannot open certificate store: " + ex.Message);
 			}
 			finally
 			{

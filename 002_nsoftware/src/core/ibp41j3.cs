@@ -58,7 +58,7 @@ namespace nsoftware.core {
           if (qe.h()) {
             break;
           }
-          throw new ibp41gl(199, "Unable to deflate all input.");
+          throw new LibraryException(199, "Unable to deflate all input.");
         }
        }
       int finalBytesOut = qe.a(outputBuffer, 0, outputBuffer.Length);

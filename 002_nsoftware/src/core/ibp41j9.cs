@@ -65,7 +65,7 @@ internal class ibp41j9 : ibp41k5 {
     try {
       bb();
     }
-    catch (ibp41gl) { }
+    catch (LibraryException) { }
   }
 
   public int ar(String value) {
@@ -180,7 +180,7 @@ internal class ibp41j9 : ibp41k5 {
     return signerCertificate;
   }
   public byte[] bd() {
-    var buffer = new ibp41hy();
+    var buffer = new ByteBuffer();
     for (var index = 0; index < acsCertificates.c(); index++) {
       buffer.e((byte[])acsCertificates.b(index));
       buffer.e(new byte[] { 32, 0 });
@@ -427,7 +427,7 @@ internal class ibp41j9 : ibp41k5 {
     at("");
     responseData.a(response);
     d(responseData.f(), responseData.e());
-    if (responseData.e() == 0) throw new ibp41gl(513, "ResponseData parameter empty. Cannot check an empty response.");
+    if (responseData.e() == 0) throw new LibraryException(513, "ResponseData parameter empty. Cannot check an empty response.");
 
     int result;
 
@@ -437,7 +437,7 @@ internal class ibp41j9 : ibp41k5 {
     try {
       code = parseResponse("PARes");
     }
-    catch (ibp41gl ex) {
+    catch (LibraryException ex) {
       code = ex.b();
       message.a(ex.a());
     }
@@ -445,9 +445,9 @@ internal class ibp41j9 : ibp41k5 {
     result = code;
     if (errorReport.e() > 0) {
       sendErrorReport(true);
-      throw new ibp41gl(result, message.f());
+      throw new LibraryException(result, message.f());
     }
-    if (result != 0) throw new ibp41gl(result, message.f());
+    if (result != 0) throw new LibraryException(result, message.f());
     return 0;
   }
   public int aj() {
@@ -468,16 +468,16 @@ internal class ibp41j9 : ibp41k5 {
     try {
       code = parseResponse("VERes");
     }
-    catch (ibp41gl ex) {
+    catch (LibraryException ex) {
       code = ex.b();
       message.a(ex.a());
     }
     var result = code;
     if (errorReport.e() > 0) {
       sendErrorReport(false);
-      throw new ibp41gl(result, message.f());
+      throw new LibraryException(result, message.f());
     }
-    if (result != 0) throw new ibp41gl(result, message.f());
+    if (result != 0) throw new LibraryException(result, message.f());
     return 0;
   }
   private int postRequest(String data, int length) {
@@ -603,7 +603,7 @@ internal class ibp41j9 : ibp41k5 {
         errorCode.a("6"); errorMessage.a("Protocol version too old.");
         break;
       default:
-        throw new ibp41gl(code, errorMessage.f());
+        throw new LibraryException(code, errorMessage.f());
     }
     openMessage(errorReport, "<Error>");
     appendElement(errorReport, "errorCode", errorCode.f());
@@ -612,7 +612,7 @@ internal class ibp41j9 : ibp41k5 {
     appendElement(errorReport, "vendorCode", message);
     errorReport.d("</Error>");
     closeMessage(errorReport);
-    throw new ibp41gl(code, message);
+    throw new LibraryException(code, message);
   }
   private int openMessage(ibp41fr buffer, String body) {
     buffer.d("<ThreeDSecure>");
@@ -663,10 +663,10 @@ internal class ibp41j9 : ibp41k5 {
   private int parseResponse(String expected) {
     responseData.a();
     if (responseData.e() == 0) {
-      throw new ibp41gl(513, "Response Packet Empty.");
+      throw new LibraryException(513, "Response Packet Empty.");
     }
     if (responseData.a(0) != '<') {
-      throw new ibp41gl(513, "Response packet does not contain XML data.");
+      throw new LibraryException(513, "Response packet does not contain XML data.");
     }
     xml = new ibp41iz(ajo,base.x);
     xml.d();
@@ -677,7 +677,7 @@ internal class ibp41j9 : ibp41k5 {
     if (i(expected, "CRRes") == 0) return parseCardRangeResponse();
     if (i(expected, "VERes") == 0) return parseEnrollmentResponse();
     if (i(expected, "PARes") == 0) return parsePayerAuthResponse();
-    throw new ibp41gl(513, "Unknown or invalid response packet format.");
+    throw new LibraryException(513, "Unknown or invalid response packet format.");
   }
   private int parseCardRangeResponse() {
     j("CRRes");
@@ -745,7 +745,7 @@ internal class ibp41j9 : ibp41k5 {
     try {
       aw();
     }
-    catch (ibp41gl ex) {
+    catch (LibraryException ex) {
       string msg = ex.a();
       if (i(msg, "cannot find signing certificate")==0) {
         result = reportError(538, msg, "Signature.KeyInfo");
@@ -887,12 +887,12 @@ internal class ibp41j9 : ibp41k5 {
         message.d(xml.t());
       }
     }
-    throw new ibp41gl(524, message.f());
+    throw new LibraryException(524, message.f());
   }
   private int checkIReq(String message) {
     prepare();
     if (bl(message)>10) {
-      throw new ibp41gl(508, "Invalid variable passed to ParseIReq.");
+      throw new LibraryException(508, "Invalid variable passed to ParseIReq.");
     }
     var vendorPath = "/ThreeDSecure/Message/" + message + "/IReq/vendorCode";
     var codePath = "/ThreeDSecure/Message/" + message + "/IReq/iReqCode";
@@ -958,7 +958,7 @@ internal class ibp41j9 : ibp41k5 {
           text.d(")");
         }
       }
-      throw new ibp41gl(542, text.f());
+      throw new LibraryException(542, text.f());
     }
     return 0;
   }
@@ -1009,7 +1009,7 @@ internal class ibp41j9 : ibp41k5 {
       return 0;
     }
     if (bl(value)>20) {
-      throw new ibp41gl(501, "Invalid length. TransactionId is 20 bytes.");
+      throw new LibraryException(501, "Invalid length. TransactionId is 20 bytes.");
     }
     transactionId.d();
     for (var index = 0; index < 20 - bl(value); ++index) {

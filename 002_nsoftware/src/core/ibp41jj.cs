@@ -22,7 +22,7 @@ namespace nsoftware.core {
 		
 		private void  FindBoundary() {
 			shiftIndex = filled - boundary.Length + 1;
-			int found = ibp41hy.b(buffer, boundary, position, filled);
+			int found = ByteBuffer.b(buffer, boundary, position, filled);
 			boundaryIndex = (found != - 1)?found:filled + 1;
 		}
 		
@@ -148,7 +148,7 @@ namespace nsoftware.core {
 		
 		internal string a(ibp41ft encoding) {
 			byte[] chunk = new byte[20000];
-			ibp41hy collected = new ibp41hy();
+			ByteBuffer collected = new ByteBuffer();
 			try {
 				int read;
 				while ((read = b8(chunk)) >= 0) {
@@ -157,13 +157,13 @@ namespace nsoftware.core {
 				return encoding.a(collected.f());
 			}
 			catch (System.IO.IOException ex) {
-				throw new ibp41gl(ex);
+				throw new LibraryException(ex);
 			}
 		}
 		
 		internal byte[] g() {
 			byte[] chunk = new byte[20000];
-			ibp41hy collected = new ibp41hy();
+			ByteBuffer collected = new ByteBuffer();
 			try {
 				int read;
 				while ((read = b8(chunk)) >= 0)
@@ -171,7 +171,7 @@ namespace nsoftware.core {
 				return collected.f();
 			}
 			catch (System.IO.IOException ex) {
-				throw new ibp41gl(ex);
+				throw new LibraryException(ex);
 			}
 		}
 		
@@ -193,7 +193,7 @@ namespace nsoftware.core {
 				while (read >= 0);
 			}
 			catch (System.IO.IOException) {
-				throw new ibp41gl(305, "Could not read file.");
+				throw new LibraryException(305, "Could not read file.");
 			}
 			
 			return (read == - 2);

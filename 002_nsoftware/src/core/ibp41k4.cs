@@ -77,26 +77,26 @@ namespace nsoftware.core {
       }
       return ibp41x.ho;
     }
-    private static void WriteVersion(ibp41iy buffer) {
+    private static void WriteVersion(Packet buffer) {
       buffer.a(VersionMajor);
       buffer.a(VersionMinor);
       buffer.f(VersionBuild);
       buffer.a(new byte[3]);
       buffer.j(NtlmRevision);
     }
-    private static void WriteField(ibp41iy buffer, string value, string fieldCharset, int offset, int[] flags, int flag) {
+    private static void WriteField(Packet buffer, string value, string fieldCharset, int offset, int[] flags, int flag) {
       WriteField(buffer, GetBytes(value, fieldCharset), offset, flags, flag);
     }
-    private static void WriteField(ibp41iy buffer, byte[] value, int offset, int[] flags, int flag) {
+    private static void WriteField(Packet buffer, byte[] value, int offset, int[] flags, int flag) {
       if (value.Length > 0) {
         WriteField(buffer, value, offset);
         flags[0] |= flag;
       }
     }
-    private static void WriteField(ibp41iy buffer, string value, string fieldCharset, int offset) {
+    private static void WriteField(Packet buffer, string value, string fieldCharset, int offset) {
       WriteField(buffer, GetBytes(value, fieldCharset), offset);
     }
-    private static void WriteField(ibp41iy buffer, byte[] value, int offset) {
+    private static void WriteField(Packet buffer, byte[] value, int offset) {
       if (value.Length > 0) {
         buffer.a(offset, (long) value.Length);
         buffer.a(offset + 2, (long) value.Length);
@@ -105,7 +105,7 @@ namespace nsoftware.core {
       }
     }
     private byte[] NtlmType1Message() {
-      ibp41iy buffer = new ibp41lo();
+      Packet buffer = new AlternateOrderPacket();
 
       buffer.a(Signature);
       buffer.d(1);
@@ -137,12 +137,12 @@ namespace nsoftware.core {
       return buffer.k();
     }
     private byte[] NtlmType3Message(byte[] serverToken) {
-      ibp41iy type2 = new ibp41lo(serverToken);
+      Packet type2 = new AlternateOrderPacket(serverToken);
       if (!type2.l().Equals(Signature)) {
-        throw new ibp41gl(0, "Could not process server's NTLM authentication token: invalid signature.");
+        throw new LibraryException(0, "Could not process server's NTLM authentication token: invalid signature.");
       }
       if (type2.h() != 2) {
-        throw new ibp41gl(0, "Could not process server's NTLM authentication token: invalid message type.");
+        throw new LibraryException(0, "Could not process server's NTLM authentication token: invalid message type.");
       }
       int domainLength = type2.f();
       type2.f();
@@ -157,12 +157,12 @@ namespace nsoftware.core {
       }
       else {
         if ((flags & NegotiateOem) != NegotiateOem) {
-          throw new ibp41gl(0, "Could not process server's NTLM authentication token: no charset negotiated.");
+          throw new LibraryException(0, "Could not process server's NTLM authentication token: no charset negotiated.");
         }
       }
 
       if ((flags & NegotiateNtlm2) != NegotiateNtlm2 && (flags & NegotiateNtlm) != NegotiateNtlm) {
-        throw new ibp41gl(0, "Could not process server's NTLM authentication token: no NTLM version negotiated.");
+        throw new LibraryException(0, "Could not process server's NTLM authentication token: no NTLM version negotiated.");
       }
 
       if ((flags & RequestTarget) == RequestTarget) {
@@ -180,7 +180,7 @@ namespace nsoftware.core {
       int targetInfoOffset = type2.h();
       nsoftware.core.j2cs.ibp41d serverInfo = new nsoftware.core.j2cs.ibp41d();
       if ((flags & TargetInfo) == TargetInfo) {
-        ibp41iy infoBuffer = new ibp41lo(type2.b(targetInfoOffset, targetInfoLength));
+        Packet infoBuffer = new AlternateOrderPacket(type2.b(targetInfoOffset, targetInfoLength));
         for (ibp41ag infoBlock = new ibp41ag(infoBuffer); infoBlock.a != 0; infoBlock = new ibp41ag(infoBuffer)) {
           serverInfo.a(infoBlock);
         }
@@ -192,7 +192,7 @@ namespace nsoftware.core {
       type2.e(3);
       byte ntlmRevision = type2.b();
 
-      ibp41iy buffer = new ibp41lo();
+      Packet buffer = new AlternateOrderPacket();
       buffer.a(Signature);
       buffer.d(3);
       buffer.a(0L);
@@ -211,7 +211,7 @@ namespace nsoftware.core {
       if ((negotiatedFlags & NegotiateNtlm2) == NegotiateNtlm2) {
         byte[] nonce = new byte[8];
         NonceGenerator.GetNonZeroBytes(nonce);
-        ibp41iy nt = new ibp41lo();
+        Packet nt = new AlternateOrderPacket();
         nt.a(serverChallenge);
         nt.a(nonce);
         ntResponse = CreateResponse(ntSessionBaseKey, Md5(nt.k()));
@@ -246,7 +246,7 @@ namespace nsoftware.core {
         return Encoding.GetEncoding(encodingName).GetBytes(value);
       }
       catch (Exception ex) {
-        throw new ibp41gl(ex, 0, "Could not get bytes for charset \"" + encodingName + "\".");
+        throw new LibraryException(ex, 0, "Could not get bytes for charset \"" + encodingName + "\".");
       }
     }
     private static string GetString(byte[] data, string encodingName) {
@@ -254,7 +254,7 @@ namespace nsoftware.core {
         return Encoding.GetEncoding(encodingName).GetString(data, 0, data.Length);
       }
       catch (Exception ex) {
-        throw new ibp41gl(ex, 0, "Could not get string for charset \"" + encodingName + "\".");
+        throw new LibraryException(ex, 0, "Could not get string for charset \"" + encodingName + "\".");
       }
     }
     private static byte[] Md4(byte[] data) {
@@ -264,7 +264,7 @@ namespace nsoftware.core {
         return hash;
       }
       catch (System.Security.Cryptography.CryptographicException ex) {
-        throw new ibp41gl(ex, 0, "Could not create MD4 hash.");
+        throw new LibraryException(ex, 0, "Could not create MD4 hash.");
       }
     }
     private static byte[] Md5(byte[] data) {
@@ -274,7 +274,7 @@ namespace nsoftware.core {
         return hash;
       }
       catch (System.Security.Cryptography.CryptographicException ex) {
-        throw new ibp41gl(ex, 0, "Could not create MD5 hash.");
+        throw new LibraryException(ex, 0, "Could not create MD5 hash.");
       }
     }
     private static byte[] CreateDesKey(byte[] keyBytes) {
@@ -308,13 +308,13 @@ namespace nsoftware.core {
       else {
         try {
           DesAlgorithm cipher = new DesAlgorithm();
-          ibp41jc.a(cipher, System.Security.Cryptography.PaddingMode.None);
-          ibp41jc.a(cipher, System.Security.Cryptography.CipherMode.ECB);
-          ibp41jc.a(cipher, key);
+          CryptoHelper.a(cipher, System.Security.Cryptography.PaddingMode.None);
+          CryptoHelper.a(cipher, System.Security.Cryptography.CipherMode.ECB);
+          CryptoHelper.a(cipher, key);
           cipher.CreateEncryptor().TransformBlock(data, 0, 8, output, offset);
         }
         catch (Exception ex) {
-          throw new ibp41gl(ex, 0, "Could not DES-encrypt data.");
+          throw new LibraryException(ex, 0, "Could not DES-encrypt data.");
         }
       }
     }

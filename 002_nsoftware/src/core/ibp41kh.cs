@@ -67,12 +67,12 @@ namespace nsoftware.core {
         WaitCallback resolveRemoteHandler = null;
         WaitCallback resolveLocalHandler = null;
         WaitCallback waitWritableHandler = null;
-        ibp41hm client = null;
-        ibp41gl lastError = null;
+        TimedComponent client = null;
+        LibraryException lastError = null;
 		bool sending = false;
         #endregion
 
-        internal ibp41kh(ibp41hm client, Socket serverSocket, object context):base(context)
+        internal ibp41kh(TimedComponent client, Socket serverSocket, object context):base(context)
 		{
 			this.client = client;
 			this.serverSocket = serverSocket;
@@ -120,7 +120,7 @@ namespace nsoftware.core {
                         resolveObject = null;
                     }
                 }
-                else throw new ibp41gl(101, "Cannot change the RemoteHost at this time. A connection is in progress.");
+                else throw new LibraryException(101, "Cannot change the RemoteHost at this time. A connection is in progress.");
             }
         }
 
@@ -145,9 +145,9 @@ namespace nsoftware.core {
                 }
                 catch (Exception ex)
                 {
-                    client.u = new ibp41gl(ex);
+                    client.u = new LibraryException(ex);
                 }
-                ibp41gj.a(base.x);
+                SystemHelper.a(base.x);
             }
             finally
             {
@@ -163,7 +163,7 @@ namespace nsoftware.core {
                 else
                 {
                     string msg = "Cannot change the RemotePort at this time. A connection is in progress.";
-                    throw new ibp41gl(100, msg);
+                    throw new LibraryException(100, msg);
                 }
             }
         }
@@ -180,7 +180,7 @@ namespace nsoftware.core {
                     }
                     catch (Exception e)
                     {
-                        throw new ibp41gl(e);
+                        throw new LibraryException(e);
                     }
                 }
                 else
@@ -229,7 +229,7 @@ namespace nsoftware.core {
                 else
                 {
                     string msg = "Cannot change the LocalHost at this time. A connection is in progress.";
-                    throw new ibp41gl(1119, msg);
+                    throw new LibraryException(1119, msg);
                 }
             }
         }
@@ -255,10 +255,10 @@ namespace nsoftware.core {
                 }
                 catch (Exception ex)
                 {
-                    client.u = new ibp41gl(ex);
+                    client.u = new LibraryException(ex);
                 }
                 resolveObject2 = null;
-                ibp41gj.a(base.x);
+                SystemHelper.a(base.x);
             }
             finally
             {
@@ -278,7 +278,7 @@ namespace nsoftware.core {
                     }
                     catch (Exception e)
                     {
-                        throw new ibp41gl(e);
+                        throw new LibraryException(e);
                     }
                 }
                 else return localPort;
@@ -293,7 +293,7 @@ namespace nsoftware.core {
                 else
                 {
                     String msg = "Cannot change the LocalPort at this time. A connection is in progress.";
-                    throw new ibp41gl(106, msg);
+                    throw new LibraryException(106, msg);
                 }
             }
         }
@@ -459,12 +459,12 @@ namespace nsoftware.core {
                     {
                         while (!IsConnected())
                         {
-                            if (socket == null) throw new ibp41gl(1120, "Connection dropped by remote host.");
+                            if (socket == null) throw new LibraryException(1120, "Connection dropped by remote host.");
                             client.c5();
                         }
                     }
                 }
-                catch (ibp41gl e)
+                catch (LibraryException e)
                 {
                     closeSocket();
                     throw e;
@@ -484,7 +484,7 @@ namespace nsoftware.core {
             readPos = parsePos = writePos = 0;
             connectionState = 0;
 
-			if (remoteAddress == null) throw new ibp41gl(102,"The RemoteHost address is invalid.");
+			if (remoteAddress == null) throw new LibraryException(102,"The RemoteHost address is invalid.");
 			if (localAddress == null)
 			{
 				if (ipv6Set) localAddress = IPAddress.IPv6Any;
@@ -552,7 +552,7 @@ namespace nsoftware.core {
 								client.v(0);
 							}
 						}
-						if (!bound) lastError = new ibp41gl(5001, "All addresses are in use at this moment.");
+						if (!bound) lastError = new LibraryException(5001, "All addresses are in use at this moment.");
 					}
 					else
 					{
@@ -561,7 +561,7 @@ namespace nsoftware.core {
 							socket.Bind((EndPoint)(new IPEndPoint(localAddress, localPort)));
 						}
 						catch (Exception error)
-						{lastError = new ibp41gl(error, 5001, "Could not bind to LocalPort.");}
+						{lastError = new LibraryException(error, 5001, "Could not bind to LocalPort.");}
 					}
 
 					if (lastError == null)
@@ -571,7 +571,7 @@ namespace nsoftware.core {
 							socket.Connect((EndPoint)(new IPEndPoint(remoteAddress, remotePort)));
 						}
 						catch (Exception error)
-						{lastError = new ibp41gl(error, 700, "Connection failed: "+error.Message);}
+						{lastError = new LibraryException(error, 700, "Connection failed: "+error.Message);}
 					}
 				}
 
@@ -729,7 +729,7 @@ namespace nsoftware.core {
             {
 				if (processing || (client.h != null && Thread.CurrentThread != client.h))
 				{
-					ibp41gj.a(base.x);
+					SystemHelper.a(base.x);
 					return;
 				}
 				processing = true;
@@ -861,7 +861,7 @@ namespace nsoftware.core {
                 }
                 catch (Exception ex)
                 {
-                    an(new ibp41gl(ex));
+                    an(new LibraryException(ex));
                     try
                     {
                         SetConnected(false, false);
@@ -901,7 +901,7 @@ namespace nsoftware.core {
                 }
                 catch(Exception ex2)
 				{
-                    lastError = new ibp41gl(ex2);
+                    lastError = new LibraryException(ex2);
 				}
                 try
                 {
@@ -940,7 +940,7 @@ namespace nsoftware.core {
                     }
                     catch (Exception e)
                     {
-                        an(new ibp41gl(e));
+                        an(new LibraryException(e));
                     }
                     try
                     {
@@ -948,7 +948,7 @@ namespace nsoftware.core {
                     }
                     catch (Exception e)
                     {
-                        an(new ibp41gl(e));
+                        an(new LibraryException(e));
                     }
                     socket = null;
                 }
@@ -965,7 +965,7 @@ namespace nsoftware.core {
         {
 			lock (base.x)
 			{
-				if (socket == null) throw new ibp41gl(1117, "Action impossible while not connected.");
+				if (socket == null) throw new LibraryException(1117, "Action impossible while not connected.");
 			}
 			Write(dataIn, offset, count, 1);
         }
@@ -974,7 +974,7 @@ namespace nsoftware.core {
         {
 				lock (base.x)
 				{
-                    if (!sendReady) throw new ibp41gl(135, "Operation would block.");
+                    if (!sendReady) throw new LibraryException(135, "Operation would block.");
 					sendReady = false;
 				}
 				client.a(0, dataIn, offset, count);
@@ -994,7 +994,7 @@ namespace nsoftware.core {
 					try
 					{
 						sendReady = socket.Poll(1000, System.Net.Sockets.SelectMode.SelectWrite);
-                        ibp41gj.a(base.x, 10);
+                        SystemHelper.a(base.x, 10);
 						if (!rst.aBoolean) client.@as(1);
 					}
 					catch (Exception)
@@ -1004,7 +1004,7 @@ namespace nsoftware.core {
 				if (fSocket != socket) return;
 				sendReady = true;
 				if (!rst.aBoolean) ao();
-				ibp41gj.a(base.x);
+				SystemHelper.a(base.x);
 			}
         }
 
@@ -1109,7 +1109,7 @@ namespace nsoftware.core {
         {
             if (connectMode == 0)
             {
-                ibp41gj.a(base.x);
+                SystemHelper.a(base.x);
             }
             client.v(0);
 
@@ -1120,20 +1120,20 @@ namespace nsoftware.core {
             }
         }
 
-        internal void OnConnectFailed(ibp41gl error)
+        internal void OnConnectFailed(LibraryException error)
         {
             if (connectMode == 0 && client.u == null) client.u = error;
             ak(error);
-            ibp41gj.a(base.x);
+            SystemHelper.a(base.x);
         }
 
         // connection completed (error is null on success)
-        public virtual void ak(ibp41gl error)
+        public virtual void ak(LibraryException error)
         {
         }
 
         // connection closed
-        public virtual void al(ibp41gl error)
+        public virtual void al(LibraryException error)
         {
         }
 
@@ -1143,7 +1143,7 @@ namespace nsoftware.core {
         }
 
         // socket error
-        public virtual void an(ibp41gl error)
+        public virtual void an(LibraryException error)
         {
         }
 
@@ -1164,7 +1164,7 @@ namespace nsoftware.core {
 			{
                 sending = true;
 				if (socket == null)
-					throw new ibp41gl(1117, "Action impossible while not connected.");
+					throw new LibraryException(1117, "Action impossible while not connected.");
 				Socket cmpSocket = socket;
 				while (count > 0)
 				{
@@ -1178,7 +1178,7 @@ namespace nsoftware.core {
                             client.c5();
                         }
                         if (lastError != null) throw lastError;
-                        if (cmpSocket != socket) throw new ibp41gl(1117,"Action impossible while not connected.");
+                        if (cmpSocket != socket) throw new LibraryException(1117,"Action impossible while not connected.");
                     }
 					try
 					{
@@ -1200,7 +1200,7 @@ namespace nsoftware.core {
 					{
                         if (!(e is SocketException && ((SocketException)e).ErrorCode == 10035))
                         {
-                            ibp41gl logicalerr = new ibp41gl(e);
+                            LibraryException logicalerr = new LibraryException(e);
                             sending = false;
                             if (socket != null && socket.Connected)
                             {
@@ -1218,7 +1218,7 @@ namespace nsoftware.core {
 							);
 							if (!blocking)
 							{
-								throw new ibp41gl(135,"Operation would block.");
+								throw new LibraryException(135,"Operation would block.");
 							}
 							while (!sendReady)
 							{
@@ -1264,7 +1264,7 @@ namespace nsoftware.core {
 			ap(bytesSent, dataIn);
         }
 
-		public void cs(ibp41gl newError)
+		public void cs(LibraryException newError)
 		{
 		}
 

@@ -21,7 +21,7 @@ namespace nsoftware.core
 	private int keyAlgorithm = -1;
 	private int storeType = 0;
 		
-	private ibp41k7 certInfo = null;
+	private RecordData certInfo = null;
 	private nsoftware.core.j2cs.ibp41d extensions = null;
 	private ibp41bf provider = null;
 
@@ -50,7 +50,7 @@ namespace nsoftware.core
 		public ibp41km():base(new object())
 		{
 			isNew = true;
-			certInfo = new ibp41k7();
+			certInfo = new RecordData();
 		}
 
 		/// <summary>
@@ -179,7 +179,7 @@ namespace nsoftware.core
 			} 
 			else if (storeType == 3 || storeType == 2) 
 			{
-				provider = new ibp41a7();
+				provider = new Pkcs12CertStore();
 			}
 			else if (storeType == 0 || storeType == 1)
 			{
@@ -187,7 +187,7 @@ namespace nsoftware.core
 			}
 			else
 			{
-				throw new ibp41gl(271, "Store type not supported.");
+				throw new LibraryException(271, "Store type not supported.");
 			}
 			
 			provider.c8(storeType, store, storePassword);
@@ -255,7 +255,7 @@ namespace nsoftware.core
 			}
 			catch(Exception e) 
 			{
-				throw new ibp41gl(274, "Unable to retrieve certificate chain: " + ibp41gl.c(e));
+				throw new LibraryException(274, "Unable to retrieve certificate chain: " + LibraryException.c(e));
 			}
 		}
 
@@ -352,7 +352,7 @@ namespace nsoftware.core
 		public void a(String oid, byte[] value)
 		{
 			if (!isNew)
-				throw new ibp41gl(202, "This property may not be set when a certificate is loaded.");
+				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 
 			if (extensions == null)
 				ag();
@@ -413,7 +413,7 @@ namespace nsoftware.core
 		public void g(String value)
 		{
 			if (!isNew)
-				throw new ibp41gl(202, "This property may not be set when a certificate is loaded.");
+				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 			
 			ExtKeyUsage templates = new ExtKeyUsage();
 			String[] names = ibp41i.c(value, ",");
@@ -575,7 +575,7 @@ namespace nsoftware.core
 		public void e(String value)
 		{
 			if (!isNew)
-				throw new ibp41gl(202, "This property may not be set when a certificate is loaded.");
+				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 			if (null != certInfo)
 				certInfo.f(value);
 		}
@@ -669,7 +669,7 @@ namespace nsoftware.core
 			int usage = 0;
 
 			if (!isNew)
-				throw new ibp41gl(202, "This property may not be set when a certificate is loaded.");
+				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 
 			String[] names = ibp41i.c(keyUsages, ",");
 			foreach (String item in names)
@@ -714,7 +714,7 @@ namespace nsoftware.core
 		public void a(int keyUsage)
 		{
 			if (!isNew)
-				throw new ibp41gl(202, "This property may not be set when a certificate is loaded.");
+				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 
 			if (keyUsage > 0)
 			{
@@ -866,7 +866,7 @@ namespace nsoftware.core
 		}
 		catch (nsoftware.Sys.Internal.Public.ibp41f ex)
 		{
-			throw new ibp41gl(ex, 274, ex.Message);
+			throw new LibraryException(ex, 274, ex.Message);
 		}
 
 		for (int index = 0; index < subjects.Count; index++)
@@ -887,7 +887,7 @@ namespace nsoftware.core
 		if (storeType == 4 || storeType == 5)
 		{
 			String message = "Functionality not available: cannot open certificate store type \"" + storeType + "\" in Windows.";
-			throw new ibp41gl(702, message);
+			throw new LibraryException(702, message);
 		}
 
 		if (store != null)
@@ -915,7 +915,7 @@ namespace nsoftware.core
 				if (os.Platform == System.PlatformID.WinCE && os.Version.Major < 5)
 				{
 					String message = "Functionality not available: PFX stores are not supported on Windows CE before version 5.0.";
-					throw new ibp41gl(702, message);
+					throw new LibraryException(702, message);
 				}
 
 				byte[] data = store;
@@ -933,7 +933,7 @@ namespace nsoftware.core
 				}
 				catch (nsoftware.Sys.Internal.Public.ibp41f ex)
 				{
-					throw new ibp41gl(ex, 271, ex.Message);
+					throw new LibraryException(ex, 271, ex.Message);
 				}
 				isPfxStore = true;
 			}
@@ -947,7 +947,7 @@ namespace nsoftware.core
 	/// <summary>
 	/// Return the certificate matching criteria.
 	/// </summary>
-	public ibp41k7 c9(String subject, byte[] encoded)
+	public RecordData c9(String subject, byte[] encoded)
 	{
 		return CreateInfo(this.a(subject, encoded));
 	}
@@ -967,16 +967,16 @@ namespace nsoftware.core
 		}
 		catch (nsoftware.Sys.Internal.Public.ibp41f ex)
 		{
-			throw new ibp41gl(ex, 272, ex.Message);
+			throw new LibraryException(ex, 272, ex.Message);
 		}
 	}
 
-	private ibp41k7 CreateInfo(IntPtr context)
+	private RecordData CreateInfo(IntPtr context)
 	{
 		// Store the cert pointer
 		certContext = context;
 
-		ibp41k7 info = new ibp41k7();
+		RecordData info = new RecordData();
 
 		if (context == IntPtr.Zero)
 			return info;
@@ -1171,7 +1171,7 @@ namespace nsoftware.core
                     if (magic != "RSA2")
                     {
                         String message = "The certificate could not be decoded: corrupt RSA key blob.";
-                        throw new ibp41gl(280, message);
+                        throw new LibraryException(280, message);
                     }
                     
 					int half = byteLength / 2;
@@ -1191,7 +1191,7 @@ namespace nsoftware.core
                     if (magic != "DSS2")
 					{
 						String message = "The certificate could not be decoded: corrupt DSA key blob.";
-						throw new ibp41gl(280, message);
+						throw new LibraryException(280, message);
 					}
 
 					ibp41fs prime = new ibp41fs(1, ReverseCopy(blob, 16, bitLength/8));
@@ -1253,7 +1253,7 @@ namespace nsoftware.core
 	public ibp41km[] di()
 	{
 		String message = "Functionality not available";
-		throw new ibp41gl(702, message);
+		throw new LibraryException(702, message);
 	}
 
 	protected internal void a() 

@@ -82,7 +82,7 @@ namespace nsoftware.core
 							case 8:
 							case 9:
 							{
-								throw new ibp41gl(271, "Cannot open certificate store: public key encoding method is unknown.");
+								throw new LibraryException(271, "Cannot open certificate store: public key encoding method is unknown.");
 							}
 							case 10:
 							{
@@ -140,7 +140,7 @@ namespace nsoftware.core
 					else
 					{
 						string message = "Cannot open certificate store: could not read store data.";
-						throw new ibp41gl(271, message);
+						throw new LibraryException(271, message);
 					}
 				}
 			}
@@ -187,11 +187,11 @@ namespace nsoftware.core
 			data = ibp41g0.a(data);
 			if (ibp41i.b(keyType, "SSH2 ENCRYPTED PRIVATE"))
 			{
-				ibp41iy reader = new ibp41iy(data);
+				Packet reader = new Packet(data);
 				if (!(reader.h() == 1064303083))
 				{
 					string message = "Cannot open certificate store: invalid header in \"" + keyType + "\" data.";
-					throw new ibp41gl(271, message);
+					throw new LibraryException(271, message);
 				}
 				reader.h();
 				string algorithm = reader.c();
@@ -244,7 +244,7 @@ namespace nsoftware.core
 						{
 							if (ibp41i.b(keyType, "SSH2 PUBLIC"))
 							{
-								ibp41iy reader = new ibp41iy(data);
+								Packet reader = new Packet(data);
 								string algorithm = reader.c();
 								if (ibp41i.b(algorithm, "ssh-rsa"))
 								{
@@ -259,7 +259,7 @@ namespace nsoftware.core
 									else
 									{
 										string message = "Cannot open certificate store: unrecognized SSH public key algorithm.";
-										throw new ibp41gl(271, message);
+										throw new LibraryException(271, message);
 									}
 								}
 							}
@@ -270,11 +270,11 @@ namespace nsoftware.core
 			if (!(key != null))
 			{
 				string message = "Cannot open certificate store: the private key format is unknown.";
-				throw new ibp41gl(271, message);
+				throw new LibraryException(271, message);
 			}
 			return key;
 		}
-		public ibp41k7 c9(string subject, byte[] encoded)
+		public RecordData c9(string subject, byte[] encoded)
 		{
 			ibp41bt found = null;
 			for (int index = 0; index < wl.c(); index++)
@@ -304,7 +304,7 @@ namespace nsoftware.core
 					found = candidate;
 				}
 			}
-			ibp41k7 info = new ibp41k7();
+			RecordData info = new RecordData();
 			if (publicKeyBytes != null && publicKeyBytes.Length > 0)
 			{
 				info.a(publicKeyBytes);
@@ -653,7 +653,7 @@ namespace nsoftware.core
 			catch (System.Exception)
 			{
 				string message = "Could not validate key data.";
-				throw new ibp41gl(280, message);
+				throw new LibraryException(280, message);
 			}
 			return publicKey;
 		}
@@ -888,7 +888,7 @@ namespace nsoftware.core
 			}
 			IExtendedValueSource rsaKey = (IExtendedValueSource)storeKey.wd;
 			int keyBits = (rsaKey.bk().j() + 7) / 8 * 8;
-			ibp41hy blob = new ibp41hy();
+			ByteBuffer blob = new ByteBuffer();
 			blob.e(ibp41i.f(""));
 			blob.e(ibp41i.f("RSA2"));
 			blob.e(System.BitConverter.GetBytes(keyBits));
@@ -918,7 +918,7 @@ namespace nsoftware.core
 				bool success = nsoftware.Sys.Internal.Public.ibp41i.a(certContext, 1, flags, containerChars);
 				if (!success)
 				{
-					throw new ibp41gl(282, "Can't set key provider info.");
+					throw new LibraryException(282, "Can't set key provider info.");
 				}
 				memoryStore = nsoftware.Sys.Internal.Public.ibp41i.a(2, 0, System.IntPtr.Zero, 0, null);
 				pfxBlob.a(3000);
@@ -939,7 +939,7 @@ namespace nsoftware.core
 				}
 				catch (nsoftware.Sys.Internal.Public.ibp41f ex)
 				{
-					throw new ibp41gl((System.Exception)ex, 271, ex.Message);
+					throw new LibraryException((System.Exception)ex, 271, ex.Message);
 				}
 				pfxStoreOpened = true;
 			}
@@ -972,7 +972,7 @@ namespace nsoftware.core
 			}
 			catch (nsoftware.Sys.Internal.Public.ibp41f ex)
 			{
-				throw new ibp41gl((System.Exception)ex, 274, ex.Message);
+				throw new LibraryException((System.Exception)ex, 274, ex.Message);
 			}
 		}
 		private static byte[] ReverseBytes(byte[] data)

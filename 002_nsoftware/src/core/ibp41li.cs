@@ -1,5 +1,5 @@
 namespace nsoftware.core {
-	internal class ibp41li : ibp41gl {
+	internal class ibp41li : LibraryException {
 		public ibp41li(int code, string message) : base(code, message) {
 		}
 	}

@@ -26,7 +26,7 @@ internal class ibp41lr
 			this.AssignCodes(this.d, counts);
 			return;
 		}
-		catch (ibp41gl ex)
+		catch (LibraryException ex)
 		{
 			if (ex.b() != 132)
 				throw ex;
@@ -95,10 +95,10 @@ internal class ibp41lr
 				length--;
 			}
 		}
-		catch (ibp41gl ex)
+		catch (LibraryException ex)
 		{
 			if (ex.b() == 132)
-				throw new ibp41gl(199, "Unexpected trivial heap.");
+				throw new LibraryException(199, "Unexpected trivial heap.");
 			throw ex;
 		}
 		return;
@@ -110,7 +110,7 @@ internal class ibp41lr
 		for (int index = (int)this.rq+100-1; index >= (int)this.rq + 1; index--)
 		{
 			if (carry % 2 != 0)
-				throw new ibp41gl(199, "Uneven overflow.");
+				throw new LibraryException(199, "Uneven overflow.");
 			carry /= 2;
 			total += (int)overflowCounts[index] + carry;
 			carry += (int)overflowCounts[index];
@@ -151,7 +151,7 @@ internal class ibp41lr
 			code += counts[bits] << 16 - bits;
 		}
 		if (code != 65536)
-			throw new ibp41gl(199, "Codes do not add up");
+			throw new LibraryException(199, "Codes do not add up");
 		for (int symbol = 0; symbol < lengths.Length; symbol++)
 		{
 			if (lengths[symbol] != 0)

@@ -7,7 +7,7 @@ using System.Windows.Forms;
 using System.Windows.Forms.Design;
 using nsoftware.Sys.Internal.Public;
 using nsoftware.Sys.Internal.Private;
-using ibp41gl = nsoftware.core.ibp41gl;
+using LibraryException = nsoftware.core.LibraryException;
 using ibp41c = nsoftware.Sys.Internal.Public.ibp41c;
 using ibp41a = nsoftware.Sys.Internal.Public.ibp41a;
 using ibp41i = nsoftware.Sys.Internal.Public.ibp41i;
@@ -257,7 +257,7 @@ namespace nsoftware.IBizPay {
 		}
 		// unwrap chained exceptions
 		static Exception GetOriginalException(Exception e) {
-			for (;(e != null) && (e is ibp41gl); e = e.InnerException);
+			for (;(e != null) && (e is LibraryException); e = e.InnerException);
 			return e;
 		}
 
@@ -270,15 +270,15 @@ namespace nsoftware.IBizPay {
 		public IBizPayException(string msg) : this(msg, null) { }
 
 		/// <summary>Initializes a new instance of <c>IBizPayException</c>.</summary>
-		internal IBizPayException(ibp41gl e) : this(e.a(), e) {}
+		internal IBizPayException(LibraryException e) : this(e.a(), e) {}
 
 		/// <summary>Initializes a new instance of <c>IBizPayException</c> with
 		/// the specified message and exception.</summary>
 		/// <param name ="msg">The message describing the exception.</param>
 		/// <param name ="e">An inner exception that led to this exception.</param>	
 		public IBizPayException(string msg, Exception e) : base(msg, GetOriginalException(e)) {
-			if (e != null && e is ibp41gl)
-				code = ((ibp41gl)e).b();
+			if (e != null && e is LibraryException)
+				code = ((LibraryException)e).b();
 		}
 
 		/// <summary>Returns the error code.</summary>
