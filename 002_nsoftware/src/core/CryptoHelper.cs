@@ -126,7 +126,7 @@ namespace nsoftware.core {
 				}
 			} else {
 				if (l_Type.Equals("rsa")) {
-					return new ibp41bs(false);
+					return new ManagedRsa(false);
 				} else if (l_Type.Equals("dsa")) {
 					return new ManagedDsa(false);
 				} else {
@@ -146,7 +146,7 @@ namespace nsoftware.core {
 				if (l_Key is RSACryptoServiceProvider) {
 					return ((RSACryptoServiceProvider)l_Key).SignHash(A_1, A_2);
 				} else {
-					return ((ibp41bs)l_Key).a(A_1, A_2);
+					return ((ManagedRsa)l_Key).a(A_1, A_2);
 				}
 			} else if (A_0 is DSAParameters) {
 				AsymmetricAlgorithm l_Key = CreateAsymmetricAlgorithm("DSA", A_3);
@@ -172,7 +172,7 @@ namespace nsoftware.core {
 					if (l_Key is RSACryptoServiceProvider) {
 						return ((RSACryptoServiceProvider)l_Key).VerifyHash(A_2, A_3, A_1);
 					} else {
-						return ((ibp41bs)l_Key).a(A_2, A_3, A_1);
+						return ((ManagedRsa)l_Key).a(A_2, A_3, A_1);
 					}
 				} else {
 					AsymmetricAlgorithm l_Key = CreateAsymmetricAlgorithm("DSA", A_4);
@@ -200,7 +200,7 @@ namespace nsoftware.core {
 				if (l_Key is RSACryptoServiceProvider) {
 					return ((RSACryptoServiceProvider)l_Key).Encrypt(A_1, false);
 				} else {
-					return ((ibp41bs)l_Key).EncryptValue(A_1);
+					return ((ManagedRsa)l_Key).EncryptValue(A_1);
 				}
 			} else {
 				if (A_0 is DSAParameters) {
@@ -219,7 +219,7 @@ namespace nsoftware.core {
 				if (l_Key is RSACryptoServiceProvider) {
 					return ((RSACryptoServiceProvider)l_Key).Decrypt(A_1, A_2);
 				} else {
-					return ((ibp41bs)l_Key).a(A_1, A_2);
+					return ((ManagedRsa)l_Key).a(A_1, A_2);
 				}
 			} else {
 				if (A_0 is DSAParameters) {

@@ -5,7 +5,7 @@ using System.Web;
 
 namespace nsoftware.core {
 /// <summary><p>Collects begin/end/action range records from parsed input.</p></summary>
-internal class RangeRecordReader : ibp41il {
+internal class RangeRecordReader : XmlParser {
 	private ibp41j9 target = null;
 	private string currentText = "";
 	private string begin = "";

@@ -2,7 +2,7 @@ namespace nsoftware.core {
 	using System;
 	using System.Security.Cryptography;
 
-	internal class SignedInfoXmlParser : ibp41il {
+	internal class SignedInfoXmlParser : XmlParser {
 		private bool inSignedInfo;
 		internal ibp41fr signedInfoText = new ibp41fr();
 		public SignedInfoXmlParser(Object parent, Object context) : base(parent, context) {

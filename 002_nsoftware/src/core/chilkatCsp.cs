@@ -2,7 +2,7 @@ using System;
 
 namespace nsoftware.core
 {
-	internal class ibp41ed : ibp41il
+	internal class ibp41ed : XmlParser
 	{
 		private j2cs.ibp41a pageText = new j2cs.ibp41a();
 		private bool collectingText = false;

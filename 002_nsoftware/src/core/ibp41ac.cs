@@ -149,7 +149,7 @@ namespace nsoftware.core
 
 		public void a(string value)
 		{
-			ibp41il xml;
+			XmlParser xml;
 			if (value.Length == 0) {
 				b("");
 				c("");
@@ -157,7 +157,7 @@ namespace nsoftware.core
 				d(0);
 				c(0);
 			} else {
-				xml = new ibp41il(null, this);
+				xml = new XmlParser(null, this);
 				xml.d(true);
 				xml.p(value);
 				b(readString(xml, "/EPCardType/Number"));
@@ -187,7 +187,7 @@ namespace nsoftware.core
 			return "  <" + name + ">" + value + "</" + name + ">\n";
 		}
 
-		private int readInt(ibp41il xml, string path)
+		private int readInt(XmlParser xml, string path)
 		{
 			try{
 				return int.Parse(readString(xml, path));
@@ -196,7 +196,7 @@ namespace nsoftware.core
 			}
 		}
 
-		private string readString(ibp41il xml, string path)
+		private string readString(XmlParser xml, string path)
 		{
 			try{
 				if (!xml.i(path)) return "";

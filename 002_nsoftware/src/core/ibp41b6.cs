@@ -396,7 +396,7 @@ namespace nsoftware.core
 			string message;
 			ByteBuffer hashData;
 			string computedHash;
-			ibp41il xml;
+			XmlParser xml;
 			string prefix;
 			if (data.Length == 0) return;
 			agf = new ibp41ai(0);
@@ -447,7 +447,7 @@ namespace nsoftware.core
 					a(ibp41fq.a[n()].d, response.d(), "");
 					break;
 				case 46: //CyberSource
-					xml = new ibp41il(this, x);
+					xml = new XmlParser(this, x);
 					xml.d(true);
 					xml.q(response.d());
 					xml.j("/");

@@ -15,7 +15,7 @@ namespace nsoftware.core
 		protected internal new ibp41ai f = new ibp41ai(0);
 		protected internal new ibp41ai g = new ibp41ai(0);
 		protected internal new string h = ibp41d4.hx;
-		protected internal new ibp41il i = null;
+		protected internal new XmlParser i = null;
 
 		public ibp41br(object owner, object context) : base(owner, context)
 		{
@@ -216,7 +216,7 @@ namespace nsoftware.core
 		/* Parses an XML response; names hold the path of each response field below the prefix. */
 		internal void a(string[] names, string text, string prefix)
 		{
-			i = new ibp41il(this, x);
+			i = new XmlParser(this, x);
 			i.d(true);
 			i.q(text);
 			for (int field = 0; field < names.Length && field < 10; field++) {

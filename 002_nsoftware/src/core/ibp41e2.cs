@@ -362,7 +362,7 @@ namespace nsoftware.core {
 	    internal void  a(ibp41p source, long length)
 	    {
 	        ibp41jd progressStream = new ibp41jd(source, length, 0, 100, this, x);
-	        ibp41jj reader = new ibp41jj(progressStream, ibp41d4.m);
+	        BoundaryStream reader = new BoundaryStream(progressStream, ibp41d4.m);
 	        if (headerBytes.Length == 0)
 	        {
 	            ByteBuffer buffer = new ByteBuffer();

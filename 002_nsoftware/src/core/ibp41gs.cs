@@ -3,7 +3,7 @@ using System;
 namespace nsoftware.core
 {
 	/// <summary>
-	/// XmlNamespaceEntry under the name the XML parser ibp41il uses: a() URI, b() prefix.
+	/// XmlNamespaceEntry under the name the XML parser XmlParser uses: a() URI, b() prefix.
 	/// </summary>
 	internal class ibp41gs : XmlNamespaceEntry
 	{

@@ -3,7 +3,7 @@ using System;
 namespace nsoftware.core
 {
 	/// <summary>
-	/// XmlTreeNode under the name the XML parser ibp41il uses: a() child count, a(step, matchSelf) select,
+	/// XmlTreeNode under the name the XML parser XmlParser uses: a() child count, a(step, matchSelf) select,
 	/// b() parent, b(child) add child, c() namespace URI, d() path, e() qualified name; fields g
 	/// (attributes), amo (namespaces), h (text), i/k start/end of the opening tag, l/j start/end of the
 	/// closing tag. Every node of a parsed tree is an ibp41ha, so the casts below always hold.

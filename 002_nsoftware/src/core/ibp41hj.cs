@@ -1169,7 +1169,7 @@ namespace nsoftware.core {
     }
 
     private void ParseGoEMerchantResponse(string response) {
-      ibp41il parser = new ibp41il(null, base.x);
+      XmlParser parser = new XmlParser(null, base.x);
       string values = "";
       try {
         parser.d(true);
@@ -1338,7 +1338,7 @@ namespace nsoftware.core {
       ByteBuffer avsData = new ByteBuffer();
       nsoftware.core.j2cs.ibp41a wrapped = new nsoftware.core.j2cs.ibp41a();
       data.b(ibp41i.a(response).Trim());
-      ibp41il parser = new ibp41il(null, base.x);
+      XmlParser parser = new XmlParser(null, base.x);
       switch (gateway) {
         case 1:
         case 15:
@@ -1348,7 +1348,7 @@ namespace nsoftware.core {
         {
           bool parsedXml = true;
           try {
-            base.i = new ibp41il(this, base.x);
+            base.i = new XmlParser(this, base.x);
             base.i.d(true);
             base.i.q(data.d());
             base.i.j("/response");
@@ -1954,7 +1954,7 @@ namespace nsoftware.core {
         }
         case 56: {
           q(ibp41fq.a[56].b);
-          base.i = new ibp41il(this, base.x);
+          base.i = new XmlParser(this, base.x);
           base.i.d(true);
           base.i.q(data.d());
           base.i.j("/");

@@ -3,7 +3,7 @@ using System;
 namespace nsoftware.core
 {
 	/// <summary>
-	/// QualifiedName under the name the XML parser ibp41il uses: amd local name, b prefix, c namespace URI.
+	/// QualifiedName under the name the XML parser XmlParser uses: amd local name, b prefix, c namespace URI.
 	/// </summary>
 	internal class ibp41iu : QualifiedName
 	{

@@ -475,9 +475,9 @@ namespace nsoftware.core
 		/// <returns>indicator that certificate is valid</returns>
 		public int aa()
 		{
-			System.DateTime now = ibp41hp.a(ibp41hp.b("dd-MMM-yyyy HH:mm:ss"));
-			System.DateTime validFrom = ibp41hp.a(this.a());
-			System.DateTime validTo = ibp41hp.a(this.f());
+			System.DateTime now = DateUtil.a(DateUtil.b("dd-MMM-yyyy HH:mm:ss"));
+			System.DateTime validFrom = DateUtil.a(this.a());
+			System.DateTime validTo = DateUtil.a(this.f());
 			if (now.CompareTo(validFrom) < 0) return -1;		// not yet valid
 			else if (now.CompareTo(validTo) > 0) return 1;		// expired
 			else return 0;

@@ -347,13 +347,13 @@ namespace nsoftware.core
 		}
 		protected internal string c(ExtendedCertificateOrCertificate certificate)
 		{
-			System.DateTime date = ibp41hp.a(certificate.a.a.e.a.a);
-			return ibp41hp.a(date, "dd-MMM-yyyy HH:mm:ss");
+			System.DateTime date = DateUtil.a(certificate.a.a.e.a.a);
+			return DateUtil.a(date, "dd-MMM-yyyy HH:mm:ss");
 		}
 		protected internal string j(ExtendedCertificateOrCertificate certificate)
 		{
-			System.DateTime date = ibp41hp.a(certificate.a.a.e.b.a);
-			return ibp41hp.a(date, "dd-MMM-yyyy HH:mm:ss");
+			System.DateTime date = DateUtil.a(certificate.a.a.e.b.a);
+			return DateUtil.a(date, "dd-MMM-yyyy HH:mm:ss");
 		}
 		protected internal nsoftware.core.j2cs.ibp41d l(ExtendedCertificateOrCertificate certificate)
 		{

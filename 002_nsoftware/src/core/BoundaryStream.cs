@@ -1,5 +1,5 @@
 namespace nsoftware.core {
-	internal class ibp41jj : nsoftware.core.j2cs.ibp41p {
+	internal class BoundaryStream : nsoftware.core.j2cs.ibp41p {
 		
 		private nsoftware.core.j2cs.ibp41p source;
 		private byte[] boundary;
@@ -15,7 +15,7 @@ namespace nsoftware.core {
 		internal System.IO.IOException k = null;
 		private bool boundaryReached = false;
 		
-		internal ibp41jj(nsoftware.core.j2cs.ibp41p stream, byte[] separator) {
+		internal BoundaryStream(nsoftware.core.j2cs.ibp41p stream, byte[] separator) {
 			source = stream;
 			boundary = separator;
 		}

@@ -1,7 +1,7 @@
 namespace nsoftware.core{using System;using Microsoft.Win32;using System.Globalization;
 
 /** Date and Time functions */
-internal class ibp41hp {
+internal class DateUtil {
 	private DateTime time;
 
 	public static string DateFormat = "MM/dd/yyyy HH:mm:ss";
@@ -38,7 +38,7 @@ internal class ibp41hp {
 	private static DateTimeFormatInfo formatProvider = new CultureInfo("en-US", false).DateTimeFormat;
 
 	public static string FormatNow(string format) {
-		return (new ibp41hp().Format(format));
+		return (new DateUtil().Format(format));
 	}
 
 	internal static DateTime Parse(string source) {
@@ -65,10 +65,10 @@ internal class ibp41hp {
 		throw new LibraryException(202, "Date string is in an unknown format.");
 	}
 
-	public ibp41hp() :
+	public DateUtil() :
 		this(DateTime.Now) { }
 
-	public ibp41hp(DateTime time) {
+	public DateUtil(DateTime time) {
 		this.time = time;
 	}
 

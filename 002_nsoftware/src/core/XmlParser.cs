@@ -5,7 +5,7 @@ using nsoftware.core.j2cs;
 namespace nsoftware.core
 {
 
-class ibp41il : TimedComponent
+class XmlParser : TimedComponent
 {
 	private int state = 0;
 	private char lastChar = '\0';
@@ -39,7 +39,7 @@ class ibp41il : TimedComponent
 	private int tagStart = 0;
 	private ibp41d8 handler = null;
 
-	public ibp41il(Object listener, Object owner) : base(owner)
+	public XmlParser(Object listener, Object owner) : base(owner)
 	{
 		if(listener is ibp41d8)
 			handler = (ibp41d8)listener;

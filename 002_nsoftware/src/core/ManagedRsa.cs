@@ -2,7 +2,7 @@ namespace nsoftware.core {
     using System;
     using System.Security.Cryptography;
 
-    internal class ibp41bs : RSA {
+    internal class ManagedRsa : RSA {
         private static byte[] emptyHash = {
                     0xda, 0x39, 0xa3, 0xee, 0x5e, 0x6b, 0x4b, 0x0d, 0x32, 0x55, 0xbf, 0xef, 0x95, 0x60, 0x18, 0x90,
                     0xaf, 0xd8, 0x07, 0x09};
@@ -53,7 +53,7 @@ namespace nsoftware.core {
 
         private bool checkKeySize = false;
 
-        public ibp41bs(bool checkKeySize) {
+        public ManagedRsa(bool checkKeySize) {
             this.checkKeySize = checkKeySize;
             LegalKeySizesValue = new KeySizes[] {
                                                   new KeySizes(384, 16384, 8)};
@@ -374,7 +374,7 @@ namespace nsoftware.core {
             get { return "http://www.w3.org/2000/09/xmldsig#rsa-sha1"; }
         }
 
-        ~ibp41bs() {
+        ~ManagedRsa() {
             Dispose(false);
         }
 
