@@ -74,6 +74,7 @@ Namespace CustomerProfileAPIXML
 
             ' Any reply other than the expected type ends here with a message box and a 0 id.
             If TypeOf (oResponse) IsNot createCustomerProfileResponse Then
+                If ANResp Is Nothing Then Return new_profile_id
                 MsgBox("Create Customer Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Create Customer Profile")
                 Return new_profile_id
             End If
@@ -152,6 +153,7 @@ Namespace CustomerProfileAPIXML
             If TypeOf (oResponse) IsNot createCustomerShippingAddressResponse Then
 
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return new_address_id
 
                 MsgBox("Created Customer Address" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Create Customer Address Profile")
 
@@ -228,6 +230,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot createCustomerPaymentProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return new_profile_payment_id
                 MsgBox("Created Payment Profile" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {0} " & ANResp.messages.message(0).text, , "Create Customer Payment Profile")
                 Return new_profile_payment_id
             End If
@@ -307,6 +310,7 @@ Namespace CustomerProfileAPIXML
             End If
 
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
 
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
@@ -800,6 +804,7 @@ Namespace CustomerProfileAPIXML
             End If
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
             If TypeOf (oResponse) IsNot validateCustomerPaymentProfileResponse Then
+                If ANResp Is Nothing Then Return trans_result
 
                 MsgBox("AVS/CVV Validation Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Validation Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -1108,7 +1113,7 @@ Namespace CustomerProfileAPIXML
             Dim ba As New bankAccountType
             ba.accountNumber = BankNumber
             ba.routingNumber = RoutingNumber
-            ba.nameOnAccount = "xyz"
+            ba.nameOnAccount = BillToFirstName
             pt2.Item = ba
 
             newPaymentProfile.payment = pt2
