@@ -97,7 +97,8 @@ Public Class frmAuthorize
 
 
     ''' <summary>
-    ''' The log opens in Load and closes in CloseMe. The result writer is opened and closed inside
+    ''' The log opens in Load and closes in CloseMe, or in FormClosing when the window is closed
+    ''' directly. The result writer is opened and closed inside
     ''' each ProcResultFile call.
     ''' </summary>
     Dim IchargeRsltWriter As StreamWriter
@@ -396,7 +397,7 @@ Public Class frmAuthorize
             Exit Sub
         End If
 
-        If txtCVV2.Text = "" Then
+        If txtCVV2.Text = "" And PassProfileStatus <> "C" Then
             txtCVV2.Focus()
             ErrorProvider1.SetError(txtCVV2, "Required Field!")
             Exit Sub
@@ -499,26 +500,26 @@ Public Class frmAuthorize
                 MsgBox("Error creating payment profile", MsgBoxStyle.OkOnly, "Payment Profile Error")
                 Exit Sub
             End If
-        End If
-        'update the Customer Profile
-        Dim customerProfile As customerProfileMaskedType = CustomerProfileAPIXML.Program.GetCustomerProfile(PassCustomerProfileID)
-        Dim resultupdate As Boolean = False
-        If customerProfile IsNot Nothing Then
-            IchargeLogWriter.WriteLine("Validation: Updating customer profile")
+            'update the Customer Profile
+            Dim customerProfile As customerProfileMaskedType = CustomerProfileAPIXML.Program.GetCustomerProfile(PassCustomerProfileID)
+            Dim resultupdate As Boolean = False
+            If customerProfile IsNot Nothing Then
+                IchargeLogWriter.WriteLine("Validation: Updating customer profile")
 
-            resultupdate = CustomerProfileAPIXML.Program.UpdateCustomerProfile(customerProfile)
+                resultupdate = CustomerProfileAPIXML.Program.UpdateCustomerProfile(customerProfile)
 
-            If customerProfile.paymentProfiles.Length > 0 Then
-                CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, customerProfile.paymentProfiles(0).customerPaymentProfileId, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
+                If customerProfile.paymentProfiles.Length > 0 Then
+                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, PassPaymentProfileID, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
+                Else
+                    IchargeLogWriter.WriteLine("Validation: Error updating customer profile")
+                    MsgBox("Error updating Customer Profile", MsgBoxStyle.OkOnly, "Update Profile Error")
+                    Exit Sub
+                End If
             Else
                 IchargeLogWriter.WriteLine("Validation: Error updating customer profile")
                 MsgBox("Error updating Customer Profile", MsgBoxStyle.OkOnly, "Update Profile Error")
                 Exit Sub
             End If
-        Else
-            IchargeLogWriter.WriteLine("Validation: Error updating customer profile")
-            MsgBox("Error updating Customer Profile", MsgBoxStyle.OkOnly, "Update Profile Error")
-            Exit Sub
         End If
 
         ReDim NewParam(68)
@@ -924,6 +925,7 @@ Public Class frmAuthorize
         If ResponseApproval = False Then
             Msg = Msg & "Transaction Declined."
         End If
+        MessageBox.Show(Me, Msg)
 
         ProcResultFile()
         CloseMe()
@@ -1194,13 +1196,20 @@ Public Class frmAuthorize
 
         ReDim NewParam(68)
 
-        ' On an exception only the log records it and ResponseCode is set. No message or result
-        ' file follows, and the form stays open with Validate enabled.
+        ' On an exception the error is logged, shown and written to the result file, and the form
+        ' stays open with Validate enabled.
         Try
             NewParam = CustomerProfileAPIXML.Program.ValidateCustomerPaymentProfile(PassCustomerProfileID, PassPaymentProfileID, txtCVV2.Text, Valcode)
         Catch ex As Exception
-            IchargeLogWriter.WriteLine("Validation error")
+            IchargeLogWriter.WriteLine("Validation error: " & ex.GetType().ToString() & ": " & ex.Message)
+            lblPromptMsg.Text = ""
+            lblPromptMsg.Refresh()
+            MsgBox(ex.GetType().ToString() & ": " & ex.Message, MsgBoxStyle.OkOnly, "Validation Error")
             ResponseCode = "2"
+            ResponseReasonCode = "2"
+            ResponseApproval = False
+            ResponseReasonText = "Validation Error"
+            ProcResultFile()
             Exit Sub
         End Try
 
@@ -1543,8 +1552,9 @@ Public Class frmAuthorize
             'make the year a 4 digit number
             PassCCExpYR = PassCCExpYR + 2000
             ' The parameter file gives two digits, so 27 becomes 2027. A year outside the 12
-            ' listed above makes FindString return -1, which clears the selection.
+            ' listed above is added to the list so that it can be selected.
             xcExpYearVal = cbExpYear.FindString(PassCCExpYR.ToString)
+            If xcExpYearVal < 0 Then xcExpYearVal = cbExpYear.Items.Add(PassCCExpYR)
             cbExpYear.SelectedIndex = xcExpYearVal ' to select a combo box item
 
         End If
@@ -2217,10 +2227,20 @@ Public Class frmAuthorize
     ''' <summary>
     ''' Windows Forms starts FormClosing with Cancel already True when a Validating handler has
     ''' cancelled. That would stop CloseMe from closing the form while a required box is empty.
-    ''' Clearing it lets every close go through.
+    ''' Clearing it lets every close go through. A close from the title bar writes the same result
+    ''' as Exit and closes the log.
     ''' </summary>
     Private Sub frmAuthorize_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         e.Cancel = False
+        If e.CloseReason = CloseReason.UserClosing And IchargeLogWriter IsNot Nothing Then
+            ResponseCode = "2"
+            ResponseApproval = False
+            ResponseReasonText = "Exit button pushed"
+            ProcResultFile()
+            IchargeLogWriter.WriteLine("Closing log file")
+            IchargeLogWriter.Close()
+            IchargeLogWriter = Nothing
+        End If
 
 
     End Sub
