@@ -275,9 +275,9 @@ Public Class frmAuthorize
                 resultupdate = CustomerProfileAPIXML.Program.UpdateCustomerProfile(customerProfile)
 
                 If customerProfile.paymentProfiles.Length > 0 Then
-                    ' Updates the first payment profile the gateway lists, using the card number
-                    ' and expiry from the form.
-                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, customerProfile.paymentProfiles(0).customerPaymentProfileId, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
+                    ' Updates the payment profile just created, using the card number and expiry
+                    ' from the form.
+                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, PassPaymentProfileID, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
                 Else
                     IchargeLogWriter.WriteLine("Validation: Error updating customer profile")
                     MsgBox("Error updating Customer Profile", MsgBoxStyle.OkOnly, "Update Profile Error")
@@ -1174,7 +1174,7 @@ Public Class frmAuthorize
                 resultupdate = CustomerProfileAPIXML.Program.UpdateCustomerProfile(customerProfile)
 
                 If customerProfile.paymentProfiles.Length > 0 Then
-                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, customerProfile.paymentProfiles(0).customerPaymentProfileId, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
+                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, PassPaymentProfileID, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
                 Else
                     IchargeLogWriter.WriteLine("Validation: Error updating customer profile")
                     MsgBox("Error updating Customer Profile", MsgBoxStyle.OkOnly, "Update Profile Error")
@@ -1844,7 +1844,7 @@ Public Class frmAuthorize
                 resultupdate = CustomerProfileAPIXML.Program.UpdateCustomerProfile(customerProfile)
 
                 If customerProfile.paymentProfiles.Length > 0 Then
-                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, customerProfile.paymentProfiles(0).customerPaymentProfileId, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
+                    CustomerProfileAPIXML.Program.UpdateCustomerPaymentProfile(PassCustomerProfileID, PassPaymentProfileID, txtCardNumber.Text, PassCCExpYR.ToString + "-" + PassCCExpMM.ToString("00"))
                 Else
                     IchargeLogWriter.WriteLine("ProcAuthCapture: Error updating customer profile")
                     MsgBox("Error updating Customer Profile", MsgBoxStyle.OkOnly, "Update Profile Error")
