@@ -393,6 +393,7 @@ Namespace CustomerProfileAPIXML
             End If
 
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -468,6 +469,7 @@ Namespace CustomerProfileAPIXML
 
             End If
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -541,6 +543,7 @@ Namespace CustomerProfileAPIXML
             End If
 
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
 
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
@@ -618,6 +621,7 @@ Namespace CustomerProfileAPIXML
 
             End If
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -683,6 +687,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot updateCustomerProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return blnUpdProfilestatus
                 MsgBox("Update Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Update Customer Profile Error")
                 Return blnUpdProfilestatus
             End If
@@ -735,6 +740,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot deleteCustomerProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return blnDelcustProfileOK
                 MsgBox("Deleted Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Delete Customer Profile Error")
                 Return blnDelcustProfileOK
             End If
@@ -865,6 +871,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot getCustomerProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return ret_profile
                 MsgBox("Retrieve Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Get Customer Profile")
                 Return ret_profile
             End If
@@ -921,6 +928,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot getCustomerPaymentProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return ret_payment_profile
                 MsgBox("Retrieve Payment Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Get Customer Payment Profile")
                 Return ret_payment_profile
             End If
@@ -985,6 +993,7 @@ Namespace CustomerProfileAPIXML
             If TypeOf (oResponse) IsNot updateCustomerShippingAddressResponse Then
 
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return UpdCustAddressStatus
 
                 MsgBox("Updated Address Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Update Customer Address")
 
@@ -1074,6 +1083,7 @@ Namespace CustomerProfileAPIXML
             If TypeOf (oResponse) IsNot updateCustomerPaymentProfileResponse Then
 
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return updCustomerPaymentprofileStatus
 
                 MsgBox("Update Payment Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).code & ANResp.messages.message(0).text, , "Update Customer Payment Profile")
 
@@ -1156,6 +1166,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot updateCustomerPaymentProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return updCustomerPaymentprofileStatus
                 MsgBox("Updated Bank Payment Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Update Customer Bank Payment Profile")
 
                 Return updCustomerPaymentprofileStatus
