@@ -191,6 +191,15 @@ Public Class JobTests
     <Test>
     Public Sub ChargeStoredProfile()
         Dim preAuth As ProgramRun = PreAuthorised()
+        ' A second card, expiring after the twelve years the form lists, is stored on the same
+        ' customer and charged; the first card stays as it was.
+        Dim secondCard As ProgramRun = ProgramRun.Start(ProgramRun.Param("TrxTyp=A", "CustProfileNo=" & preAuth.Value("CUST PROFILE"),
+                                                                         "CCNo=5424000000000015", "CCExpYR=" & (Date.Today.Year + 15) Mod 100))
+        secondCard.TypeCvv("123")
+        secondCard.Click("&Authorize")
+        secondCard.Finish()
+        Assert.AreEqual("MasterCard", secondCard.Value("CREDIT CARD TYPE"))
+
         Dim run As ProgramRun = ProgramRun.Start(Follow(preAuth, "TrxID=", "ProfileStatus=C"))
         run.Click("&Pre Auth")
         run.Finish()
@@ -198,6 +207,13 @@ Public Class JobTests
         Assert.AreEqual("1111", run.Value("TRX CC NO"))
         Assert.AreEqual("000000", run.Value("TRX CC EXP"))
         Assert.AreEqual(preAuth.Value("PMT PROFILE"), run.Value("PMT PROFILE"))
+
+        ' Authorize charges it too, with the card code box locked and empty.
+        Dim authorised As ProgramRun = ProgramRun.Start(Follow(preAuth, "TrxTyp=A", "TrxID=", "ProfileStatus=C"))
+        authorised.Click("&Authorize")
+        authorised.Finish()
+        Assert.AreEqual("True", authorised.Value("APPRV STAT"))
+        Assert.AreEqual("Visa", authorised.Value("CREDIT CARD TYPE"))
     End Sub
 
     <Test>
