@@ -74,6 +74,7 @@ Namespace CustomerProfileAPIXML
 
             ' Any reply other than the expected type ends here with a message box and a 0 id.
             If TypeOf (oResponse) IsNot createCustomerProfileResponse Then
+                If ANResp Is Nothing Then Return new_profile_id
                 MsgBox("Create Customer Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Create Customer Profile")
                 Return new_profile_id
             End If
@@ -152,6 +153,7 @@ Namespace CustomerProfileAPIXML
             If TypeOf (oResponse) IsNot createCustomerShippingAddressResponse Then
 
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return new_address_id
 
                 MsgBox("Created Customer Address" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Create Customer Address Profile")
 
@@ -228,6 +230,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot createCustomerPaymentProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return new_profile_payment_id
                 MsgBox("Created Payment Profile" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {0} " & ANResp.messages.message(0).text, , "Create Customer Payment Profile")
                 Return new_profile_payment_id
             End If
@@ -307,6 +310,7 @@ Namespace CustomerProfileAPIXML
             End If
 
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
 
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
@@ -389,6 +393,7 @@ Namespace CustomerProfileAPIXML
             End If
 
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -464,6 +469,7 @@ Namespace CustomerProfileAPIXML
 
             End If
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -537,6 +543,7 @@ Namespace CustomerProfileAPIXML
             End If
 
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
 
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
@@ -614,6 +621,7 @@ Namespace CustomerProfileAPIXML
 
             End If
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+            If ANResp Is Nothing Then Return trans_result
             If TypeOf (oResponse) IsNot createCustomerProfileTransactionResponse Then
                 MsgBox("Create Transaction error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Create Transaction Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -679,6 +687,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot updateCustomerProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return blnUpdProfilestatus
                 MsgBox("Update Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1}" & ANResp.messages.message(0).text, , "Update Customer Profile Error")
                 Return blnUpdProfilestatus
             End If
@@ -731,6 +740,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot deleteCustomerProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return blnDelcustProfileOK
                 MsgBox("Deleted Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Delete Customer Profile Error")
                 Return blnDelcustProfileOK
             End If
@@ -800,6 +810,7 @@ Namespace CustomerProfileAPIXML
             End If
             Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
             If TypeOf (oResponse) IsNot validateCustomerPaymentProfileResponse Then
+                If ANResp Is Nothing Then Return trans_result
 
                 MsgBox("AVS/CVV Validation Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Validation Error")
                 trans_result(0) = ANResp.messages.message(0).code
@@ -860,6 +871,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot getCustomerProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return ret_profile
                 MsgBox("Retrieve Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Get Customer Profile")
                 Return ret_profile
             End If
@@ -916,6 +928,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot getCustomerPaymentProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return ret_payment_profile
                 MsgBox("Retrieve Payment Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Get Customer Payment Profile")
                 Return ret_payment_profile
             End If
@@ -980,6 +993,7 @@ Namespace CustomerProfileAPIXML
             If TypeOf (oResponse) IsNot updateCustomerShippingAddressResponse Then
 
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return UpdCustAddressStatus
 
                 MsgBox("Updated Address Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Update Customer Address")
 
@@ -1069,6 +1083,7 @@ Namespace CustomerProfileAPIXML
             If TypeOf (oResponse) IsNot updateCustomerPaymentProfileResponse Then
 
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return updCustomerPaymentprofileStatus
 
                 MsgBox("Update Payment Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).code & ANResp.messages.message(0).text, , "Update Customer Payment Profile")
 
@@ -1108,7 +1123,7 @@ Namespace CustomerProfileAPIXML
             Dim ba As New bankAccountType
             ba.accountNumber = BankNumber
             ba.routingNumber = RoutingNumber
-            ba.nameOnAccount = "xyz"
+            ba.nameOnAccount = BillToFirstName
             pt2.Item = ba
 
             newPaymentProfile.payment = pt2
@@ -1151,6 +1166,7 @@ Namespace CustomerProfileAPIXML
 
             If TypeOf (oResponse) IsNot updateCustomerPaymentProfileResponse Then
                 Dim ANResp As ANetApiResponse = CType(oResponse, ANetApiResponse)
+                If ANResp Is Nothing Then Return updCustomerPaymentprofileStatus
                 MsgBox("Updated Bank Payment Profile Error" & vbLf & vbTab & " code: {0} " & ANResp.messages.message(0).code & vbLf & vbTab & " msg: {1} " & ANResp.messages.message(0).text, , "Update Customer Bank Payment Profile")
 
                 Return updCustomerPaymentprofileStatus
