@@ -10,7 +10,7 @@ using nsoftware.core;
 namespace nsoftware.IBizPay {
   [ComponentModel.LicenseProviderAttribute(typeof(AchconverterExtraValues))]
   [ComponentModel.DefaultEvent("OnError")]
-  public class Achconverter : Component, ibp41e7 {
+  public class Achconverter : Component, IMessageHandler {
     internal ibp41ey obj;
     private string rtk;
     private System.ComponentModel.License lob;
@@ -221,7 +221,7 @@ ComponentModel.Description("Information about the component. Click to visit the 
         ((ibp41d4)obj).e((value));
       }
     }
-    void ibp41e7.ad(int errorCode, string description) {
+    void IMessageHandler.ad(int errorCode, string description) {
 	      if (OnError != null) {
               AchconverterErrorEventArgs e = new AchconverterErrorEventArgs();
               e._ErrorCode = errorCode; e._Description = description;

@@ -17,7 +17,7 @@ namespace nsoftware.IBizPay {
     ///This structure is used to define a collection of CardRange items, which represent a range of account numbers or card numbers that will be process for updates, authorizations, or sales.
     ///</para></remarks>
 	[TypeConverterAttribute(typeof(ExpandableObjectConverter))]
-	public class CardRange : ICloneable, IDisposable, ibp41jx {
+	public class CardRange : ICloneable, IDisposable, IStringListSource {
 		private ibp41ht obj = null;
 
 		/// <summary>
@@ -94,14 +94,14 @@ namespace nsoftware.IBizPay {
 			return new CardRange((ibp41ht)obj.Clone());
 		}
 
-		string[] ibp41jx.a() 
+		string[] IStringListSource.a() 
 		{
-			if (obj is ibp41jx) return ((ibp41jx)obj).a ();
+			if (obj is IStringListSource) return ((IStringListSource)obj).a ();
 			return new string[] {};
 		}
 		
-		bool ibp41jx.b() {
-			if (obj is ibp41jx) return ((ibp41jx)obj).b();
+		bool IStringListSource.b() {
+			if (obj is IStringListSource) return ((IStringListSource)obj).b();
 			return false;
 		}
 	}
@@ -224,7 +224,7 @@ namespace nsoftware.IBizPay {
         /// </code>
         /// </remarks>
 		public IEnumerator<CardRange> GetEnumerator() {
-			return new CardRangeEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+			return new CardRangeEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 		}
 		#endregion
 		#region IList Members
@@ -330,7 +330,7 @@ namespace nsoftware.IBizPay {
 		#region IEnumerable Members
 
 		IEnumerator IEnumerable.GetEnumerator() {
-			return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+			return new MappingEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 		}
 
 		#endregion
@@ -346,9 +346,9 @@ namespace nsoftware.IBizPay {
 		#endregion
 	}
     public class CardRangeEnumerator : IEnumerator<CardRange> {
-        private ibp41al Wrap;
+        private ObjectHandler Wrap;
 		private IEnumerator m_Enumerator = null;
-		internal CardRangeEnumerator(IEnumerator enumerator, ibp41al wrap) {
+		internal CardRangeEnumerator(IEnumerator enumerator, ObjectHandler wrap) {
 			m_Enumerator = enumerator;
 			Wrap = wrap;
 		}

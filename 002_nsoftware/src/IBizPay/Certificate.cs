@@ -18,7 +18,7 @@ namespace nsoftware.IBizPay {
 	/// </para></remarks>
 	[DesignerSerializer(typeof(ObjectIstanceSerializer), typeof(CodeDomSerializer))]
 	[TypeConverterAttribute(typeof(ObjectInstanceConverter))]
-	public class Certificate : ICloneable, IDisposable, ibp41jx {
+	public class Certificate : ICloneable, IDisposable, IStringListSource {
 		private ibp41km obj = null;
 
         ///<summary>Creates a new, empty certificate record.</summary>
@@ -465,14 +465,14 @@ namespace nsoftware.IBizPay {
 			return new Certificate((ibp41km)obj.Clone());
 		}
 
-		string[] ibp41jx.a() 
+		string[] IStringListSource.a() 
 		{
-			if (obj is ibp41jx) return ((ibp41jx)obj).a ();
+			if (obj is IStringListSource) return ((IStringListSource)obj).a ();
 			return new string[] {};
 		}
 		
-		bool ibp41jx.b() {
-			if (obj is ibp41jx) return ((ibp41jx)obj).b();
+		bool IStringListSource.b() {
+			if (obj is IStringListSource) return ((IStringListSource)obj).b();
 			return false;
 		}
 	}
@@ -592,7 +592,7 @@ namespace nsoftware.IBizPay {
         /// </code>
         /// </remarks>
 		public IEnumerator<Certificate> GetEnumerator() {
-			return new CertificateEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+			return new CertificateEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 		}
 		#endregion
 		#region IList Members
@@ -698,7 +698,7 @@ namespace nsoftware.IBizPay {
 		#region IEnumerable Members
 
 		IEnumerator IEnumerable.GetEnumerator() {
-			return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+			return new MappingEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 		}
 
 		#endregion
@@ -714,9 +714,9 @@ namespace nsoftware.IBizPay {
 		#endregion
 	}
     public class CertificateEnumerator : IEnumerator<Certificate> {
-        private ibp41al Wrap;
+        private ObjectHandler Wrap;
 		private IEnumerator m_Enumerator = null;
-		internal CertificateEnumerator(IEnumerator enumerator, ibp41al wrap) {
+		internal CertificateEnumerator(IEnumerator enumerator, ObjectHandler wrap) {
 			m_Enumerator = enumerator;
 			Wrap = wrap;
 		}

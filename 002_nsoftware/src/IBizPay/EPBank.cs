@@ -13,7 +13,7 @@ namespace nsoftware.IBizPay {
 	/// This structure is used to define information regarding the electronic payor. Use the EPBank's constructor to initialize the structure, then pass this structure to other properties and methods.
 	/// </para></remarks>
 	[TypeConverterAttribute(typeof(ExpandableObjectConverter))]
-	public class EPBank : ICloneable, IDisposable, ibp41jx {
+	public class EPBank : ICloneable, IDisposable, IStringListSource {
 		private ibp41ab obj = null;
 
         ///<summary>Creates a new, empty EPBank record.</summary>
@@ -199,14 +199,14 @@ namespace nsoftware.IBizPay {
 			return new EPBank((ibp41ab)obj.c());
 		}
 
-		string[] ibp41jx.a() 
+		string[] IStringListSource.a() 
 		{
-			if (obj is ibp41jx) return ((ibp41jx)obj).a ();
+			if (obj is IStringListSource) return ((IStringListSource)obj).a ();
 			return new string[] {};
 		}
 		
-		bool ibp41jx.b() {
-			if (obj is ibp41jx) return ((ibp41jx)obj).b();
+		bool IStringListSource.b() {
+			if (obj is IStringListSource) return ((IStringListSource)obj).b();
 			return false;
 		}
 	}

@@ -36,7 +36,7 @@ public sealed class EPBankList : ICloneable, IList<EPBank>, IList {
 		while (enumerator.MoveNext() && index < array.Length) array.SetValue(WrapHelper(enumerator.Current), index++);
 	}
 	public IEnumerator<EPBank> GetEnumerator() {
-		return new EPBankEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new EPBankEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 	}
 	public int Add(Object value) {
 		if (readOnly) throw new System.NotSupportedException("Operation prohibited: list is read-only.");
@@ -85,7 +85,7 @@ public sealed class EPBankList : ICloneable, IList<EPBank>, IList {
 		      m_List[index] = UnwrapHelper(value); }
 	}
 	IEnumerator IEnumerable.GetEnumerator() {
-		return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new MappingEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();
@@ -94,9 +94,9 @@ public sealed class EPBankList : ICloneable, IList<EPBank>, IList {
 	}
 }
 public class EPBankEnumerator : IEnumerator<EPBank> {
-	ibp41al Wrap = null;
+	ObjectHandler Wrap = null;
 	private IEnumerator m_Enumerator = null;
-	internal EPBankEnumerator(IEnumerator enumerator, ibp41al wrap) { m_Enumerator = enumerator; Wrap = wrap; }
+	internal EPBankEnumerator(IEnumerator enumerator, ObjectHandler wrap) { m_Enumerator = enumerator; Wrap = wrap; }
 	protected object WrapHelper(Object o) { return o == null ? null : Wrap(o); }
 	public EPBank Current { get { return (EPBank)WrapHelper(m_Enumerator.Current); } }
 	Object IEnumerator.Current { get { return WrapHelper(m_Enumerator.Current); } }

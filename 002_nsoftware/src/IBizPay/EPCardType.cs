@@ -6,7 +6,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.IBizPay {
 [TypeConverter(typeof(ExpandableObjectConverter))]
-public class EPCardType : ICloneable, IDisposable, ibp41jx {
+public class EPCardType : ICloneable, IDisposable, IStringListSource {
 	private ibp41ac obj = null;
 	public EPCardType() { obj = new ibp41ac(); }
 	public EPCardType(string cardNumber, int expMonth, int expYear) { obj = new ibp41ac(cardNumber, expMonth, expYear); }
@@ -106,8 +106,8 @@ public class EPCardType : ICloneable, IDisposable, ibp41jx {
 	}
 	public void Dispose() { if (obj != null && obj is IDisposable) ((IDisposable)obj).Dispose(); obj = null; }
 	public object Clone() { return new EPCardType((ibp41ac)obj.g()); }
-	string[] ibp41jx.a() { if (obj is ibp41jx) return ((ibp41jx)obj).a(); else return new string[0]; }
-	bool ibp41jx.b() { if (obj is ibp41jx) return ((ibp41jx)obj).b(); else return false; }
+	string[] IStringListSource.a() { if (obj is IStringListSource) return ((IStringListSource)obj).a(); else return new string[0]; }
+	bool IStringListSource.b() { if (obj is IStringListSource) return ((IStringListSource)obj).b(); else return false; }
 }
 public sealed class EPCardTypeList : ICloneable, IList<EPCardType>, IList {
 	private IList m_List = null;
@@ -141,7 +141,7 @@ public sealed class EPCardTypeList : ICloneable, IList<EPCardType>, IList {
 		while (enumerator.MoveNext() && index < array.Length) array.SetValue(WrapHelper(enumerator.Current), index++);
 	}
 	public IEnumerator<EPCardType> GetEnumerator() {
-		return new EPCardTypeEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new EPCardTypeEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 	}
 	public int Add(Object value) {
 		if (readOnly) throw new System.NotSupportedException("Operation prohibited: list is read-only.");
@@ -190,7 +190,7 @@ public sealed class EPCardTypeList : ICloneable, IList<EPCardType>, IList {
 		      m_List[index] = UnwrapHelper(value); }
 	}
 	IEnumerator IEnumerable.GetEnumerator() {
-		return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new MappingEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();
@@ -199,9 +199,9 @@ public sealed class EPCardTypeList : ICloneable, IList<EPCardType>, IList {
 	}
 }
 public class EPCardTypeEnumerator : IEnumerator<EPCardType> {
-	ibp41al Wrap = null;
+	ObjectHandler Wrap = null;
 	private IEnumerator m_Enumerator = null;
-	internal EPCardTypeEnumerator(IEnumerator enumerator, ibp41al wrap) { m_Enumerator = enumerator; Wrap = wrap; }
+	internal EPCardTypeEnumerator(IEnumerator enumerator, ObjectHandler wrap) { m_Enumerator = enumerator; Wrap = wrap; }
 	protected object WrapHelper(Object o) { return o == null ? null : Wrap(o); }
 	public EPCardType Current { get { return (EPCardType)WrapHelper(m_Enumerator.Current); } }
 	Object IEnumerator.Current { get { return WrapHelper(m_Enumerator.Current); } }

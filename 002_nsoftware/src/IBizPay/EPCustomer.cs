@@ -6,7 +6,7 @@ using nsoftware.core;
 using nsoftware.core.j2cs;
 namespace nsoftware.IBizPay {
 [TypeConverter(typeof(ExpandableObjectConverter))]
-public class EPCustomer : ICloneable, IDisposable, ibp41jx {
+public class EPCustomer : ICloneable, IDisposable, IStringListSource {
 	private ibp41ki obj = null;
 	public EPCustomer() { obj = new ibp41ki(); }
 	internal EPCustomer(ibp41ki obj) { this.obj = obj; }
@@ -182,8 +182,8 @@ public class EPCustomer : ICloneable, IDisposable, ibp41jx {
 	}
 	public void Dispose() { if (obj != null && obj is IDisposable) ((IDisposable)obj).Dispose(); obj = null; }
 	public object Clone() { return new EPCustomer((ibp41ki)obj.i()); }
-	string[] ibp41jx.a() { if (obj is ibp41jx) return ((ibp41jx)obj).a(); else return new string[0]; }
-	bool ibp41jx.b() { if (obj is ibp41jx) return ((ibp41jx)obj).b(); else return false; }
+	string[] IStringListSource.a() { if (obj is IStringListSource) return ((IStringListSource)obj).a(); else return new string[0]; }
+	bool IStringListSource.b() { if (obj is IStringListSource) return ((IStringListSource)obj).b(); else return false; }
 }
 public sealed class EPCustomerList : ICloneable, IList<EPCustomer>, IList {
 	private IList m_List = null;
@@ -217,7 +217,7 @@ public sealed class EPCustomerList : ICloneable, IList<EPCustomer>, IList {
 		while (enumerator.MoveNext() && index < array.Length) array.SetValue(WrapHelper(enumerator.Current), index++);
 	}
 	public IEnumerator<EPCustomer> GetEnumerator() {
-		return new EPCustomerEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new EPCustomerEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 	}
 	public int Add(Object value) {
 		if (readOnly) throw new System.NotSupportedException("Operation prohibited: list is read-only.");
@@ -266,7 +266,7 @@ public sealed class EPCustomerList : ICloneable, IList<EPCustomer>, IList {
 		      m_List[index] = UnwrapHelper(value); }
 	}
 	IEnumerator IEnumerable.GetEnumerator() {
-		return new MappingEnumerator(m_List.GetEnumerator(), new ibp41al(Wrap));
+		return new MappingEnumerator(m_List.GetEnumerator(), new ObjectHandler(Wrap));
 	}
 	public object Clone() {
 		ibp41d l = new ibp41d();
@@ -275,9 +275,9 @@ public sealed class EPCustomerList : ICloneable, IList<EPCustomer>, IList {
 	}
 }
 public class EPCustomerEnumerator : IEnumerator<EPCustomer> {
-	ibp41al Wrap = null;
+	ObjectHandler Wrap = null;
 	private IEnumerator m_Enumerator = null;
-	internal EPCustomerEnumerator(IEnumerator enumerator, ibp41al wrap) { m_Enumerator = enumerator; Wrap = wrap; }
+	internal EPCustomerEnumerator(IEnumerator enumerator, ObjectHandler wrap) { m_Enumerator = enumerator; Wrap = wrap; }
 	protected object WrapHelper(Object o) { return o == null ? null : Wrap(o); }
 	public EPCustomer Current { get { return (EPCustomer)WrapHelper(m_Enumerator.Current); } }
 	Object IEnumerator.Current { get { return WrapHelper(m_Enumerator.Current); } }

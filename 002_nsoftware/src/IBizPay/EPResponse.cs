@@ -3,7 +3,7 @@ using System.ComponentModel;
 using nsoftware.core;
 namespace nsoftware.IBizPay {
 [TypeConverter(typeof(ExpandableObjectConverter))]
-public class EPResponse : ICloneable, IDisposable, ibp41jx {
+public class EPResponse : ICloneable, IDisposable, IStringListSource {
 	private ibp41bw obj = null;
 	public EPResponse() { obj = new ibp41bw(); }
 	internal EPResponse(ibp41bw obj) { this.obj = obj; }
@@ -82,7 +82,7 @@ public class EPResponse : ICloneable, IDisposable, ibp41jx {
 	}
 	public void Dispose() { if (obj != null && obj is IDisposable) ((IDisposable)obj).Dispose(); obj = null; }
 	public object Clone() { return new EPResponse((ibp41bw)obj.o()); }
-	string[] ibp41jx.a() { if (obj is ibp41jx) return ((ibp41jx)obj).a(); else return new string[0]; }
-	bool ibp41jx.b() { if (obj is ibp41jx) return ((ibp41jx)obj).b(); else return false; }
+	string[] IStringListSource.a() { if (obj is IStringListSource) return ((IStringListSource)obj).a(); else return new string[0]; }
+	bool IStringListSource.b() { if (obj is IStringListSource) return ((IStringListSource)obj).b(); else return false; }
 }
 }

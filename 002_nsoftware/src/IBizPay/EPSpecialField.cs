@@ -2,7 +2,7 @@ using System;
 using System.ComponentModel;
 
 namespace nsoftware.IBizPay{
-[TypeConverter(typeof(ExpandableObjectConverter))] public class EPSpecialField : ICloneable, IDisposable, nsoftware.core.ibp41jx{
+[TypeConverter(typeof(ExpandableObjectConverter))] public class EPSpecialField : ICloneable, IDisposable, nsoftware.core.IStringListSource{
   private nsoftware.core.ibp41gz obj = null;
   
   public EPSpecialField() {
@@ -62,16 +62,16 @@ namespace nsoftware.IBizPay{
     return new EPSpecialField((nsoftware.core.ibp41gz)obj.b());
   }
     
-  string[] nsoftware.core.ibp41jx.a() {
-    if (obj is nsoftware.core.ibp41jx) {
-      return ((nsoftware.core.ibp41jx)obj).a();
+  string[] nsoftware.core.IStringListSource.a() {
+    if (obj is nsoftware.core.IStringListSource) {
+      return ((nsoftware.core.IStringListSource)obj).a();
     }
     else return new string[0];
   }
 
-  bool nsoftware.core.ibp41jx.b() {
-    if (obj is nsoftware.core.ibp41jx) {
-      return ((nsoftware.core.ibp41jx)obj).b();
+  bool nsoftware.core.IStringListSource.b() {
+    if (obj is nsoftware.core.IStringListSource) {
+      return ((nsoftware.core.IStringListSource)obj).b();
     }
     else return false;
   }

@@ -33,9 +33,9 @@ namespace nsoftware.IBizPay {
 				return "(none)";
 			}
 			if ((destinationType == typeof(InstanceDescriptor)) && 
-				value is ibp41jx)
+				value is IStringListSource)
 			{
-				string[] properties = ((ibp41jx)value).a(); 
+				string[] properties = ((IStringListSource)value).a(); 
 				object[] Args = new Object[properties.Length];
 				System.Type[] Types = null;
 				if (properties.Length == 0)
@@ -72,7 +72,7 @@ namespace nsoftware.IBizPay {
 			CodeStatementCollection Statements = new CodeStatementCollection();
 			if (value == null) {
 				return Statements;
-			} else if ((value is ibp41jx) && (((ibp41jx)value).b())) {
+			} else if ((value is IStringListSource) && (((IStringListSource)value).b())) {
 				TypeConverter tc = TypeDescriptor.GetConverter(value);
 				if (tc.CanConvertTo(typeof(InstanceDescriptor))) {
 					InstanceDescriptor id = tc.ConvertTo(value, typeof(InstanceDescriptor)) as InstanceDescriptor;

@@ -60,7 +60,7 @@ namespace nsoftware.IBizPay{
 
 	[LicenseProvider(typeof(IchargeExtraValues))]
 		[DefaultEvent("OnSSLStatus")]
-		public class Icharge : Component, ibp41ep {
+		public class Icharge : Component, IMessageSecureEvents {
 
 		#region Event Handler Declarations
 		private static readonly object licenseManagerLock = new object();
@@ -238,7 +238,7 @@ namespace nsoftware.IBizPay{
 			set { ((ibp41d4)obj).e(value); }
 		}
 
-		void ibp41ep.a(int errorCode, string description) {
+		void IMessageSecureEvents.a(int errorCode, string description) {
 			IchargeErrorEventArgs e;
 			if (errorHandler != null) {
 				e = new IchargeErrorEventArgs();
@@ -259,7 +259,7 @@ namespace nsoftware.IBizPay{
 				}
 			}
 		}
-		void ibp41ci.ba(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
+		void ISecureEvents.ba(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept) {
 			IchargeSSLServerAuthenticationEventArgs e;
 			if (sslServerAuthenticationHandler != null) {
 				e = new IchargeSSLServerAuthenticationEventArgs();
@@ -290,7 +290,7 @@ namespace nsoftware.IBizPay{
 				accept[0] = e._Accept;
 			}
 		}
-		void ibp41ci.a9(string message) {
+		void ISecureEvents.a9(string message) {
 			IchargeSSLStatusEventArgs e;
 			if (sslStatusHandler != null) {
 				e = new IchargeSSLStatusEventArgs();

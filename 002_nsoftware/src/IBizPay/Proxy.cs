@@ -2,7 +2,7 @@ using System;
 using System.ComponentModel;
 
 namespace nsoftware.IBizPay{
-[TypeConverter(typeof(ExpandableObjectConverter))] public class Proxy : ICloneable, IDisposable, nsoftware.core.ibp41jx{
+[TypeConverter(typeof(ExpandableObjectConverter))] public class Proxy : ICloneable, IDisposable, nsoftware.core.IStringListSource{
   private nsoftware.core.ibp41h1 obj = null;
   
   public Proxy() {
@@ -135,16 +135,16 @@ namespace nsoftware.IBizPay{
     return new Proxy((nsoftware.core.ibp41h1)obj.Clone());
   }
     
-  string[] nsoftware.core.ibp41jx.a() {
-    if (obj is nsoftware.core.ibp41jx) {
-      return ((nsoftware.core.ibp41jx)obj).a();
+  string[] nsoftware.core.IStringListSource.a() {
+    if (obj is nsoftware.core.IStringListSource) {
+      return ((nsoftware.core.IStringListSource)obj).a();
     }
     else return new string[0];
   }
 
-  bool nsoftware.core.ibp41jx.b() {
-    if (obj is nsoftware.core.ibp41jx) {
-      return ((nsoftware.core.ibp41jx)obj).b();
+  bool nsoftware.core.IStringListSource.b() {
+    if (obj is nsoftware.core.IStringListSource) {
+      return ((nsoftware.core.IStringListSource)obj).b();
     }
     else return false;
   }

@@ -39,7 +39,7 @@ namespace nsoftware.IBizPay{
         }
         
         public IEnumerator<Proxy> GetEnumerator() {
-          return new ProxyEnumerator(m_List.GetEnumerator(), new nsoftware.core.ibp41al(Wrap));
+          return new ProxyEnumerator(m_List.GetEnumerator(), new nsoftware.core.ObjectHandler(Wrap));
         }
         
         public int Add(object value) {
@@ -130,7 +130,7 @@ namespace nsoftware.IBizPay{
         }
                 
         IEnumerator IEnumerable.GetEnumerator() {
-          return new nsoftware.core.MappingEnumerator(m_List.GetEnumerator(), new nsoftware.core.ibp41al(Wrap));
+          return new nsoftware.core.MappingEnumerator(m_List.GetEnumerator(), new nsoftware.core.ObjectHandler(Wrap));
         }
         
         public object Clone() {
@@ -143,10 +143,10 @@ namespace nsoftware.IBizPay{
         }
     }
     public class ProxyEnumerator : IEnumerator<Proxy> {
-       private nsoftware.core.ibp41al Wrap;
+       private nsoftware.core.ObjectHandler Wrap;
        private IEnumerator m_Enumerator = null;
        
-       internal ProxyEnumerator(IEnumerator enumerator, nsoftware.core.ibp41al wrap) { 
+       internal ProxyEnumerator(IEnumerator enumerator, nsoftware.core.ObjectHandler wrap) { 
            m_Enumerator = enumerator;
            Wrap = wrap;
        }

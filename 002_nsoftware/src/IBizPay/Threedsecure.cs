@@ -10,7 +10,7 @@ namespace nsoftware.IBizPay {
 	/// </summary>
 	[System.ComponentModel.DefaultEvent("OnSSLStatus")]
 	[System.ComponentModel.LicenseProviderAttribute(typeof(ThreedsecureExtraValues))]
-	public class Threedsecure: System.ComponentModel.Component, nsoftware.core.ibp41kj
+	public class Threedsecure: System.ComponentModel.Component, nsoftware.core.IRawDataEvents
 	{
 		internal nsoftware.core.ibp41j9 obj;
 		private string rtk;
@@ -196,7 +196,7 @@ namespace nsoftware.IBizPay {
 			set { ((nsoftware.core.ibp41d4)obj).e(value); }
 		}
 
-		void ibp41kj.a(string rangeStart, string rangeEnd, string rangeAction)
+		void IRawDataEvents.a(string rangeStart, string rangeEnd, string rangeAction)
 		{
 			if (OnCardRange != null)
 			{
@@ -229,7 +229,7 @@ namespace nsoftware.IBizPay {
 			}
 		}
 
-		void ibp41kj.a(byte[] dataPacket)
+		void IRawDataEvents.a(byte[] dataPacket)
 		{
 			if (OnDataPacketIn != null)
 			{
@@ -260,7 +260,7 @@ namespace nsoftware.IBizPay {
 			}
 		}
 
-		void ibp41kj.b(byte[] dataPacket)
+		void IRawDataEvents.b(byte[] dataPacket)
 		{
 			if (OnDataPacketOut != null)
 			{
@@ -317,7 +317,7 @@ namespace nsoftware.IBizPay {
 			}
 		}
 
-		void nsoftware.core.ibp41ci.ba(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept)
+		void nsoftware.core.ISecureEvents.ba(byte[] certEncoded, string certSubject, string certIssuer, string status, bool[] accept)
 		{
 			if (OnSSLServerAuthentication != null)
 			{
@@ -359,7 +359,7 @@ namespace nsoftware.IBizPay {
 			}
 		}
 
-		void nsoftware.core.ibp41ci.a9(string message)
+		void nsoftware.core.ISecureEvents.a9(string message)
 		{
 			if (OnSSLStatus != null)
 			{

@@ -6,10 +6,10 @@ namespace nsoftware.core
     // Enumerator that passes every item of an inner enumerator through a converter.
     internal class MappingEnumerator : IEnumerator {
         // Converts the items returned by the inner enumerator.
-        private ibp41al converter;
+        private ObjectHandler converter;
         // MoveNext and Reset are delegated to the inner enumerator.
         private IEnumerator inner = null;
-        internal MappingEnumerator( IEnumerator source, ibp41al itemConverter ) {
+        internal MappingEnumerator( IEnumerator source, ObjectHandler itemConverter ) {
             inner = source;
             converter = itemConverter;
         }

@@ -6,7 +6,7 @@ namespace nsoftware.core {
 	
 	using IBizPay;
 	
-	internal class TimedComponent : ibp41d4, ibp41hr {
+	internal class TimedComponent : ibp41d4, IStatusSink {
 		protected internal ibp41jq transport = null;
 		protected internal int timeout = 0;
 		protected internal long timeoutStart = 0;

@@ -37,12 +37,12 @@ class XmlParser : TimedComponent
 	private bool inScript = false;
 	private int position = 0;
 	private int tagStart = 0;
-	private ibp41d8 handler = null;
+	private IContentHandler handler = null;
 
 	public XmlParser(Object listener, Object owner) : base(owner)
 	{
-		if(listener is ibp41d8)
-			handler = (ibp41d8)listener;
+		if(listener is IContentHandler)
+			handler = (IContentHandler)listener;
 		aff = new ibp41a();
 		InitializeState();
 	}

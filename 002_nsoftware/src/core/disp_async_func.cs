@@ -4,15 +4,14 @@ using System.Runtime.CompilerServices;
 using System.Security.Cryptography;
 using System.Security.Cryptography.X509Certificates;
 using nsoftware.Sys.Internal.Public;
-using ISecureEvents = nsoftware.core.ibp41ci;
 
 namespace nsoftware.core
 {
 #pragma warning disable CS1591
 
-	delegate Object ibp41al(Object param);
+	delegate Object ObjectHandler(Object param);
 
-	interface ibp41b7 {
+	interface IDataReceiver {
 		int cp(byte[] buffer, int offset, int count);
 		void cq(byte[] buffer, int offset, int count, int flags, int position);
 		void cr(byte[] data);
@@ -22,7 +21,7 @@ namespace nsoftware.core
 		void cv();
 	}
 
-	interface ibp41bd {
+	interface IResultCallback {
 		void a(int code);
 		void a(int code, string text, byte[] data);
 	}
@@ -32,7 +31,7 @@ namespace nsoftware.core
 		ibp41fs cn(); // private value x
 	} // ICompositeValueSource
 
-	interface ibp41bf {
+	interface IItemStore {
 
 		ibp41km[] di(); // ListItems
 		RecordData c9(string name, byte[] data); // OpenItem
@@ -49,7 +48,7 @@ namespace nsoftware.core
 		void dk(IntPtr handle); // SetHandle
 	}
 
-	interface ibp41ch {
+	interface IClientEvents {
 		void a(int code, string text);
 		void a(string name, int code, string text);
 		void b(int code, string text);
@@ -63,12 +62,12 @@ namespace nsoftware.core
 		void a(int direction, long total, int percent, byte[] data);
 	}
 
-	interface ibp41ci {
+	interface ISecureEvents {
 		void a9(string text);
 		void ba(byte[] data, string subject, string issuer, string status, bool[] accept);
 	}
 
-	interface ibp41d8 {
+	interface IContentHandler {
 
 		void aa(byte[] data);
 		void af(string text);
@@ -84,7 +83,7 @@ namespace nsoftware.core
 		void aj(string name, string value);
 	}
 
-	interface ibp41e7 {
+	interface IMessageHandler {
 		void ad(int code, string text);
 	}
 
@@ -93,7 +92,7 @@ namespace nsoftware.core
 		ibp41fs bj(); // private exponent
 	} // IEntryValueSource
 
-	interface ibp41ei {
+	interface ISessionEvents {
 
 		void a(int code, string text);
 		void a(string name, int code, string text);
@@ -107,18 +106,18 @@ namespace nsoftware.core
 		void c(int code, string text);
 	}
 
-	interface ibp41ep : ibp41ci {
+	interface IMessageSecureEvents : ISecureEvents {
 		void a(int code, string text);
 	}
 
-	interface ibp41f5 {
+	interface ITransferEvents {
 		void b0(byte[] data, string first, string second, string third, int start, int end); // OnBlock
 		void b1(byte[] data, string first, string second, string third, bool flag); // OnItem
 		void b2(int code, string text); // OnMessage
 		void b3(string text); // OnText
 	}
 
-	interface ibp41hr {
+	interface IStatusSink {
 		void v(int code);
 	}
 
@@ -134,12 +133,12 @@ namespace nsoftware.core
 		byte[] c2(); // encoded key
 	}
 
-	interface ibp41go {
+	interface IRequestChannel {
 
 		void p(byte[] buffer, int offset, int count);
 		void q(byte[] buffer, int offset, int count, int flags);
 		Object j();
-		void o(ibp41b7 pfuncAddData);
+		void o(IDataReceiver pfuncAddData);
 		void g(string address);
 		void f(string option);
 		void h(bool enabled);
@@ -147,7 +146,7 @@ namespace nsoftware.core
 		void k(Object state);
 		void l(int timeout);
 		void m(ibp41gb httpCallback);
-		void n(ibp41ci sastCallback);
+		void n(ISecureEvents sastCallback);
 		void r();
 	}
 
@@ -160,7 +159,7 @@ namespace nsoftware.core
 		void du();
 	}
 
-	interface ibp41hq {
+	interface IBufferedSink {
 		void t(byte[] buffer, int offset, int count);
 		byte[] v();
 		long u();
@@ -171,7 +170,7 @@ namespace nsoftware.core
 		ibp41fs a(); // public exponent
 	} // IKeyedValueSource
 
-	interface ibp41j5 {
+	interface IDataEvents {
 		void a(int code, string text);
 		void a(string name, int code, string text);
 		void a(byte[] data, bool last);
@@ -190,16 +189,16 @@ namespace nsoftware.core
 		ibp41fs bi(); // CRT coefficient
 	} // IExtendedValueSource
 
-	interface ibp41jg {
+	interface IByteWriter {
 		void a(byte[] buffer, int offset, int count);
 	}
 
-	interface ibp41jx {
+	interface IStringListSource {
 		String[] a();
 		bool b();
 	}
 
-	interface ibp41k3 {
+	interface IConnectionSettings {
 		void bd(string name);
 		String cr();
 		void a0(int value);
@@ -220,7 +219,7 @@ namespace nsoftware.core
 		IValueGroup c1(); // domain parameters
 	} // IValueGroupSource
 
-	interface ibp41kj : ibp41ci {
+	interface IRawDataEvents : ISecureEvents {
 		void a(byte[] data);
 		void b(byte[] data);
 		void a(string first, string second, string third);

@@ -1,5 +1,5 @@
 using ibp41dp = nsoftware.core.GatewayConfigs;
-using ibp41bu = nsoftware.core.ibp41ep;
+using ibp41bu = nsoftware.core.IMessageSecureEvents;
 using System;
 using nsoftware.core.j2cs;
 

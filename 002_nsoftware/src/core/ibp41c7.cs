@@ -6,10 +6,10 @@ namespace nsoftware.core
     using System.Security.Cryptography;
     using nsoftware.core.j2cs;
 
-    internal class ibp41c7 : ibp41go
+    internal class ibp41c7 : IRequestChannel
     {
-        private ibp41b7 connection;
-        private ibp41ci listener;
+        private IDataReceiver connection;
+        private ISecureEvents listener;
         private bool isClient;
         private object sendLock;
         private object receiveLock;
@@ -118,7 +118,7 @@ namespace nsoftware.core
             return ((this.state != 10) && (this.state != 20));
         }
 
-        public void o(ibp41b7 value)
+        public void o(IDataReceiver value)
         {
             try
             {
@@ -210,7 +210,7 @@ namespace nsoftware.core
             }
         }
 
-        public void n(ibp41ci value)
+        public void n(ISecureEvents value)
         {
             this.listener = value;
         }
@@ -1957,7 +1957,7 @@ namespace nsoftware.core
             ibp41c7.DefaultByteLimit = 0x40000000;
         }
 
-        private class CertificateChainVerifier : ibp41f5
+        private class CertificateChainVerifier : ITransferEvents
         {
             private Hashtable roots;
             private Hashtable attributeOids;

@@ -27,11 +27,11 @@ namespace nsoftware.core {
 		private byte[] storeName = ibp41i.f("MY");
 		private string[] outputFormats = {""};
 		private StringWriter output = null;
-		private ibp41f5 listener = null;
+		private ITransferEvents listener = null;
 
 		internal ibp41d9(object owner, object parent) : base(parent) {
-			if (owner is ibp41f5) {
-				listener = (ibp41f5) owner;
+			if (owner is ITransferEvents) {
+				listener = (ITransferEvents) owner;
 			}
 			storeCallback = new nsoftware.Sys.Internal.Public.ibp41i.l(OnStoreFound);
 			Reset();
@@ -251,7 +251,7 @@ namespace nsoftware.core {
 				}
 			} else {
 				try {
-					ibp41bf store = CreateStore();
+					IItemStore store = CreateStore();
 					ibp41km[] certificates = store.di();
 					foreach (ibp41km cert in certificates) {
 						a(cert.r(), cert.w(), cert.i(), cert.o(), cert.u());
@@ -263,8 +263,8 @@ namespace nsoftware.core {
 			return output.ToString();
 		}
 
-		private ibp41bf CreateStore() {
-			ibp41bf store = null;
+		private IItemStore CreateStore() {
+			IItemStore store = null;
 			if (ibp41d4.q) {
 				store = new ibp41fc();
 			} else {

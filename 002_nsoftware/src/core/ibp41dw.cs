@@ -6,7 +6,7 @@ namespace nsoftware.core {
 	///  Messaging protocol layer which encapsulates byte streams.
 	/// </summary>
 	///
-	internal class ibp41dw : TimedComponent, ibp41go {
+	internal class ibp41dw : TimedComponent, IRequestChannel {
 		static ibp41dw() {
 			isWindowsXP = false;
 			alwaysCheckCloseNotify = false;
@@ -105,9 +105,9 @@ namespace nsoftware.core {
 			credentials = null, context = null;
 		ibp41km
 			certificateProvider = null;
-		ibp41b7
+		IDataReceiver
 			channel = null;
-		ibp41ci
+		ISecureEvents
 			events = null;
 
 		// The following are methods the base class must be fed.
@@ -137,10 +137,10 @@ namespace nsoftware.core {
 		}
 		public void m(ibp41gb value) {
 		}
-		public void n(ibp41ci handler) {
+		public void n(ISecureEvents handler) {
 			events = handler;
 		}
-		public void o(ibp41b7 consumer) {
+		public void o(IDataReceiver consumer) {
 			channel = consumer;
 			// Initialize read buffer
 			receiveBuffer = new byte[65536];

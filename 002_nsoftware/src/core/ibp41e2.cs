@@ -10,9 +10,9 @@ namespace nsoftware.core {
 	{
 	    public ibp41e2(System.Object owner, System.Object lockObject) : base(lockObject)
 	    {
-	        if (owner is ibp41bd)
+	        if (owner is IResultCallback)
 	        {
-	            listener = (ibp41bd) owner;
+	            listener = (IResultCallback) owner;
 	        }
 	        try
 	        {
@@ -60,7 +60,7 @@ namespace nsoftware.core {
 	    
 	    private ibp41p outputStream = null;
 	    
-	    private ibp41bd listener = null;
+	    private IResultCallback listener = null;
 	    
 	    private bool versionHeaderFound = false;
 	    

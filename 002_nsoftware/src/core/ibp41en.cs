@@ -1,5 +1,5 @@
 namespace nsoftware.core {
-  internal class ibp41en : ibp41hq {
+  internal class ibp41en : IBufferedSink {
     internal int b;
     internal int c;
     internal int a = 65521;

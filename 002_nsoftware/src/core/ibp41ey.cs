@@ -14,7 +14,7 @@ using System.Xml;
 
 namespace nsoftware.core {
 	internal class ibp41ey : ibp41cq {
-		private ibp41e7 events = null;
+		private IMessageHandler events = null;
 		private string inputFile = "";
 		private string inputString = "";
 		private string outputFile = "";
@@ -56,7 +56,7 @@ namespace nsoftware.core {
 			new string[] { "BatchCount", "BlockCount", "EntryCount", "EntryHash", "DebitTotal", "CreditTotal" } };
 
 		public ibp41ey(Object owner, Object context) : base(owner, context) {
-			if (owner is ibp41e7) events = (ibp41e7)owner;
+			if (owner is IMessageHandler) events = (IMessageHandler)owner;
 		}
 		public string n() {
 			return inputFile;

@@ -9,7 +9,7 @@ using nsoftware.Sys.Internal.Public;
 
 namespace nsoftware.core
 {
-	internal class ibp41gf : TimedComponent, ibp41k3, ibp41ci, ibp41ls, ibp41hr
+	internal class ibp41gf : TimedComponent, IConnectionSettings, ISecureEvents, ibp41ls, IStatusSink
 	{
 		protected internal int ar = 0;
 		private int state = 0;
@@ -59,9 +59,9 @@ namespace nsoftware.core
 		private bool useDefaultCredentials = false;
 		private bool reuseSslSession = false;
 		private bool acceptAnyServerCert = false;
-		private ibp41ci certificateHandler = null;
+		private ISecureEvents certificateHandler = null;
 		protected internal string kr = ibp41d4.hx;
-		private ibp41j5 eventSink = null;
+		private IDataEvents eventSink = null;
 		protected internal bool kt = false;
 
 		public ibp41gf(object owner, Socket socket, object context)
@@ -82,15 +82,15 @@ namespace nsoftware.core
 		}
 		public virtual void a(object owner)
 		{
-			if (owner is ibp41j5)
+			if (owner is IDataEvents)
 			{
-				eventSink = (ibp41j5)owner;
+				eventSink = (IDataEvents)owner;
 			}
-			if (owner is ibp41ci)
+			if (owner is ISecureEvents)
 			{
-				certificateHandler = (ibp41ci)owner;
+				certificateHandler = (ISecureEvents)owner;
 			}
-			kt = owner is ibp41ci;
+			kt = owner is ISecureEvents;
 		}
 
 		public override void c7(bool value)
@@ -1756,7 +1756,7 @@ namespace nsoftware.core
 		{
 			lock (x)
 			{
-				ibp41go negotiator = null;
+				IRequestChannel negotiator = null;
 				if (useManagedSsl)
 				{
 					negotiator = new ibp41c7(sslClientMode);

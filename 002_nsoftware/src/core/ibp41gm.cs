@@ -7,11 +7,11 @@ namespace nsoftware.core {
 		private int method = 0; //used to store method
 		private nsoftware.core.j2cs.ibp41d formVars = new nsoftware.core.j2cs.ibp41d();
 		private ibp41e2 multipart = null;
-		private ibp41ei events = null;
+		private ISessionEvents events = null;
 		
 		public ibp41gm(object owner, object lockObject) : base(owner, lockObject) {
-			if (owner is ibp41ei) {
-				events = (ibp41ei) owner;
+			if (owner is ISessionEvents) {
+				events = (ISessionEvents) owner;
 			}
 			
 			multipart = new ibp41e2(null, lockObject);

@@ -10,7 +10,7 @@ namespace nsoftware.core {
 
   internal class ibp41hj : ibp41br
   {
-    private ibp41ep owner;
+    private IMessageSecureEvents owner;
     private string invoiceNumber = "";
     private string merchantLogin = "";
     private string merchantPassword = "";
@@ -41,8 +41,8 @@ namespace nsoftware.core {
 
     public ibp41hj(object A_0, object A_1) : base(A_0, A_1) {
       kt = true;
-      if (A_0 is ibp41ep) {
-        owner = (ibp41ep) A_0;
+      if (A_0 is IMessageSecureEvents) {
+        owner = (IMessageSecureEvents) A_0;
       }
     }
 

@@ -119,7 +119,7 @@ namespace nsoftware.core
     private ByteBuffer responseHeaders = new ByteBuffer();
     private ByteBuffer transferredData = new ByteBuffer();
     protected internal ibp41h1 be = new ibp41h1();
-    private ibp41ch events = null;
+    private IClientEvents events = null;
     private int maxCookies = -1;
     private int maxHeaders = -1;
     protected internal j2cs.ibp41d bi = new j2cs.ibp41d();
@@ -132,9 +132,9 @@ namespace nsoftware.core
 
     public ibp41hu(object owner, object config) : base(owner, config)
     {
-      if (owner is ibp41ch)
+      if (owner is IClientEvents)
       {
-        events = (ibp41ch) owner;
+        events = (IClientEvents) owner;
       }
       urlEncoder = new ibp41i6(null, config);
       urlEncoder.f(3);

@@ -9,7 +9,7 @@ using nsoftware.core.j2cs;
 namespace nsoftware.core {
 internal class ibp41j9 : ibp41k5 {
   private ibp41iz xml;
-  internal ibp41kj ajo = null;
+  internal IRawDataEvents ajo = null;
   private ibp41fr acsUrl = new ibp41fr();
   private ibp41fr browserAccept = new ibp41fr();
   private ibp41fr browserDeviceCategory = new ibp41fr();
@@ -61,7 +61,7 @@ internal class ibp41j9 : ibp41k5 {
   internal bool aln = false;
 
   public ibp41j9(Object A_0, Object A_1) : base(A_0, A_1) {
-    if (A_0 is ibp41kj) ajo = (ibp41kj)A_0;
+    if (A_0 is IRawDataEvents) ajo = (IRawDataEvents)A_0;
     try {
       bb();
     }

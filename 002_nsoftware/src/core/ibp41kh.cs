@@ -10,7 +10,7 @@ namespace nsoftware.core {
 
 	using j2cs;
 
-	internal class ibp41kh: ibp41d4,ibp41b7 
+	internal class ibp41kh: ibp41d4,IDataReceiver 
 	{
         #region Constants
         private const byte CR = 13;
@@ -60,7 +60,7 @@ namespace nsoftware.core {
 		int connectionState = 0;
         internal bool pendingMainReceive = false;
         bool unhookPending = false;
-        ibp41go hook = null;
+        IRequestChannel hook = null;
         byte[] hookBuffer = null;
         AsyncCallback receiveHandler = null;
         WaitCallback connectHandler = null;
@@ -89,7 +89,7 @@ namespace nsoftware.core {
 			return this.socket;
 		}
 
-        internal ibp41go getCallback()
+        internal IRequestChannel getCallback()
         {
 			return this.hook;
 		}
@@ -820,7 +820,7 @@ namespace nsoftware.core {
             return free;
         }
 
-        internal void Hook(ibp41go target)
+        internal void Hook(IRequestChannel target)
         {
             socket.Blocking = true;
             hookBuffer = new byte[20480];
@@ -1290,7 +1290,7 @@ namespace nsoftware.core {
         internal void a(int size) { AssignRecvBufferSize(size); }
         internal void a(bool value) { AssignAutoflush(value); }
         internal void a(byte[] dataIn) { Write(dataIn); }
-        internal void a(ibp41go target) { Hook(target); }
+        internal void a(IRequestChannel target) { Hook(target); }
         internal void b(string host) { AssignRemoteHost(host); }
         internal void b(int length) { AssignMaxLineLength(length); }
         internal void b(bool value) { AssignLineMode(value); }
@@ -1315,7 +1315,7 @@ namespace nsoftware.core {
         internal bool p() { return isBlocking(); }
         internal bool q() { return IsConnected(); }
         internal bool r() { return GetIpv6Set(); }
-        internal ibp41go t() { return getCallback(); }
+        internal IRequestChannel t() { return getCallback(); }
 
         private class WorkObject
         {

@@ -9,10 +9,10 @@ namespace nsoftware.core
     /// <summary>
     /// Represents a security certificate.
     /// </summary>
-    internal class ibp41km:ibp41d4, ICloneable, ibp41jx
+    internal class ibp41km:ibp41d4, ICloneable, IStringListSource
     {
-	string[] ibp41jx.a() { string[] ak = new string[4]; ak[0] = "StoreType"; ak[1] = "Store"; ak[2] = "StorePassword"; ak[3] = "Subject"; return ak;}
-	bool ibp41jx.b() { return true; }
+	string[] IStringListSource.a() { string[] ak = new string[4]; ak[0] = "StoreType"; ak[1] = "Store"; ak[2] = "StorePassword"; ak[3] = "Subject"; return ak;}
+	bool IStringListSource.b() { return true; }
 	private byte[] encoded = ibp41d4.b;
 	private byte[] store = ibp41i.f("MY");
 	private String keyPassword = ibp41d4.hx;
@@ -23,7 +23,7 @@ namespace nsoftware.core
 		
 	private RecordData certInfo = null;
 	private nsoftware.core.j2cs.ibp41d extensions = null;
-	private ibp41bf provider = null;
+	private IItemStore provider = null;
 
 	private bool isNew = false;
 
@@ -802,7 +802,7 @@ namespace nsoftware.core
 			throw new Exception("RC4 is not supported unless UseCryptoAPI is true.");
 		}
 	}
-	internal class ibp41fc:ibp41g0, ibp41bf
+	internal class ibp41fc:ibp41g0, IItemStore
 {
 	protected IntPtr vy = IntPtr.Zero;
 	private bool isPfxStore = false;

@@ -10,7 +10,7 @@ using ibp41ef = nsoftware.core.SshDsaPublicKeyReader;
 using System;
 namespace nsoftware.core
 {
-	internal class ibp41kq : ibp41d4, ibp41bf
+	internal class ibp41kq : ibp41d4, IItemStore
 	{
 		private ibp41hv storeKey = null;
 		private string keyName = ibp41d4.hx;

@@ -15,9 +15,9 @@ internal class ibp41lp : IStreamControl
 	internal byte[] f = new byte[1000];
 	internal int g = 0;
 	private ibp41p target;
-	private ibp41jg mirror;
+	private IByteWriter mirror;
 	private bool forwardClose = false;
-	public ibp41lp(ibp41p output, ibp41jg copy)
+	public ibp41lp(ibp41p output, IByteWriter copy)
 	{
 		this.target = output;
 		this.mirror = copy;
