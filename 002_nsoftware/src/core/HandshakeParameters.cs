@@ -142,9 +142,9 @@ internal class HandshakeParameters
     else return IsClient ? TlsUtil.ServerFinishedLabel : TlsUtil.ClientFinishedLabel;
   }
   
-  public ibp41gd CreateSessionInfo()
+  public SessionEntry CreateSessionInfo()
   {
-    return new ibp41gd(ClientRandom, ServerRandom);
+    return new SessionEntry(ClientRandom, ServerRandom);
   }
   
   public void CopyFrom(HandshakeParameters other)
@@ -572,7 +572,7 @@ certificate.b();
   public bool e() { return IsSsl3(); }
   public bool f() { return IsTls(); }
   public bool h() { return IsTls12(); }
-  public ibp41gd i() { return CreateSessionInfo(); }
+  public SessionEntry i() { return CreateSessionInfo(); }
   public bool j() { return UsesTemporaryRsaKey(); }
 }
 }

@@ -145,7 +145,7 @@ namespace nsoftware.core
 		void i(ibp41km item);
 		void k(Object state);
 		void l(int timeout);
-		void m(ibp41gb httpCallback);
+		void m(SessionCache httpCallback);
 		void n(ISecureEvents sastCallback);
 		void r();
 	}

@@ -21,9 +21,9 @@ namespace nsoftware.core
         private RandomNumberGenerator random;
         private bool authenticateClients;
         private ibp41km certificate;
-        private ibp41gd session;
+        private SessionEntry session;
         private bool resumed;
-        private ibp41gb sessionCache;
+        private SessionCache sessionCache;
         private int protocols;
         private string serverName;
         private Packet outputBuffer;
@@ -73,13 +73,13 @@ namespace nsoftware.core
 
         public void k(object value)
         {
-            if ((value is ibp41gd))
+            if ((value is SessionEntry))
             {
-                this.session = (ibp41gd) value;
+                this.session = (SessionEntry) value;
             }
         }
 
-        public void m(ibp41gb value)
+        public void m(SessionCache value)
         {
             this.sessionCache = value;
         }
@@ -787,7 +787,7 @@ namespace nsoftware.core
             this.pendingContext.aaq = version;
             this.pendingContext.aau = record.e(0x20);
             byte[] sessionId = record.e((int) record.b());
-            ibp41gd cached = this.FindSession(sessionId);
+            SessionEntry cached = this.FindSession(sessionId);
             if (cached == null)
             {
                 sessionId = this.CreateRandom();
@@ -883,7 +883,7 @@ namespace nsoftware.core
             this.SendServerReply(null);
         }
 
-        private void SendServerReply(ibp41gd cached)
+        private void SendServerReply(SessionEntry cached)
         {
             this.SendServerHello(this.pendingContext);
             this.state = 8;
@@ -1879,7 +1879,7 @@ namespace nsoftware.core
             }
         }
 
-        private void StoreSession(ibp41gd value)
+        private void StoreSession(SessionEntry value)
         {
             if (this.sessionCache != null)
             {
@@ -1887,7 +1887,7 @@ namespace nsoftware.core
             }
         }
 
-        private ibp41gd FindSession(byte[] sessionId)
+        private SessionEntry FindSession(byte[] sessionId)
         {
             if (this.sessionCache != null)
             {

@@ -135,7 +135,7 @@ namespace nsoftware.core {
 		public void l(int kind) {
 			credentialKind = kind;
 		}
-		public void m(ibp41gb value) {
+		public void m(SessionCache value) {
 		}
 		public void n(ISecureEvents handler) {
 			events = handler;

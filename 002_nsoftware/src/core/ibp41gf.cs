@@ -52,7 +52,7 @@ namespace nsoftware.core
 		private Sys.Internal.Public.ibp41a sessionHandle = null;
 		private bool useManagedSsl = false;
 		private object sslSessionData = null;
-		private ibp41gb sslOptions = null;
+		private SessionCache sslOptions = null;
 		private int sslStartMode = 3;
 		protected internal int kl = 3;
 		private bool sslClientMode = true;

@@ -3,14 +3,14 @@ using System.Collections;
 using nsoftware.Sys.Internal.Public;
 
 namespace nsoftware.core {
-    class ibp41gd {
+    class SessionEntry {
 
         private byte[] sessionId;
         private byte[] key;
         private long createdAt;
         private String owner;
 
-        public ibp41gd(byte[] sessionId, byte[] key) {
+        public SessionEntry(byte[] sessionId, byte[] key) {
             this.sessionId = sessionId;
             this.key = key;
             createdAt = nsoftware.core.j2cs.ibp41o.a();
@@ -51,7 +51,7 @@ namespace nsoftware.core {
         }
 
 
-        public bool IsOlderThan(ibp41gd other) {
+        public bool IsOlderThan(SessionEntry other) {
             if (other == null) {
                 return true;
             }
@@ -86,7 +86,7 @@ namespace nsoftware.core {
     }
 
 
-    class ibp41gb {
+    class SessionCache {
 
         private Hashtable sessions = new Hashtable(); // map from session id to session entry
 
@@ -94,7 +94,7 @@ namespace nsoftware.core {
         int maxSize;
 
         
-        public void Add(ibp41gd entry) {
+        public void Add(SessionEntry entry) {
             lock (lockObject) {
                 SystemHelper.a(sessions, entry.GetCacheKey(), entry);
                 if (SystemHelper.a(sessions) > maxSize)
@@ -105,10 +105,10 @@ namespace nsoftware.core {
 
 
         // This gets the session corresponding to the session Id. If the session is not found or is expired, return null. 
-        public ibp41gd Get(byte[] sessionId) {
+        public SessionEntry Get(byte[] sessionId) {
             lock (lockObject) {
-                String key = ibp41gd.ToCacheKey(sessionId);
-                ibp41gd entry = (ibp41gd)SystemHelper.a(sessions, key);
+                String key = SessionEntry.ToCacheKey(sessionId);
+                SessionEntry entry = (SessionEntry)SystemHelper.a(sessions, key);
                 if (entry != null) {
                     if (!entry.IsValid()) {
                         SystemHelper.a(sessions, key, null);
@@ -120,17 +120,17 @@ namespace nsoftware.core {
         }
 
         // Names the TLS engine uses.
-        public void a(ibp41gd entry) { Add(entry); }
-        public ibp41gd a(byte[] sessionId) { return Get(sessionId); }
+        public void a(SessionEntry entry) { Add(entry); }
+        public SessionEntry a(byte[] sessionId) { return Get(sessionId); }
 
         private void Purge() {
             nsoftware.core.j2cs.ibp41d expired = new nsoftware.core.j2cs.ibp41d();
-            ibp41gd oldest = null; // cache entry to be removed (the oldest one)
+            SessionEntry oldest = null; // cache entry to be removed (the oldest one)
 
             IEnumerator keys = SystemHelper.b(sessions);
             while (keys.MoveNext()) {
                 String key = (String)keys.Current;
-                ibp41gd entry = (ibp41gd)SystemHelper.a(sessions, key);
+                SessionEntry entry = (SessionEntry)SystemHelper.a(sessions, key);
                 if (!entry.IsValid()) {
                     expired.Add(key);
                 }
