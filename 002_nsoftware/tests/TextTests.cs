@@ -9,8 +9,8 @@ namespace nsoftware.Tests
 		[Test]
 		public void ConfigValueWithOnlyAnOpeningQuoteTakesTheRest()
 		{
-			Assert.AreEqual("abc", new ibp41w("Name=\"abc").GetValue());
-			Assert.AreEqual("abc", new ibp41w("Name=\"abc\"").GetValue());
+			Assert.AreEqual("abc", new ConfigSetting("Name=\"abc").GetValue());
+			Assert.AreEqual("abc", new ConfigSetting("Name=\"abc\"").GetValue());
 		}
 
 		// Non-ASCII header text goes out as an encoded word; a charset that cannot encode it fails
@@ -29,9 +29,9 @@ namespace nsoftware.Tests
 		public void LittleEndianValueFillsTheWholeRange()
 		{
 			byte[] buffer = new byte[4];
-			ibp41i.WriteLongLittleEndian(0x04030201L, buffer, 0, 4);
+			TextUtil.WriteLongLittleEndian(0x04030201L, buffer, 0, 4);
 			Assert.AreEqual(new byte[] { 1, 2, 3, 4 }, buffer);
-			Assert.AreEqual(0x04030201L, ibp41i.ReadLongLittleEndian(buffer, 0, 4));
+			Assert.AreEqual(0x04030201L, TextUtil.ReadLongLittleEndian(buffer, 0, 4));
 		}
 	}
 }

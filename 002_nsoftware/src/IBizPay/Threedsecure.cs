@@ -1063,7 +1063,7 @@ namespace nsoftware.IBizPay {
 		public void SetRootCertificate(byte[] value, int offset, int length)
 		{
 			try {
-				obj.a(ibp41i.h(value, offset, length));
+				obj.a(TextUtil.h(value, offset, length));
 			}
 			catch (LibraryException e) {
 				throw new IBizPayThreedsecureException(e);

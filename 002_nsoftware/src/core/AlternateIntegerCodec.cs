@@ -2,10 +2,10 @@ namespace nsoftware.core
 {
     internal class AlternateIntegerCodec : IntegerCodec {
         public override void Encode(long value, byte[] buffer, int offset, int count) {
-            ibp41i.a(value, buffer, offset, count);
+            TextUtil.a(value, buffer, offset, count);
         }
         public override long Decode(byte[] buffer, int offset, int count) {
-            return ibp41i.a(buffer, offset, count);
+            return TextUtil.a(buffer, offset, count);
         }
     }
 }

@@ -1,7 +1,7 @@
 namespace nsoftware.core {
-	internal class BoundaryStream : nsoftware.core.j2cs.ibp41p {
+	internal class BoundaryStream : nsoftware.core.j2cs.StreamConnection {
 		
-		private nsoftware.core.j2cs.ibp41p source;
+		private nsoftware.core.j2cs.StreamConnection source;
 		private byte[] boundary;
 		private bool moreData = true;
 		private int bufferSize = 20000;
@@ -15,7 +15,7 @@ namespace nsoftware.core {
 		internal System.IO.IOException k = null;
 		private bool boundaryReached = false;
 		
-		internal BoundaryStream(nsoftware.core.j2cs.ibp41p stream, byte[] separator) {
+		internal BoundaryStream(nsoftware.core.j2cs.StreamConnection stream, byte[] separator) {
 			source = stream;
 			boundary = separator;
 		}

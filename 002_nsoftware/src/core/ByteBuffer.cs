@@ -26,7 +26,7 @@ namespace nsoftware.core {
 				buffer = new byte[fixedSize];
 		}
 		internal ByteBuffer Set(byte[] data, int offset, int count) {
-			buffer = ibp41i.h(data, offset, count);
+			buffer = TextUtil.h(data, offset, count);
 			length = count;
 			return this;
 		}
@@ -43,7 +43,7 @@ namespace nsoftware.core {
 			return (length == 0) ? this.Set(data, start, end - start) : this.Append(data, start, end);
 		}
 		internal ByteBuffer Append(String text) {
-			return Append(ibp41i.a(text, encoding));
+			return Append(TextUtil.a(text, encoding));
 		}
 		internal ByteBuffer Append(byte[] data) {
 			return this.Append(data, 0, data.Length);
@@ -59,7 +59,7 @@ namespace nsoftware.core {
 			return this;
 		}
 		internal ByteBuffer AppendNumber(int value) {
-			return Append(ibp41i.c(value));
+			return Append(TextUtil.c(value));
 		}
 		internal ByteBuffer AppendByte(byte value) {
 			this.EnsureCapacity(1);
@@ -194,10 +194,10 @@ namespace nsoftware.core {
 			return true;
 		}
 		public String d() {
-			return ibp41i.d(buffer, 0, length);
+			return TextUtil.d(buffer, 0, length);
 		}
 		public String a() {
-			return ibp41i.a(buffer, 0, length, encoding);
+			return TextUtil.a(buffer, 0, length, encoding);
 		}
 
 		// Names the callers use.

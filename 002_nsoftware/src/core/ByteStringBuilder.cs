@@ -13,13 +13,13 @@ namespace nsoftware.core
 
 		public int Append(string value)
 		{
-			if (value != null) buffer.e(ibp41i.e(value));
+			if (value != null) buffer.e(TextUtil.e(value));
 			return 0;
 		}
 
 		public int AppendPrefix(string value, int length)
 		{
-            if (length > 0) buffer.e(ibp41i.e(ibp41i.a(value, 0, length)));
+            if (length > 0) buffer.e(TextUtil.e(TextUtil.a(value, 0, length)));
 			return 0;
 		}
 
@@ -31,21 +31,21 @@ namespace nsoftware.core
 
 		public int Append(int value)
 		{
-			buffer.e(ibp41i.e("" + value));
+			buffer.e(TextUtil.e("" + value));
 			return 0;
 		}
 
 		public int Set(string value)
 		{
 			if (value == null) value = "";
-			buffer.a(ibp41i.e(value));
+			buffer.a(TextUtil.e(value));
 			return 0;
 		}
 
 		public int SetPrefix(string value, int length)
 		{
 			if (value == null) value = "";
-			if (length >= 0) buffer.a(ibp41i.e(ibp41i.a(value, 0, length)));
+			if (length >= 0) buffer.a(TextUtil.e(TextUtil.a(value, 0, length)));
 			return 0;
 		}
 
@@ -76,7 +76,7 @@ namespace nsoftware.core
 
 		public string GetString()
 		{
-			return ibp41i.b(buffer.f());
+			return TextUtil.b(buffer.f());
 		}
 
 		public byte[] GetBytes()
@@ -120,25 +120,25 @@ namespace nsoftware.core
 
 		public int Reencode()
 		{
-			buffer.a(ibp41i.g(buffer.f()));
+			buffer.a(TextUtil.g(buffer.f()));
 			return 0;
 		}
 
 		public int AppendConverted(string value, int length)
 		{
-			buffer.e(ibp41i.f(ibp41i.e(value), 0, length));
+			buffer.e(TextUtil.f(TextUtil.e(value), 0, length));
 			return 0;
 		}
 
 		public int AppendConverted(byte[] value, int length)
 		{
-			buffer.e(ibp41i.f(value, 0, length));
+			buffer.e(TextUtil.f(value, 0, length));
 			return 0;
 		}
 
 		public int AppendFormatted(string value)
 		{
-			buffer.e(ibp41i.e(ibp41i.a(3, value, true)));
+			buffer.e(TextUtil.e(TextUtil.a(3, value, true)));
 			return 0;
 		}
 

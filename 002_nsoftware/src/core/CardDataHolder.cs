@@ -51,7 +51,7 @@ internal class CardDataHolder : TimedComponent {
 	public void a(string value) { card.SetTrackData(value); }
 	public int i() { return card.GetTrackType(); }
 
-	protected internal override string cw(ibp41w field) {
+	protected internal override string cw(ConfigSetting field) {
 		if (field.a("NameOnCard")) {
 			if (field.a()) return card.d();
 		}

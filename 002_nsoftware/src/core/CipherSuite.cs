@@ -254,7 +254,7 @@ keyBits, bool register)
     ibp41d suites = suiteList;
     if (list.IndexOf("*") == -1)
     {
-      string[] names = ibp41i.a(list, ";", true);
+      string[] names = TextUtil.a(list, ";", true);
       suites = new ibp41d();
       for (int i = 0; i < names.Length; i++)
       {

@@ -23,7 +23,7 @@ namespace nsoftware.core
         public static byte[] CRLFBytes = new byte[] { 13, 10 };
         public static byte[] DoubleCRLFBytes = new byte[] { 13, 10, 13, 10 };
         public static string LineBreak = CRLF;
-        public static byte[] LineBreakBytes = ibp41i.f(LineBreak);
+        public static byte[] LineBreakBytes = TextUtil.f(LineBreak);
         public static string PathSeparator = "\\";
 
         // Security API settings...
@@ -141,7 +141,7 @@ namespace nsoftware.core
                 }
             }
         }
-        protected internal virtual string cw(ibp41w setting)
+        protected internal virtual string cw(ConfigSetting setting)
         {
             if (setting.NameIs("UsePlatformSecurityAPI")) {
                 if (!setting.IsQuery()) {
@@ -176,7 +176,7 @@ namespace nsoftware.core
         }
         public string Config(string setting)
         {
-            return cw(new ibp41w(setting));
+            return cw(new ConfigSetting(setting));
         }
 
         public void ReportError(LibraryException error) {
@@ -198,7 +198,7 @@ namespace nsoftware.core
         }
         public virtual int ComparePrefix(string first, string second, int count) {
             if (first.Length < count || second.Length < count) return 1;
-            return ibp41i.a(first, 0, count).Equals(ibp41i.a(second, 0, count)) ? 0 : 1;
+            return TextUtil.a(first, 0, count).Equals(TextUtil.a(second, 0, count)) ? 0 : 1;
         }
         public int ParseInt(string text)
         {

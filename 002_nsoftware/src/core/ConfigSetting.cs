@@ -3,12 +3,12 @@ using System;
 namespace nsoftware.core
 {
     // Configuration setting of the form name=value; without a value it is a query.
-    internal class ibp41w {
+    internal class ConfigSetting {
         private string name;
         private string value;
         private bool isQuery;
         private int index = -1;
-        public ibp41w(string text) {
+        public ConfigSetting(string text) {
             int separator, start, end, close;
             if (text == null || text.Length == 0) return;
             separator = text.IndexOf("=");
@@ -16,14 +16,14 @@ namespace nsoftware.core
             if (isQuery) {
                 name = text.Trim();
             } else {
-                name = ibp41i.a(text, 0, separator).Trim();
-                value = separator < text.Length - 1 ? ibp41i.a(text, separator + 1).Trim() : "";
+                name = TextUtil.a(text, 0, separator).Trim();
+                value = separator < text.Length - 1 ? TextUtil.a(text, separator + 1).Trim() : "";
                 start = value.IndexOf("\"") + 1;
                 end = value.LastIndexOf("\"");
                 if (start > 0 && end < start) end = value.Length;
                 if (start < 0) start = 0;
                 if (end < 0) end = value.Length;
-                value = ibp41i.a(value, start, end);
+                value = TextUtil.a(value, start, end);
             }
 
             // Search for an indexer.
@@ -31,8 +31,8 @@ namespace nsoftware.core
             if (separator != -1) {
                 close = name.IndexOf("]", separator);
                 if (close < 0) close = name.Length;
-                if (close != separator) index = int.Parse(ibp41i.a(name, separator + 1, close));
-                name = ibp41i.a(name, 0, separator) + (close == name.Length ? "" : ibp41i.a(name, close + 1));
+                if (close != separator) index = int.Parse(TextUtil.a(name, separator + 1, close));
+                name = TextUtil.a(name, 0, separator) + (close == name.Length ? "" : TextUtil.a(name, close + 1));
             }
         }
         internal bool IsQuery() {
@@ -40,7 +40,7 @@ namespace nsoftware.core
         }
 
         internal bool NameIs(string candidate) {
-            return ibp41i.b(name, candidate);
+            return TextUtil.b(name, candidate);
         }
 
         internal string GetName() {
@@ -56,10 +56,10 @@ namespace nsoftware.core
         }
 
         internal bool GetBoolValue() {
-            if (value.Equals("1") || ibp41i.b(value, "yes") || ibp41i.b(value, "true")) {
+            if (value.Equals("1") || TextUtil.b(value, "yes") || TextUtil.b(value, "true")) {
                 return true;
             }
-            else if (value.Equals("0") || ibp41i.b(value, "no") || ibp41i.b(value, "false")) {
+            else if (value.Equals("0") || TextUtil.b(value, "no") || TextUtil.b(value, "false")) {
                 return false;
             }
             else {
@@ -70,7 +70,7 @@ namespace nsoftware.core
             string text = value.Trim();
             try {
                 return text.StartsWith("0x") || text.StartsWith("0X") ?
-                    (int)ibp41i.c(ibp41i.a(text, 2)) : int.Parse(text);
+                    (int)TextUtil.c(TextUtil.a(text, 2)) : int.Parse(text);
             } catch (Exception) {
                 throw new LibraryException(202, "Error parsing integer value \"" + name + "\": [" + text + "]");
             }
@@ -78,7 +78,7 @@ namespace nsoftware.core
         internal long GetLongValue() {
             try {
                 return value.StartsWith("0x") || value.StartsWith("0X") ?
-                    ibp41i.b(ibp41i.a(value, 2)) : long.Parse(value);
+                    TextUtil.b(TextUtil.a(value, 2)) : long.Parse(value);
             } catch (Exception) {
                 throw new LibraryException(202, "Error parsing long value \"" + name + "\": [" + value + "]");
             }

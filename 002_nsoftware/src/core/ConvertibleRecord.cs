@@ -116,7 +116,7 @@ namespace nsoftware.core
 
     private string Convert(string value)
     {
-      return ibp41i.b(3, value);
+      return TextUtil.b(3, value);
     }
   }
 }

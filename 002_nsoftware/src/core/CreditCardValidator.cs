@@ -242,18 +242,18 @@ namespace nsoftware.core {
 				case '%':
 				case 'B': {
 					if (trackData.IndexOf(';') != -1)
-						trackData = ibp41i.a(trackData, 0, trackData.IndexOf(';'));
+						trackData = TextUtil.a(trackData, 0, trackData.IndexOf(';'));
 
 					try {
 						start = trackData[1] == 'B' ? 2 : 1;
 						end = trackData.IndexOf('^');
-						cardNumber = ibp41i.a(trackData, start, end);
+						cardNumber = TextUtil.a(trackData, start, end);
 						start = end + 1;
 						end = trackData.IndexOf('^', start);
-						cardholderName = ibp41i.a(trackData, start, end).Trim();
+						cardholderName = TextUtil.a(trackData, start, end).Trim();
 						start = end + 1;
-						SetExpYear(int.Parse(ibp41i.a(trackData, start, start + 2)));
-						SetExpMonth(int.Parse(ibp41i.a(trackData, start + 2, start + 4)));
+						SetExpYear(int.Parse(TextUtil.a(trackData, start, start + 2)));
+						SetExpMonth(int.Parse(TextUtil.a(trackData, start + 2, start + 4)));
 						trackType = 1;
 					} catch (LibraryException) {
 						throw;
@@ -277,10 +277,10 @@ namespace nsoftware.core {
 					try {
 						start = trackData[0] == ';' ? 1 : 0;
 						end = trackData.IndexOf('=');
-						cardNumber = ibp41i.a(trackData, start, end);
+						cardNumber = TextUtil.a(trackData, start, end);
 						start = end + 1;
-						SetExpYear(int.Parse(ibp41i.a(trackData, start, start + 2)));
-						SetExpMonth(int.Parse(ibp41i.a(trackData, start + 2, start + 4)));
+						SetExpYear(int.Parse(TextUtil.a(trackData, start, start + 2)));
+						SetExpMonth(int.Parse(TextUtil.a(trackData, start + 2, start + 4)));
 						trackType = 2;
 					} catch (LibraryException) {
 						throw;

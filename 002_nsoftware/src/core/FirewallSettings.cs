@@ -82,12 +82,12 @@ namespace nsoftware.core {
 			} else {
 				ibp41i6 t = new ibp41i6(null, new Object());
 				t.mi = 1;
-				t.a(ibp41i.f(user + ":" + password));
+				t.a(TextUtil.f(user + ":" + password));
 				try {
 					t.e(2);
 				} catch (LibraryException) {
 				}
-				authorization = ibp41i.a(t.m());
+				authorization = TextUtil.a(t.m());
 			}
 		}
 		public void a(bool value) {

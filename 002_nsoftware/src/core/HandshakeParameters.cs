@@ -207,7 +207,7 @@ internal class HandshakeParameters
     byte[] labelAndSeed = seed;
     if (label.Length > 0)
     {
-      labelAndSeed = TlsUtil.Concat(ibp41i.e(label), seed);
+      labelAndSeed = TlsUtil.Concat(TextUtil.e(label), seed);
     }
     if (IsSsl3())
     {

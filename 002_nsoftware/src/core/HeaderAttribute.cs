@@ -88,7 +88,7 @@ internal class HeaderAttribute
             if (attribute.GetName().EndsWith("*0*"))
             {
                 name = attribute.GetName();
-                name = ibp41i.Substring(name, 0, name.Length - 3);
+                name = TextUtil.Substring(name, 0, name.Length - 3);
                 value = attribute.GetValue();
                 int segment = 1;
                 for (int j = 0; j < ret.Count; j++) {
@@ -105,9 +105,9 @@ internal class HeaderAttribute
                 int pos = value.IndexOf('\'', 0);
                 int pos2 = value.IndexOf('\'', pos + 1);
                 
-                String charset = ibp41i.Substring(value, 0, pos);
-                String lang = ibp41i.Substring(value, pos + 1, pos2);
-                byte[] bytes = ibp41i.encode(ibp41i.Substring(value, pos2 + 1));
+                String charset = TextUtil.Substring(value, 0, pos);
+                String lang = TextUtil.Substring(value, pos + 1, pos2);
+                byte[] bytes = TextUtil.encode(TextUtil.Substring(value, pos2 + 1));
                 
                 ByteBuffer parser = new ByteBuffer();
                 parser.setSourceCharset(charset);
@@ -186,7 +186,7 @@ internal class HeaderAttribute
 
     public bool nameEquals(String n)
     {
-        return ibp41i.equals(n, name);
+        return TextUtil.equals(n, name);
     }
 
     public override String ToString()

@@ -1,7 +1,6 @@
 using System;
 using System.Text;
 using nsoftware.core.j2cs;
-using TextUtil = nsoftware.core.ibp41i;
 
 namespace nsoftware.core {
     class HeaderEncoder : TextUtil {

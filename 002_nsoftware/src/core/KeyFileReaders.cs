@@ -73,7 +73,7 @@ namespace nsoftware.core
 				parameters = algorithm.c();
 			byte[] key = isPrivate ? reader.c() : reader.aa();
 			if (!isPrivate)
-				key = ibp41i.h(key, 1, key.Length - 1);
+				key = TextUtil.h(key, 1, key.Length - 1);
 			reader = new ibp41de(key);
 			if (reader.d() == 0x30)
 				reader.q();

@@ -52,7 +52,7 @@ namespace nsoftware.core
             length = source.Length;
         }
         public void SetData(byte[] source, int offset, int count) {
-            SetData(ibp41i.h(source, offset, count));
+            SetData(TextUtil.h(source, offset, count));
         }
         // Returns the byte at the given index.
         public byte GetByte(int index) {
@@ -75,7 +75,7 @@ namespace nsoftware.core
             codec.Encode(value, data, index, 3);
         }
         public byte[] GetBytes(int offset, int count) {
-            return ibp41i.h(data, offset, count);
+            return TextUtil.h(data, offset, count);
         }
         public virtual int GetLength() {
             return length;
@@ -89,7 +89,7 @@ namespace nsoftware.core
             if (length == data.Length) {
                 return data;
             } else {
-                return ibp41i.h(data, 0, length);
+                return TextUtil.h(data, 0, length);
             }
         }
 
@@ -98,7 +98,7 @@ namespace nsoftware.core
         }
 
         public byte[] GetBytesFrom(int offset) {
-            return ibp41i.h(data, offset, length - offset);
+            return TextUtil.h(data, offset, length - offset);
         }
 
         // Ensures that the packet's data array can hold the specified number
@@ -129,7 +129,7 @@ namespace nsoftware.core
         // When the string holds no zero byte, a terminating zero is written
         // after it.
         public void WriteString(string value) {
-            byte[] bytes = ibp41i.f(value);
+            byte[] bytes = TextUtil.f(value);
             int count = 0;
             while (count < bytes.Length && bytes[count] != 0) {
                 count++;
@@ -236,7 +236,7 @@ namespace nsoftware.core
                 string message = "Could not find null terminator for string.";
                 throw new LibraryException(0, message);
             }
-            string result = ibp41i.d(data, position, end - position);
+            string result = TextUtil.d(data, position, end - position);
             position = end + 1;
             return result;
         }
@@ -269,7 +269,7 @@ namespace nsoftware.core
 
         // Reads a length-prefixed string from packet data.
         public string ReadString() {
-            return ibp41i.b(ReadLengthPrefixedBytes());
+            return TextUtil.b(ReadLengthPrefixedBytes());
         }
         // gets data from leading length indicator bytes
         public virtual byte[] ReadLengthPrefixedBytes() {

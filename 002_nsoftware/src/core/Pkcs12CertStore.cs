@@ -23,7 +23,7 @@ namespace nsoftware.core
 			password = storePassword;
 			if(storeType == 2)
 			{
-				j2cs.ibp41f file = new j2cs.ibp41f(ibp41i.b(store));
+				j2cs.ibp41f file = new j2cs.ibp41f(TextUtil.b(store));
 				if(!file.b())
 				{
 					throw new LibraryException(303, "Could not open file (" + file.f() + ").");
@@ -141,12 +141,12 @@ namespace nsoftware.core
 
 					if (oid.Equals(Oids.LocalKeyId) == true && value.ug == 4)
 					{
-						return "" + ibp41i.e(bytes, 0, bytes.Length);
+						return "" + TextUtil.e(bytes, 0, bytes.Length);
 					}
 
 					if (oid.Equals(Oids.FriendlyName) == true && value.ug == 30)
 					{
-						return ibp41i.a(value.uh, "UTF-16BE");
+						return TextUtil.a(value.uh, "UTF-16BE");
 					}
 				}
 			}
@@ -170,7 +170,7 @@ namespace nsoftware.core
 					found = entry;
 				}
 
-				if (ibp41i.a(hash, e(entry.b)) == true)
+				if (TextUtil.a(hash, e(entry.b)) == true)
 				{
 					found = entry;
 				}
@@ -275,11 +275,11 @@ namespace nsoftware.core
 				var key = DecryptPrivateKeyInfo(entry.keyBag);
 				if (keyAlgorithm.Equals(Oids.RsaEncryption) == true)
 				{
-					return ibp41i.b(ibp41i.c(key, "RSA PRIVATE KEY"));
+					return TextUtil.b(TextUtil.c(key, "RSA PRIVATE KEY"));
 				}
 				else if (keyAlgorithm.Equals(Oids.Dsa) == true)
 				{
-					return ibp41i.b(ibp41i.c(key, "DSA PRIVATE KEY"));
+					return TextUtil.b(TextUtil.c(key, "DSA PRIVATE KEY"));
 				}
 
 				return "";
@@ -308,16 +308,16 @@ namespace nsoftware.core
 			keyAlgorithm = keyInfo.b.a.a;
 			if (keyAlgorithm.Equals(Oids.RsaEncryption) == true)
 			{
-				var rsaKey = ibp41i.h(keyInfo.c.a);
+				var rsaKey = TextUtil.h(keyInfo.c.a);
 				keyInfo = new PrivateKeyInfo();
 				keyInfo.a.a = 0;
 				keyInfo.b.a.a = keyAlgorithm;
 				keyInfo.c.a = rsaKey;
-				return ibp41i.h(keyInfo.a());
+				return TextUtil.h(keyInfo.a());
 			}
 			else if (keyAlgorithm.Equals(Oids.Dsa) == true)
 			{
-				return ibp41i.h(decrypted);
+				return TextUtil.h(decrypted);
 			}
 
 			return null;
@@ -456,7 +456,7 @@ namespace nsoftware.core
 					found = entry;
 				}
 
-				if (ibp41i.a(hash, e(entry.b)) == true)
+				if (TextUtil.a(hash, e(entry.b)) == true)
 				{
 					found = entry;
 				}

@@ -14,11 +14,11 @@ internal class ProtocolClient : ibp41gf
 
     protected internal ByteBuffer lineBuffer = new ByteBuffer();
     protected internal String line = null;
-    protected internal ibp41p inputStream = null;
+    protected internal StreamConnection inputStream = null;
     protected internal String inputFile = "";
     protected internal String localFile = "";
     protected internal int errorMode = 0;
-    protected internal ibp41p outputStreamV = null;
+    protected internal StreamConnection outputStreamV = null;
     private RandomAccessFile outputStream = null;
     protected internal String DomainName = ibp41d4.CR;
     internal long queryLen = 0;
@@ -34,7 +34,7 @@ internal class ProtocolClient : ibp41gf
         kb.AssignAutoflush(true);
     }
 
-    protected internal override String cw(ibp41w nd)
+    protected internal override String cw(ConfigSetting nd)
     {
         if (nd.NameEquals("Domain"))
         {
@@ -65,9 +65,9 @@ internal class ProtocolClient : ibp41gf
         }
         try
         {
-            inB = ibp41i.Base64Decode(ibp41i.DefaultBytes(inBuf));
+            inB = TextUtil.Base64Decode(TextUtil.DefaultBytes(inBuf));
             outB = m_ntlm.a(domain, user, DomainName, pass, hostname, inB);
-            ret = ibp41i.DefaultString(ibp41i.Base64Encode(outB));
+            ret = TextUtil.DefaultString(TextUtil.Base64Encode(outB));
         }
         catch (Exception e)
         {
@@ -107,7 +107,7 @@ internal class ProtocolClient : ibp41gf
 
     internal void e(String data, int curFilter)
     {
-        writeData(ibp41i.DefaultBytes(data), curFilter);
+        writeData(TextUtil.DefaultBytes(data), curFilter);
     }
 
     internal void writeData(byte[] data)
@@ -120,7 +120,7 @@ internal class ProtocolClient : ibp41gf
         this.writeFilteredData(data, 0, data.Length, curFilter, null);
     }
 
-    internal void writeFilteredData(byte[] data, int offset, int len, int curFilter, ibp41p istream) 
+    internal void writeFilteredData(byte[] data, int offset, int len, int curFilter, StreamConnection istream) 
     {
         if (istream != null)
         {
@@ -180,7 +180,7 @@ internal class ProtocolClient : ibp41gf
         ret = lines.EndsWith("\r") ? lines + "\n\r\n" : lines + "\r\n\r\n";
         int headersEnd = ret.IndexOf("\r\n\r\n");            
 
-        return ibp41i.Substring(ret, 0, headersEnd + 2);
+        return TextUtil.Substring(ret, 0, headersEnd + 2);
     }
 
     protected internal bool b9()
@@ -367,7 +367,7 @@ internal class ProtocolClient : ibp41gf
 
     protected internal virtual String decode(byte[] inBuf, int start, int end)
     {
-        return ibp41i.DefaultString(inBuf, start, end);
+        return TextUtil.DefaultString(inBuf, start, end);
     }
     
     public override void bq(byte[] line, bool useNL)
@@ -415,7 +415,7 @@ internal class ProtocolClient : ibp41gf
     protected internal long m { get { return queryLen; } set { queryLen = value; } }
     protected internal ibp41i3[] n { get { return lineBuffers; } }
     protected internal int p { get { return filterIndex; } set { filterIndex = value; } }
-    protected internal ibp41p nw { get { return inputStream; } set { inputStream = value; } }
+    protected internal StreamConnection nw { get { return inputStream; } set { inputStream = value; } }
     protected internal String nx { get { return inputFile; } set { inputFile = value; } }
 
     internal void b4()
@@ -428,7 +428,7 @@ internal class ProtocolClient : ibp41gf
         j(true);
     }
 
-    protected internal static byte[] OPT_SEPARATOR = ibp41i.DefaultBytes(" ");
-    protected internal static byte[] KNIGHT_ON_NARROW_EDGE_1 = ibp41i.DefaultBytes("-");
+    protected internal static byte[] OPT_SEPARATOR = TextUtil.DefaultBytes(" ");
+    protected internal static byte[] KNIGHT_ON_NARROW_EDGE_1 = TextUtil.DefaultBytes("-");
 }
 }

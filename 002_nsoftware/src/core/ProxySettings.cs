@@ -82,7 +82,7 @@ namespace nsoftware.core
 
 	  public void SetPassword(string value)
 	  {
-		password = ibp41i.h(value);
+		password = TextUtil.h(value);
 		UpdateAuthorization();
 	  }
 
@@ -97,7 +97,7 @@ namespace nsoftware.core
 
 	  public void SetUser(string value)
 	  {
-		user = ibp41i.h(value);
+		user = TextUtil.h(value);
 		UpdateAuthorization();
 	  }
 
@@ -118,7 +118,7 @@ namespace nsoftware.core
 		switch (authScheme)
 		{
 		case 0: 
-		  authorization = "Basic " + ibp41i.a(1, user + ibp41d4.h + password);
+		  authorization = "Basic " + TextUtil.a(1, user + ibp41d4.h + password);
 		  break;
 		case 1: 
 		  break;

@@ -36,7 +36,7 @@ namespace nsoftware.core
 
 		public bool Matches(string pattern)
 		{
-            return ibp41i.b(qualifiedName, pattern) || ibp41i.b(localName, pattern) || ibp41i.b(pattern, GetFullName());
+            return TextUtil.b(qualifiedName, pattern) || TextUtil.b(localName, pattern) || TextUtil.b(pattern, GetFullName());
 		}
 	}
 }

@@ -26,7 +26,7 @@ internal class RecordData {
 	}
 
 	public void SetData(byte[] value) {
-		data = ibp41i.h(value);
+		data = TextUtil.h(value);
 	}
 
 	public String GetText1() {

@@ -61,7 +61,7 @@ namespace nsoftware.core {
 
         public static String ToCacheKey(byte[] id) {
             byte[] encoded = ibp41i6.a(id, true);
-            String text = ibp41i.a(encoded);
+            String text = TextUtil.a(encoded);
             return text;
         }
 

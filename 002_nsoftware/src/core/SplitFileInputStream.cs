@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using nsoftware.core.j2cs;
-using StreamConnection = nsoftware.core.j2cs.ibp41p;
 
 
 namespace nsoftware.core
@@ -50,7 +49,7 @@ namespace nsoftware.core
 			while (check) {
 			  number = "0" + number;
 			  check = count > number.Length; }
-			path = ibp41i.a(path, 0, start) + number + ibp41i.a(path, start + count);
+			path = TextUtil.a(path, 0, start) + number + TextUtil.a(path, start + count);
 			partCount++; }
 		  exists = new FileInfo(path).Exists;
 		  check = partCount != 0 || exists; 

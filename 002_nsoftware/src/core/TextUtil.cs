@@ -2,10 +2,9 @@ using System;
 using System.Globalization;
 using System.Text;
 using nsoftware.core.j2cs;
-using TextUtil = nsoftware.core.ibp41i;
 
 namespace nsoftware.core {
-    class ibp41i : ibp41x {
+    class TextUtil : ibp41x {
         internal static string UsAscii = "US-ASCII";
         internal static string Utf8 = "UTF-8";
         internal static string Latin1 = "ISO-8859-1";

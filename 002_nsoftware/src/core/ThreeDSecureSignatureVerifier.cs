@@ -75,14 +75,14 @@ namespace nsoftware.core {
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignatureValue");
-				signatureValue = ibp41i.g(ibp41i.f(parser.t()));
+				signatureValue = TextUtil.g(TextUtil.f(parser.t()));
 			} catch (LibraryException) {
 				throw new LibraryException(535, "cannot find signature value");
 			}
 
 			try {
 				parser.j("/ThreeDSecure/Message/Signature/SignedInfo/Reference/DigestValue");
-				messageDigest = ibp41i.g(ibp41i.f(parser.t()));
+				messageDigest = TextUtil.g(TextUtil.f(parser.t()));
 			} catch (LibraryException) {
 				throw new LibraryException(535, "cannot find message digest");
 			}
@@ -93,7 +93,7 @@ namespace nsoftware.core {
 				throw new LibraryException(535, "cannot find PARes element.");
 			}
 
-			byte[] paresBytes = ibp41i.f(parser.p());
+			byte[] paresBytes = TextUtil.f(parser.p());
 
 			try {
 				computedDigest = HashHelper.a(paresBytes);
@@ -241,11 +241,11 @@ namespace nsoftware.core {
 				if (!parser.u().Equals("X509Certificate"))
 					continue;
 
-				signingCertificate = StripWhitespace(ibp41i.e(parser.t()));
+				signingCertificate = StripWhitespace(TextUtil.e(parser.t()));
 				certificate = new Certificate();
 
 				try {
-					certificate.a(ibp41i.d(ibp41i.g(signingCertificate)));
+					certificate.a(TextUtil.d(TextUtil.g(signingCertificate)));
 				} catch (Exception) {
 					throw new LibraryException(535, "cannot decode signing certificate");
 				}
@@ -261,7 +261,7 @@ namespace nsoftware.core {
 			}
 
 			ibp41d9 certificateStore = new ibp41d9(null, new Object());
-			certificateStore.a(new ibp41km(ibp41i.d(ibp41i.g(signingCertificate))));
+			certificateStore.a(new ibp41km(TextUtil.d(TextUtil.g(signingCertificate))));
 
 			if (!skipDateCheck) {
 				int validity = certificateStore.j().aa();
@@ -286,7 +286,7 @@ namespace nsoftware.core {
 				Certificate root = new Certificate();
 
 				try {
-					root.a(ibp41i.d(ibp41i.g(rootCertificate)));
+					root.a(TextUtil.d(TextUtil.g(rootCertificate)));
 
 					if (VerifyCertificate(certificate, root))
 						return;

@@ -58,7 +58,7 @@ namespace nsoftware.core {
 				currentThread = null;
 			}
 		}
-		protected internal override String cw(ibp41w config) {
+		protected internal override String cw(ConfigSetting config) {
 			if (config.a("AbsoluteTimeout")) {
 				if (config.a()) {
 					return ibp41d4.hx + c7().ToString();
@@ -212,7 +212,7 @@ namespace nsoftware.core {
 		}
 		internal void a(int direction, byte[] data, int offset, int count) {
 			if (count > 0) {
-				Record(direction, ibp41i.d(data, offset, count), "");
+				Record(direction, TextUtil.d(data, offset, count), "");
 			}
 		}
 		internal void Record(int direction, String text, String extra) {
@@ -220,17 +220,17 @@ namespace nsoftware.core {
 				try {
 					switch (direction) {
 						case 0:
-							recorder.ci(ibp41i.f("\r\nexpect -exact \""));
+							recorder.ci(TextUtil.f("\r\nexpect -exact \""));
 							WriteEscaped(text);
 							WriteEscaped(extra);
-							recorder.ci(ibp41i.f("\"\r\n"));
+							recorder.ci(TextUtil.f("\"\r\n"));
 
 							break;
 						case 1:
-							recorder.ci(ibp41i.f("\r\nsend -nonewline \""));
+							recorder.ci(TextUtil.f("\r\nsend -nonewline \""));
 							WriteEscaped(text);
 							WriteEscaped(extra);
-							recorder.ci(ibp41i.f("\"\r\n"));
+							recorder.ci(TextUtil.f("\"\r\n"));
 
 							break;
 					}
@@ -245,7 +245,7 @@ namespace nsoftware.core {
 				for (int t = 0; t < text.Length; t++) {
 					char ch = text[t];
 					if (ch == '\\' || ch == '$' || ch == '"' || ch == '{' || ch == '}' || ch == '[' || ch == ']') {
-						recorder.ci(ibp41i.f("\\"));
+						recorder.ci(TextUtil.f("\\"));
 					}
 					recorder.ch(ch);
 				}

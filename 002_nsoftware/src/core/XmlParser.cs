@@ -54,7 +54,7 @@ class XmlParser : TimedComponent
 	///<para>The configuration query.
 	///</para></param>
 	///
-	protected internal override String cw(ibp41w query)
+	protected internal override String cw(ConfigSetting query)
 	{
 		if(query.a("IgnoreBadAttributePrefixes"))
 		{
@@ -332,7 +332,7 @@ class XmlParser : TimedComponent
 	///
 	public String a(int start, int end)
 	{
-		return ibp41i.a(aff, start, end);
+		return TextUtil.a(aff, start, end);
 	}
 
 	///<summary>
@@ -585,31 +585,31 @@ class XmlParser : TimedComponent
 		{
 			///<var>Iterate backwards the buffer and exclude whitespaces from the end of content</var>
 			int end;
-			for(end = contentBuffer.a(); end > 0 && IsWhitespace(ibp41i.b(contentBuffer, end - 1)); end = end - 1);
+			for(end = contentBuffer.a(); end > 0 && IsWhitespace(TextUtil.b(contentBuffer, end - 1)); end = end - 1);
 			if(end > 0)
 			{
-				text = ibp41i.a(contentBuffer, 0, end);
+				text = TextUtil.a(contentBuffer, 0, end);
 				b6(text);
 				if(buildDom && afs != null)
 					afs.h.a(text);
 			}
 			if(end < contentBuffer.a())
-				b7(ibp41i.a(contentBuffer, end));
+				b7(TextUtil.a(contentBuffer, end));
 			break;
 		}
 		case 3:
 		{
 			///<var>Iterate backwards the buffer and exclude whitespaces from the end of content</var>
 			int end;
-			for(end = contentBuffer.a(); end > 0 && IsWhitespace(ibp41i.b(contentBuffer, end - 1)); end = end - 1);
+			for(end = contentBuffer.a(); end > 0 && IsWhitespace(TextUtil.b(contentBuffer, end - 1)); end = end - 1);
 			if(end > 0)
 			{
-				text = ibp41i.a(contentBuffer, 0, end);
+				text = TextUtil.a(contentBuffer, 0, end);
 				b6(text);
 				if(buildDom && afs != null)
 					afs.h.a(text);
 			}
-			contentBuffer = new ibp41a(ibp41i.a(contentBuffer, end));
+			contentBuffer = new ibp41a(TextUtil.a(contentBuffer, end));
 			return;
 		}
 		}
@@ -645,7 +645,7 @@ class XmlParser : TimedComponent
 			{
 				try
 				{
-					char value = (char)(int.Parse(ibp41i.a(name, 1)));
+					char value = (char)(int.Parse(TextUtil.a(name, 1)));
 					entityValue.a(value);
 				}
 				catch(Exception)
@@ -692,7 +692,7 @@ class XmlParser : TimedComponent
 			String prefix = "";
 			int colon = attributeName.IndexOf(":");
 			if(colon > 0)
-				prefix = ibp41i.a(attributeName, colon + 1);
+				prefix = TextUtil.a(attributeName, colon + 1);
 			///<var>Get namespace URI without resolving default namespace "xmlns="</var>
 			String uri = tokenBuffer.b();
 			ibp41gs mapping = new ibp41gs(uri, prefix);
@@ -745,7 +745,7 @@ class XmlParser : TimedComponent
 		else
 			qname = new ibp41iu(tagName); // resolving namespaces is optional
 		///<var>Remember if this node is a script block</var>
-		if(ibp41i.b(tagName, "SCRIPT"))
+		if(TextUtil.b(tagName, "SCRIPT"))
 			inScript = true;
 		///<var>Fire callback</var>
 		b4(qname.c, qname.amd, tagName, isEmpty);
@@ -781,7 +781,7 @@ class XmlParser : TimedComponent
 		else
 			qname = new ibp41iu(name); // resolving namespaces is optional
 		///<var>Turn off script flag</var>
-		if(inScript && ibp41i.b(name, "SCRIPT"))
+		if(inScript && TextUtil.b(name, "SCRIPT"))
 			inScript = false;
 		///<var>Fire the closing element callback event</var>
 		b5(qname.c, qname.amd, name, isEmpty);
@@ -891,10 +891,10 @@ class XmlParser : TimedComponent
 			///<var>Determine prefix and localname of qualified name</var>
 			String text = name;
 			int colon = text.IndexOf(':');
-			String localName = ibp41i.a(text, colon + 1);
+			String localName = TextUtil.a(text, colon + 1);
 			String prefix = "";
 			if(colon > 0)
-				prefix = ibp41i.a(text, 0, colon);
+				prefix = TextUtil.a(text, 0, colon);
 			///<var>Resolve namespace URI</var>
 			String uri = ResolveElementPrefix(prefix);
 			qname = b(name, prefix, localName, uri);
@@ -1081,8 +1081,8 @@ class XmlParser : TimedComponent
 			int colon = name.IndexOf(':');
 			if(colon > 0)
 			{
-				prefix = ibp41i.a(name, 0, colon);
-				localName = ibp41i.a(name, colon + 1);
+				prefix = TextUtil.a(name, 0, colon);
+				localName = TextUtil.a(name, colon + 1);
 			}
 			///<var>Resolve namespace URI</var>
 			String uri = ResolveAttributePrefix(prefix);
@@ -1751,7 +1751,7 @@ class XmlParser : TimedComponent
 	public virtual void b6(String text)
 	{
 		if(handler != null)
-			handler.aa(ibp41i.f(text));
+			handler.aa(TextUtil.f(text));
 	}
 
 	///<summary>

@@ -99,13 +99,13 @@ namespace nsoftware.core
 				if ((index = stepName.IndexOf("[")) > - 1) 
 				{
 					end = stepName.IndexOf("]", index);
-					predicate = ibp41i.a(stepName, index + 1, end).Trim();
-					stepName = ibp41i.a(stepName, 0, index).Trim();
+					predicate = TextUtil.a(stepName, index + 1, end).Trim();
+					stepName = TextUtil.a(stepName, 0, index).Trim();
 				}
 				string uri = "";
 				if ((index = stepName.IndexOf(":")) != - 1) 
 				{
-					uri = ResolveNamespace(ibp41i.a(stepName, 0, index).Trim());
+					uri = ResolveNamespace(TextUtil.a(stepName, 0, index).Trim());
 					if (matchSelf && !uri.Equals(GetNamespaceUri())) 
 					{
 						return null;
@@ -114,7 +114,7 @@ namespace nsoftware.core
 					{
 						return null;
 					}
-					stepName = ibp41i.a(stepName, index + 1).Trim();
+					stepName = TextUtil.a(stepName, index + 1).Trim();
 				}
 				if (stepName.Length > 0 && uri.Length > 0) 
 				{
@@ -165,7 +165,7 @@ namespace nsoftware.core
 						string attributeValue = "";
 						if ((index = predicate.IndexOf("=", 1)) > 1) 
 						{
-							attributeName = ibp41i.a(predicate, 1, index).Trim();
+							attributeName = TextUtil.a(predicate, 1, index).Trim();
 							index++;
 							end = predicate.Length - 1;
 							char quote = predicate[end];
@@ -184,11 +184,11 @@ namespace nsoftware.core
 									end--;
 								}
 							}
-							attributeValue = ibp41i.a(predicate, index, end + 1).Trim();
+							attributeValue = TextUtil.a(predicate, index, end + 1).Trim();
 						}
 						else 
 						{
-							attributeName = ibp41i.a(predicate, 1).Trim();
+							attributeName = TextUtil.a(predicate, 1).Trim();
 						}
 						if (!matchSelf) 
 						{
@@ -210,7 +210,7 @@ namespace nsoftware.core
 						end = 0;
 						if ((index = predicate.IndexOf("-")) > - 1) 
 						{
-							string offsetText = ibp41i.a(predicate, index + 1).Trim();
+							string offsetText = TextUtil.a(predicate, index + 1).Trim();
 							if (IsNumber(offsetText)) 
 							{
 								end = ParseNumber(offsetText);
@@ -293,8 +293,8 @@ namespace nsoftware.core
 			int colon = attributeName.IndexOf(":");
 			if (colon >= 0) 
 			{
-				prefix = ibp41i.a(attributeName, 0, colon);
-				attributeName = ibp41i.a(attributeName, colon + 1);
+				prefix = TextUtil.a(attributeName, 0, colon);
+				attributeName = TextUtil.a(attributeName, colon + 1);
 			}
 			for (int index = 0; index < attributes.c(); index++) 
 			{

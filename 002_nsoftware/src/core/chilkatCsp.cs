@@ -61,12 +61,12 @@ namespace nsoftware.core
 
 		public override void b4(string namespaceUri, string tagName, string rawName, bool isEmpty)
 		{
-			if (ibp41i.b(tagName, "script"))
+			if (TextUtil.b(tagName, "script"))
 			{
 				this.collectingText = false;
 				return;
 			}
-			if (ibp41i.b(tagName, "input"))
+			if (TextUtil.b(tagName, "input"))
 			{
 				int nameIndex = this.q().IndexOf("name");
 				int valueIndex = this.q().IndexOf("value");
@@ -93,7 +93,7 @@ namespace nsoftware.core
 
 		public override void b5(string namespaceUri, string tagName, string rawName, bool isEmpty)
 		{
-			if (ibp41i.b(tagName, "script"))
+			if (TextUtil.b(tagName, "script"))
 			{
 				this.collectingText = true;
 			}
@@ -127,7 +127,7 @@ namespace nsoftware.core
 		{
 			for (int i = 0; i < this.items.Length; i++)
 			{
-				if (ibp41i.b(this.items[i], value))
+				if (TextUtil.b(this.items[i], value))
 				{
 					return i;
 				}

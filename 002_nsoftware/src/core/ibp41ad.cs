@@ -11,7 +11,7 @@ internal class ibp41ad : ibp41c3
 	private uint crc = 0xFFFFFFFFu;
 	private uint size = 0;
 
-	public ibp41ad(nsoftware.core.j2cs.ibp41p input) : base(input)
+	public ibp41ad(nsoftware.core.j2cs.StreamConnection input) : base(input)
 	{
 	}
 

@@ -1,12 +1,12 @@
 namespace nsoftware.core {
-	internal class ibp41af : nsoftware.core.j2cs.ibp41p {
+	internal class ibp41af : nsoftware.core.j2cs.StreamConnection {
 		
-		private nsoftware.core.j2cs.ibp41p source;
+		private nsoftware.core.j2cs.StreamConnection source;
 		private long remaining;
 		private System.IO.IOException error = null;
 		private bool closeSource = true;
 		
-		internal ibp41af(nsoftware.core.j2cs.ibp41p stream, long offset, long length, bool closeStream) {
+		internal ibp41af(nsoftware.core.j2cs.StreamConnection stream, long offset, long length, bool closeStream) {
 			source = stream;
 			try {
 				if (stream.b9(offset) != offset) {

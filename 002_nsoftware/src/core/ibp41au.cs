@@ -65,9 +65,9 @@ namespace nsoftware.core {
 	    
 	    protected internal String so = "";
 	    
-	    protected internal ibp41p sp = null;
+	    protected internal StreamConnection sp = null;
 	    
-	    protected internal ibp41p sq = null;
+	    protected internal StreamConnection sq = null;
 	    
 	    public byte[] sr = ibp41x.ho;
 	    
@@ -102,8 +102,8 @@ namespace nsoftware.core {
 	        int separator = disposition.IndexOf(";");
 	        if (separator > 0)
 	        {
-	            sh = ibp41i.a(disposition, 0, separator);
-	            l(ibp41i.a(disposition, separator + 1));
+	            sh = TextUtil.a(disposition, 0, separator);
+	            l(TextUtil.a(disposition, separator + 1));
 	        }
 	        else
 	        {
@@ -174,8 +174,8 @@ namespace nsoftware.core {
 	        int separator = contentType.IndexOf(";");
 	        if (separator > 0)
 	        {
-	            se = ibp41i.a(contentType, 0, separator);
-	            b(ibp41i.a(contentType, separator + 1));
+	            se = TextUtil.a(contentType, 0, separator);
+	            b(TextUtil.a(contentType, separator + 1));
 	        }
 	        else
 	        {
@@ -248,7 +248,7 @@ namespace nsoftware.core {
 	        r = - 1;
 	        for (int i = 0; i < transferEncodings.Length; i++)
 	        {
-	            if (ibp41i.b(transferEncodings[i], encoding))
+	            if (TextUtil.b(transferEncodings[i], encoding))
 	            {
 	                r = i;
 	                break;
@@ -273,7 +273,7 @@ namespace nsoftware.core {
 	        {
 	            try
 	            {
-	                String extension = ibp41i.a(fileName, dot + 1).ToLower();
+	                String extension = TextUtil.a(fileName, dot + 1).ToLower();
 	                String[] typeInfo = (String[]) SystemHelper.a(extensionTypes, extension);
 	                if (typeInfo != null)
 	                {
@@ -618,7 +618,7 @@ namespace nsoftware.core {
 	    
 	    /// <summary> Returns a Stream object from which the MIMEPart contents can be read.
 	    /// </summary>
-	    public ibp41p f()
+	    public StreamConnection f()
 	    {
 	        return sp;
 	    }

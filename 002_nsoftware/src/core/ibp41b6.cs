@@ -268,7 +268,7 @@ namespace nsoftware.core
         	}catch(LibraryException ex){
         		error = ex;
         	}
-        	base.c.aia = ibp41i.a(bn());
+        	base.c.aia = TextUtil.a(bn());
         	bm(bn());
         	if (error != null) throw error;
         }
@@ -415,11 +415,11 @@ namespace nsoftware.core
 					{
 						hashData = new ByteBuffer();
 						hashData.a(age);
-						hashData.e(ibp41i.e(d()));
-						hashData.e(ibp41i.e(base.c.a()));
-						hashData.e(ibp41i.e(t()));
-						computedHash = ibp41i.b(ibp41i.a(8, ibp41i.a(6, hashData.f())));
-						if (!ibp41i.b(computedHash, base.g.b(37)))
+						hashData.e(TextUtil.e(d()));
+						hashData.e(TextUtil.e(base.c.a()));
+						hashData.e(TextUtil.e(t()));
+						computedHash = TextUtil.b(TextUtil.a(8, TextUtil.a(6, hashData.f())));
+						if (!TextUtil.b(computedHash, base.g.b(37)))
 						{
 							throw new LibraryException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
 						}
@@ -587,7 +587,7 @@ namespace nsoftware.core
 					b(ibp41dp.a[n()].d, response.d());
 					break;
 				case 40:
-					lineEnd = response.d(ibp41i.f("\n"));
+					lineEnd = response.d(TextUtil.f("\n"));
 					if (lineEnd != -1) response.a(response.d(lineEnd + 1));
 					a(ibp41dp.a[n()].d, response.d());
 					break;
@@ -624,7 +624,7 @@ namespace nsoftware.core
 					f(field.c(), field.a());
 				}
 				for (index = 0; index < 30; index++) {
-					if (!ibp41i.b(ibp41dp.a[n()].c[index], "NULL") && fieldValue(index).Length > 0) {
+					if (!TextUtil.b(ibp41dp.a[n()].c[index], "NULL") && fieldValue(index).Length > 0) {
 						switch (index) {
 							case 16:
 								if (ibp41dp.a[n()].c[18].Equals("NULL")) {
@@ -912,7 +912,7 @@ namespace nsoftware.core
 			request.a("    </requestMessage>\n");
 			request.a("  </soap:Body>\n");
 			request.a("</soap:Envelope>");
-			d(ibp41i.f(request.b()));
+			d(TextUtil.f(request.b()));
 		}
 
         internal ibp41ab agh = new ibp41ab();

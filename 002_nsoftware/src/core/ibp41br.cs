@@ -68,7 +68,7 @@ namespace nsoftware.core
 		/* Parses the gateway response: the cores parse it by gateway. */
 		internal virtual void bm(byte[] data)
 		{
-			c.aia = ibp41i.a(data);
+			c.aia = TextUtil.a(data);
 		}
 
 		/* Reads a raw (non-HTTP) response until the server closes the connection. */
@@ -101,12 +101,12 @@ namespace nsoftware.core
 			}
 		}
 
-		protected internal override string cw(ibp41w setting)
+		protected internal override string cw(ConfigSetting setting)
 		{
 			if (setting.a("HashValue")) {
 				if (setting.a())
-					return ibp41i.a(age);
-				age = ibp41i.f(setting.c());
+					return TextUtil.a(age);
+				age = TextUtil.f(setting.c());
 				return ibp41d4.hx;
 			}
 			return base.cw(setting);
@@ -177,7 +177,7 @@ namespace nsoftware.core
 				f.a(name);
 				agf.a(value);
 				for (int field = 0; field < names.Length && field < 10; field++) {
-					if (ibp41i.b(names[field], name))
+					if (TextUtil.b(names[field], name))
 						a(field, value);
 				}
 			}

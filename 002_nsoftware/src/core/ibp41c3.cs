@@ -7,9 +7,9 @@ namespace nsoftware.core
 /// Subclasses read their own header from j and check their trailer in w(),
 /// which runs once the compressed data has ended; a(int) reads trailer bytes.
 /// </summary>
-internal class ibp41c3 : nsoftware.core.j2cs.ibp41p
+internal class ibp41c3 : nsoftware.core.j2cs.StreamConnection
 {
-	protected internal nsoftware.core.j2cs.ibp41p j;
+	protected internal nsoftware.core.j2cs.StreamConnection j;
 	protected internal ibp41f9 inflater;
 	// Number of bytes read from j so far.
 	protected internal long qk = 0L;
@@ -18,11 +18,11 @@ internal class ibp41c3 : nsoftware.core.j2cs.ibp41p
 	private bool closeSource = true;
 	private bool closed = false;
 
-	public ibp41c3(nsoftware.core.j2cs.ibp41p input) : this(input, new ibp41f9(), 4096)
+	public ibp41c3(nsoftware.core.j2cs.StreamConnection input) : this(input, new ibp41f9(), 4096)
 	{
 	}
 
-	public ibp41c3(nsoftware.core.j2cs.ibp41p input, ibp41f9 inflater, int bufferSize)
+	public ibp41c3(nsoftware.core.j2cs.StreamConnection input, ibp41f9 inflater, int bufferSize)
 	{
 		this.j = input;
 		this.inflater = inflater;

@@ -630,7 +630,7 @@ namespace nsoftware.core
                 delivered = this.Deliver(buffer, offset, length);
                 if (delivered < length)
                 {
-                    this.undeliveredData = ibp41i.h(buffer, offset + delivered, length - delivered);
+                    this.undeliveredData = TextUtil.h(buffer, offset + delivered, length - delivered);
                 }
                 else
                 {
@@ -1215,7 +1215,7 @@ namespace nsoftware.core
             string text = "Negotiated SSL parameters:";
             text = (text + " Protocol: " + (this.currentContext.e() ? "SSL3" : "TLS1")) + " Cipher: " + this.currentContext.n.abf.r() + " Cipher strength: " + (this.currentContext.n.abf.h() * 8);
             CipherSuite suite = this.currentContext.n.abf;
-            text = (text + " Hash: " + suite.e()) + " Hash Strength: " + ibp41i.b((long) suite.m(), 4) + " Key exchange: " + suite.p();
+            text = (text + " Hash: " + suite.e()) + " Hash Strength: " + TextUtil.b((long) suite.m(), 4) + " Key exchange: " + suite.p();
             text = text + " Key exchange strength: " + this.currentContext.b();
             this.Log(text);
             this.handshakeMessages = new Packet();
@@ -1271,7 +1271,7 @@ namespace nsoftware.core
             Packet extensions = new Packet();
             if (a(this.serverName))
             {
-                byte[] name = ibp41i.d(this.serverName);
+                byte[] name = TextUtil.d(this.serverName);
                 extensions.f(0);
                 extensions.f((name.Length + 1) + 2 + 2);
                 extensions.f((name.Length + 1) + 2);
@@ -1581,7 +1581,7 @@ namespace nsoftware.core
             data.a(messages);
             if (label != null)
             {
-                data.a(ibp41i.e(label));
+                data.a(TextUtil.e(label));
             }
             data.a(masterSecret);
             byte[] md5Hash = this.Hash(md5, masterSecret, CipherSuite.aag, this.Hash(md5, data.k(), CipherSuite.aae));
@@ -1738,7 +1738,7 @@ namespace nsoftware.core
             string side = this.isClient ? "Server" : "Client";
             if (status != TlsUtil.j)
             {
-                string message = ("Error verifying " + side + " certificate: " + ibp41i.a((long) status, 4, true)) + " " + statusText;
+                string message = ("Error verifying " + side + " certificate: " + TextUtil.a((long) status, 4, true)) + " " + statusText;
                 this.Log(message);
                 this.ReportError(280, message);
             }
@@ -1979,12 +1979,12 @@ namespace nsoftware.core
             {
                 this.InitOids();
                 ibp41d9 store = new ibp41d9(this, this);
-                store.a(ibp41i.e("Root"));
+                store.a(TextUtil.e("Root"));
                 store.a(1);
                 this.roots = new Hashtable();
                 store.k();
                 store.d();
-                store.a(ibp41i.e("Root"));
+                store.a(TextUtil.e("Root"));
                 store.a(0);
                 ibp41d names = new ibp41d();
                 IEnumerator enumerator = SystemHelper.b(this.roots);
@@ -2096,7 +2096,7 @@ namespace nsoftware.core
                 ibp41de attribute = new ibp41de();
                 string oid = this.ResolveOid(name);
                 attribute.a(oid, 6);
-                attribute.b(ibp41i.d(value), this.GetStringType(oid));
+                attribute.b(TextUtil.d(value), this.GetStringType(oid));
                 attribute.u();
                 return attribute;
             }

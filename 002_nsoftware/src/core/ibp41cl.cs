@@ -649,7 +649,7 @@ namespace nsoftware.core
             xorIn >>= 8;
             }
           }
-          byte[] previous = ibp41i.h(result);
+          byte[] previous = TextUtil.h(result);
 
           result = new byte[previous.Length + block.Length];
 

@@ -1047,7 +1047,7 @@ namespace nsoftware.core {
 		/// The second argument passed on is an end position, start+length, not a length.
 		/// </summary>
 		internal string a(string line, int start, int length) {
-			return ibp41i.a(line, start, start+length);
+			return TextUtil.a(line, start, start+length);
 		}
 		/// <summary>
 		/// Any exception from int.Parse, such as an empty or non-digit field, is replaced by a

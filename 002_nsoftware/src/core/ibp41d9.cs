@@ -24,7 +24,7 @@ namespace nsoftware.core {
 		private string subject = "";
 		private string issuer = "";
 		private string cspName = "Microsoft Base Cryptographic Provider v1.0";
-		private byte[] storeName = ibp41i.f("MY");
+		private byte[] storeName = TextUtil.f("MY");
 		private string[] outputFormats = {""};
 		private StringWriter output = null;
 		private ITransferEvents listener = null;
@@ -57,7 +57,7 @@ namespace nsoftware.core {
 		}
 
 		internal void a(byte[] value, int offset, int length) {
-			storeName = ibp41i.h(value, offset, length);
+			storeName = TextUtil.h(value, offset, length);
 		}
 
 		internal void a(string value) {
@@ -103,10 +103,10 @@ namespace nsoftware.core {
 			if (value == null) {
 				value = "";
 			}
-			serialNumber = ibp41i.a(8, value);
+			serialNumber = TextUtil.a(8, value);
 		}
 
-		protected internal override string cw(ibp41w setting) {
+		protected internal override string cw(ConfigSetting setting) {
 			if (setting.a("CertValidityTime")) {
 				if (setting.a()) {
 					return ibp41d4.hx + f();
@@ -137,9 +137,9 @@ namespace nsoftware.core {
 				}
 			} else if (setting.a("CertificateOutputFormat")) {
 				if (setting.a()) {
-					return ibp41i.a(outputFormats, "|");
+					return TextUtil.a(outputFormats, "|");
 				} else {
-					outputFormats = ibp41i.a(setting.c(), "|", true);
+					outputFormats = TextUtil.a(setting.c(), "|", true);
 				}
 			} else if (setting.a("CertComment")) {
 				if (setting.a()) {
@@ -162,7 +162,7 @@ namespace nsoftware.core {
 			storeFlags = 65537;
 			a((ibp41km) null);
 			storeType = 0;
-			storeName = ibp41i.f("MY");
+			storeName = TextUtil.f("MY");
 			storePassword = ibp41d4.hx;
 			subject = ibp41d4.hx;
 			attributes = ibp41d4.hx;
@@ -209,7 +209,7 @@ namespace nsoftware.core {
 			string result = ibp41d4.hx;
 			string[] names = certificatesKey.GetSubKeyNames();
 			for (int index = 0; index < names.Length; index++) {
-				string name = ibp41i.g(names[index]);
+				string name = TextUtil.g(names[index]);
 				d(name);
 				result = result + ((result.Length > 0) ? "\r\n" : ibp41d4.hx) + name;
 			}
@@ -242,7 +242,7 @@ namespace nsoftware.core {
 						int propertySize = 0;
 						nsoftware.Sys.Internal.Public.ibp41i.a(current, 6, System.IntPtr.Zero, ref propertySize);
 						byte[] encoded = nsoftware.Sys.Internal.Public.ibp41l.o(current);
-						encoded = ibp41i.c(encoded, "CERTIFICATE");
+						encoded = TextUtil.c(encoded, "CERTIFICATE");
 						certificate = new ibp41km(storeType, storeName, storePassword, certSubject);
 						a(encoded, certSubject, certIssuer, certSerial, propertySize > 0);
 					}
@@ -320,7 +320,7 @@ namespace nsoftware.core {
 							certIssuer = nsoftware.Sys.Internal.Public.ibp41l.i(certContext);
 							string certSerial = nsoftware.Sys.Internal.Public.ibp41l.d(certContext);
 							byte[] encoded = nsoftware.Sys.Internal.Public.ibp41l.o(certContext);
-							encoded = ibp41i.c(encoded, "CERTIFICATE");
+							encoded = TextUtil.c(encoded, "CERTIFICATE");
 							nsoftware.Sys.Internal.Public.ibp41y keyInfo = nsoftware.Sys.Internal.Public.ibp41ab.a(keyList);
 							a(encoded, certSubject, certIssuer, certSerial, keyInfo.a, keyInfo.b);
 							item = nsoftware.Sys.Internal.Public.ibp41ab.b(item);

@@ -26,8 +26,8 @@ internal class ibp41de {
 	/**	The decoder this decoder was created from */
 	protected internal ibp41de decoder_wrapper_r = null;
 	/**	Input stream for a wrapped decoder */
-	protected internal nsoftware.core.j2cs.ibp41p bin_stream_r = null;
-	protected internal nsoftware.core.j2cs.ibp41p provider = null;
+	protected internal nsoftware.core.j2cs.StreamConnection bin_stream_r = null;
+	protected internal nsoftware.core.j2cs.StreamConnection provider = null;
 	/**	whether the serialized encoding gets a definite length */
 	internal bool definite_length = true;
 	/**	whether the end of contents marker is written by serialize() */
@@ -56,7 +56,7 @@ internal class ibp41de {
 		this.offset_limit = encoding.Length;
 	}
 
-	internal ibp41de(nsoftware.core.j2cs.ibp41p dp, nsoftware.core.j2cs.ibp41p provider, int tag, ibp41de src) {
+	internal ibp41de(nsoftware.core.j2cs.StreamConnection dp, nsoftware.core.j2cs.StreamConnection provider, int tag, ibp41de src) {
 		this.bin_stream_r = dp;
 		this.tag = tag;
 		this.parent_indef = src.indef;
@@ -344,7 +344,7 @@ internal class ibp41de {
 			for (startindex = endindex; (startindex < l) && (!(char.IsDigit(ipaddress[startindex]))); startindex++) { }
 			for (endindex = startindex; (endindex < l) && (char.IsDigit(ipaddress[endindex])); endindex++) { }
 			if (startindex != endindex) {
-				dip[count++] = (int)(long.Parse(ibp41i.a(ipaddress, startindex, endindex)));
+				dip[count++] = (int)(long.Parse(TextUtil.a(ipaddress, startindex, endindex)));
 			}
 		}
 		int[] cip = new int[count];
@@ -485,11 +485,11 @@ internal class ibp41de {
 		}
 	}
 
-	private static void selfEncTL(nsoftware.core.j2cs.ibp41p divntt, int type, int value) { divntt.cm(type); encLen(divntt, value); }
+	private static void selfEncTL(nsoftware.core.j2cs.StreamConnection divntt, int type, int value) { divntt.cm(type); encLen(divntt, value); }
 
-	private static void toTaggedEmptyOctectdp(nsoftware.core.j2cs.ibp41p divntt, int type) { divntt.cm(type); divntt.cm(128); }
+	private static void toTaggedEmptyOctectdp(nsoftware.core.j2cs.StreamConnection divntt, int type) { divntt.cm(type); divntt.cm(128); }
 
-	private static void encLen(nsoftware.core.j2cs.ibp41p divntt, int value) {
+	private static void encLen(nsoftware.core.j2cs.StreamConnection divntt, int value) {
 		if (value < 128) {
 			divntt.cm(value);
 		} else {

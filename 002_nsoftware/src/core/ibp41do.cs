@@ -38,11 +38,11 @@ namespace nsoftware.core {
         if (next == -1) {
           int start = position;
           position = text.Length;
-          return buffer + ibp41i.a(text, start);
+          return buffer + TextUtil.a(text, start);
         }
 
         else {
-          buffer += ibp41i.a(text, position, next);
+          buffer += TextUtil.a(text, position, next);
           position = next + 2;
           if (position == text.Length || !IsWhitespace(text[position])) {
             return buffer;
@@ -64,11 +64,11 @@ namespace nsoftware.core {
         if (colon < 0) {
           continue;
         }
-        names[count] = ibp41i.a(header, 0, colon++).Trim();
+        names[count] = TextUtil.a(header, 0, colon++).Trim();
         while (colon < header.Length && IsWhitespace(header[colon])) {
           colon++;
         }
-        values[count] = ibp41i.a(header, colon).Trim();
+        values[count] = TextUtil.a(header, colon).Trim();
         count++;
       }
     }
@@ -78,16 +78,16 @@ namespace nsoftware.core {
       if (colon == -1) {
         colon = line.Length;
       }
-      return ibp41i.a(line, 0, colon);
+      return TextUtil.a(line, 0, colon);
     }
     internal static string a(string line) {
-      if (line.StartsWith(" ") || line.StartsWith("\t")) return ibp41i.a(line, 1);
+      if (line.StartsWith(" ") || line.StartsWith("\t")) return TextUtil.a(line, 1);
       int separator = line.IndexOf(": ");
       if (separator != -1) {
-        return ibp41i.a(line, separator + 2);
+        return TextUtil.a(line, separator + 2);
       }
       int colon = line.IndexOf(':');
-      return colon == -1 ? "" : ibp41i.a(line, colon + 1);
+      return colon == -1 ? "" : TextUtil.a(line, colon + 1);
     }
     public static void b(nsoftware.core.j2cs.ibp41d list, string headerText) {
       list.Clear();

@@ -338,7 +338,7 @@ namespace nsoftware.core {
 						if (encoded == null || encoded.Length == 0) {
 							throw new Exception();
 						} else {
-							encoded = ibp41i.c(ibp41i.h(encoded), "CERTIFICATE");
+							encoded = TextUtil.c(TextUtil.h(encoded), "CERTIFICATE");
 							events.ba(encoded, subjectName, issuerName, certificateStatus, chainValid);
 						}
 

@@ -56,9 +56,9 @@ namespace nsoftware.core {
 	    
 	    private ibp41au message = null;
 	    
-	    private ibp41p inputStream = null;
+	    private StreamConnection inputStream = null;
 	    
-	    private ibp41p outputStream = null;
+	    private StreamConnection outputStream = null;
 	    
 	    private IResultCallback listener = null;
 	    
@@ -76,7 +76,7 @@ namespace nsoftware.core {
 	        return dontFoldHeaders;
 	    }
 	    
-	    protected internal override System.String cw(ibp41w setting)
+	    protected internal override System.String cw(ConfigSetting setting)
 	    {
 	        if (setting.a("TempFilePath"))
 	        {
@@ -162,7 +162,7 @@ namespace nsoftware.core {
 	    
 	    public  void  a(System.String path)
 	    {
-	        tempFilePath = ibp41i.h(path);
+	        tempFilePath = TextUtil.h(path);
 	    }
 	    
 	    public  System.String h()
@@ -224,7 +224,7 @@ namespace nsoftware.core {
 	    
 	    public  void  a(ibp41au part, bool toFile)
 	    {
-	        ibp41p input = null;
+	        StreamConnection input = null;
 	        int startPosition = 0;
 	        try
 	        {
@@ -235,11 +235,11 @@ namespace nsoftware.core {
 	                case 1: 
 	                    try
 	                    {
-	                        input = new ibp41e(ibp41i.b(sourceData));
+	                        input = new ibp41e(TextUtil.b(sourceData));
 	                    }
 	                    catch (System.IO.IOException)
 	                    {
-	                        throw new LibraryException(303, "Could not open file \"" + ibp41i.b(message.sr) + "\".");
+	                        throw new LibraryException(303, "Could not open file \"" + TextUtil.b(message.sr) + "\".");
 	                    }
 	                    break;
 	                
@@ -359,7 +359,7 @@ namespace nsoftware.core {
 	        return e(index).j();
 	    }
 	    
-	    internal void  a(ibp41p source, long length)
+	    internal void  a(StreamConnection source, long length)
 	    {
 	        ibp41jd progressStream = new ibp41jd(source, length, 0, 100, this, x);
 	        BoundaryStream reader = new BoundaryStream(progressStream, ibp41d4.m);
@@ -380,13 +380,13 @@ namespace nsoftware.core {
 	        if (e().Length == 0)
 	        {
 	            message.v = length - message.u;
-	            headerBytes = ibp41i.f(b());
+	            headerBytes = TextUtil.f(b());
 	            ParseHeaders(message);
 	            parts.Add(message);
 	        }
 	        else
 	        {
-	            reader.a(ibp41i.f("--" + e()));
+	            reader.a(TextUtil.f("--" + e()));
 	            reader.a(t);
 	            message.v = reader.f() - message.u - (e().Length + 2);
 	            System.String boundary = "--" + e();
@@ -395,7 +395,7 @@ namespace nsoftware.core {
 	            {
 	                reader.a(ibp41d4.m);
 	                byte[] line = reader.g();
-	                if (ByteBuffer.c(line, ibp41i.f("--")))
+	                if (ByteBuffer.c(line, TextUtil.f("--")))
 	                {
 	                    break;
 	                }
@@ -413,7 +413,7 @@ namespace nsoftware.core {
 	                }
 	                ParseHeaders(part);
 	                part.u = reader.f();
-	                reader.a(ibp41i.e(boundary));
+	                reader.a(TextUtil.e(boundary));
 	                if (!reader.d())
 	                {
 	                    throw new LibraryException(282, "No MIME-boundary found.");
@@ -457,7 +457,7 @@ namespace nsoftware.core {
 	            catch (LibraryException)
 	            {
 	            }
-	            b(boundaryPrefix + ibp41i.a(encoder.m()));
+	            b(boundaryPrefix + TextUtil.a(encoder.m()));
 	        }
 	        if (part == message && part.i().Equals(""))
 	        {
@@ -503,19 +503,19 @@ namespace nsoftware.core {
 	        for (int i = 0; i < headers.c(); i++)
 	        {
 	            ibp41lk header = (ibp41lk) headers.b(i);
-	            a(partIndex, header.b(), ibp41i.f(header.a()));
+	            a(partIndex, header.b(), TextUtil.f(header.a()));
 	        }
 	        part.a(headers, true, part == message);
 	    }
 	    
-	    private void  WritePart(ibp41p output, int index)
+	    private void  WritePart(StreamConnection output, int index)
 	    {
 	        WritePartContent(output, e(index));
 	    }
 	    
-	    private void  WritePartContent(ibp41p output, ibp41au part)
+	    private void  WritePartContent(StreamConnection output, ibp41au part)
 	    {
-	        ibp41p input;
+	        StreamConnection input;
 	        try
 	        {
 	            if (part.f() != null)
@@ -588,19 +588,19 @@ namespace nsoftware.core {
 	        }
 	    }
 	    
-	    private void  WriteMessage(ibp41p output)
+	    private void  WriteMessage(StreamConnection output)
 	    {
 	        System.String headerText = BuildHeaders(message);
 	        try
 	        {
 	            if (includeHeaders)
 	            {
-	                output.ci(ibp41i.e(headerText));
+	                output.ci(TextUtil.e(headerText));
 	            }
 	            if (parts.c() > 0)
 	            {
-	                byte[] separator = ibp41i.e(ibp41d4.hz + "--" + e());
-	                output.ci(newlineBeforeFirstBoundary?separator:ibp41i.e("--" + e()));
+	                byte[] separator = TextUtil.e(ibp41d4.hz + "--" + e());
+	                output.ci(newlineBeforeFirstBoundary?separator:TextUtil.e("--" + e()));
 	                progress = 0;
 	                totalSize = 1;
 	                for (int i = 0; i < parts.c(); i++)
@@ -611,12 +611,12 @@ namespace nsoftware.core {
 	                {
 	                    ibp41au part = e(i);
 	                    output.ci(ibp41d4.l);
-	                    output.ci(ibp41i.e(BuildHeaders(part)));
+	                    output.ci(TextUtil.e(BuildHeaders(part)));
 	                    output.ci(ibp41d4.l);
 	                    WritePart(output, i);
 	                    output.ci(separator);
 	                }
-	                output.ci(ibp41i.e("--" + ibp41d4.hz));
+	                output.ci(TextUtil.e("--" + ibp41d4.hz));
 	            }
 	        }
 	        catch (System.IO.IOException)
@@ -640,8 +640,8 @@ namespace nsoftware.core {
 	            }
 	            currentAction = action;
 	        }
-	        ibp41p input = null;
-	        ibp41p output = null;
+	        StreamConnection input = null;
+	        StreamConnection output = null;
 	        try
 	        {
 	            switch (action)
@@ -651,13 +651,13 @@ namespace nsoftware.core {
 	                    sourceData = message.sr;
 	                    if (t.b().Length > 0)
 	                    {
-	                        headerBytes = ibp41i.a(b(), t.b());
+	                        headerBytes = TextUtil.a(b(), t.b());
 	                    }
 	                    else
 	                    {
-	                        headerBytes = ibp41i.f(b());
+	                        headerBytes = TextUtil.f(b());
 	                    }
-	                    System.String fileName = ibp41i.b(sourceData);
+	                    System.String fileName = TextUtil.b(sourceData);
 	                    input = new ibp41e(fileName);
 	                    this.a();
 	                    message.sr = sourceData;
@@ -668,11 +668,11 @@ namespace nsoftware.core {
 	                    sourceData = message.sr;
 	                    if (t.b().Length > 0)
 	                    {
-	                        headerBytes = ibp41i.a(b(), t.b());
+	                        headerBytes = TextUtil.a(b(), t.b());
 	                    }
 	                    else
 	                    {
-	                        headerBytes = ibp41i.f(b());
+	                        headerBytes = TextUtil.f(b());
 	                    }
 	                    input = new ibp41g(message.sr);
 	                    this.a();
@@ -684,11 +684,11 @@ namespace nsoftware.core {
 	                    sourceData = message.sr;
 	                    if (t.b().Length > 0)
 	                    {
-	                        headerBytes = ibp41i.a(b(), t.b());
+	                        headerBytes = TextUtil.a(b(), t.b());
 	                    }
 	                    else
 	                    {
-	                        headerBytes = ibp41i.f(b());
+	                        headerBytes = TextUtil.f(b());
 	                    }
 	                    input = inputStream;
 	                    this.a();
@@ -697,7 +697,7 @@ namespace nsoftware.core {
 	                    break;
 	                
 	                case 3: 
-	                    output = new ibp41j(ibp41i.b(message.sr));
+	                    output = new ibp41j(TextUtil.b(message.sr));
 	                    WriteMessage(output);
 	                    break;
 	                

@@ -7,12 +7,12 @@ internal class ibp41eu : ibp41c3
 {
 	private ibp41en checksum;
 	private static int TrailerLength = 4;
-	public ibp41eu(nsoftware.core.j2cs.ibp41p input) : this(input, true)
+	public ibp41eu(nsoftware.core.j2cs.StreamConnection input) : this(input, true)
 	{
 		return;
 	}
 	private bool headerRead = false;
-	public ibp41eu(nsoftware.core.j2cs.ibp41p input, bool readHeader) : base(input, new ibp41f9(), 4096)
+	public ibp41eu(nsoftware.core.j2cs.StreamConnection input, bool readHeader) : base(input, new ibp41f9(), 4096)
 	{
 		this.checksum = new ibp41en();
 		if (readHeader)

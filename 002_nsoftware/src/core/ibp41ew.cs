@@ -19,7 +19,7 @@ class ibp41ew : System.ICloneable {
 	}
 
 	public void setValue(byte[] value) {
-		this.value = ibp41i.h(value);
+		this.value = TextUtil.h(value);
 	}
 		
 	public object Clone() {

@@ -19,7 +19,7 @@ namespace nsoftware.core {
     private int level = 4;
     private bool leaveOpen = false;
     public Stream b(Stream input) {
-      nsoftware.core.j2cs.ibp41p buffer = new nsoftware.core.j2cs.ibp41p(input);
+      nsoftware.core.j2cs.StreamConnection buffer = new nsoftware.core.j2cs.StreamConnection(input);
       try {
         ibp41c3 decompressor = null;
         if (d == c) {
@@ -42,7 +42,7 @@ namespace nsoftware.core {
       }
     }
     public Stream a(Stream output) {
-      nsoftware.core.j2cs.ibp41p buffer = new nsoftware.core.j2cs.ibp41p(output);
+      nsoftware.core.j2cs.StreamConnection buffer = new nsoftware.core.j2cs.StreamConnection(output);
       ibp41h0 compressor = null;
       if (d == c) {
         compressor = new ibp41hl(buffer);

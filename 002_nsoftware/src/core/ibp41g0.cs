@@ -88,8 +88,8 @@ internal class ibp41g0 : ibp41d4 {
 
 	protected internal static byte[] stripPemArmor(byte[] b) {
 			ibp41o m = new ibp41o(HEADER_RE, 4);
-			if (m.a(ibp41i.a(b))) {
-				b = readB64(ibp41i.e(m.a(9)));
+			if (m.a(TextUtil.a(b))) {
+				b = readB64(TextUtil.e(m.a(9)));
 			}
 			return b;
 	}
@@ -108,14 +108,14 @@ internal class ibp41g0 : ibp41d4 {
 		return tmp_h;
 	}
 	public static byte[] readB64(byte[] bytes) {
-		if (!ibp41i.c(bytes)) {
-			bytes = ibp41i.b(1, bytes);
+		if (!TextUtil.c(bytes)) {
+			bytes = TextUtil.b(1, bytes);
 		}
 		return bytes;
 	}
 
 	public static byte[] decryptCert(byte[] cipherText, string password, string cipher, byte[] iv, bool zeroIv) {
-		if (cipher != null && !(ibp41i.b(cipher, "none"))) {
+		if (cipher != null && !(TextUtil.b(cipher, "none"))) {
 			SymmetricAlgorithm ee = null;
 			byte[] bytes = null, srin = null;
 			if (cipher.Equals("DES-EDE3-CBC") || cipher.Equals("3des-cbc")) {
@@ -152,7 +152,7 @@ internal class ibp41g0 : ibp41d4 {
 		if (mString.IndexOf(chars) >= 0) {
 			return true;
 		} else {
-			string[] abterms = ibp41i.a(chars, ", ", true);
+			string[] abterms = TextUtil.a(chars, ", ", true);
 			chars = "";
 			for (int j = 0; j < abterms.Length; j++) {
 				string temp = abterms[j];

@@ -172,12 +172,12 @@ namespace nsoftware.core {
 
 		public override void  dv(ibp41de encoder)
 		{
-			encoder.b(ibp41i.f(a), ug);
+			encoder.b(TextUtil.f(a), ug);
 		}
 
 		public override void  dw(ibp41de decoder)
 		{
-			a = ibp41i.b(decoder.c());
+			a = TextUtil.b(decoder.c());
 			ug = decoder.t(); //take the type from the decoded value
 		}
 	}

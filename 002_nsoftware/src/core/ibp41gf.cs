@@ -1,5 +1,4 @@
 using ibp41a = nsoftware.Sys.Internal.Public.ibp41a;
-using ibp41p = nsoftware.core.j2cs.ibp41p;
 using ibp41r = nsoftware.core.j2cs.ibp41r;
 using System;
 using System.Net.Sockets;
@@ -36,7 +35,7 @@ namespace nsoftware.core
 		private static byte[] wildcardHash;
 		private ibp41i1 eventRelay = null;
 		private bool fireStatusFromMainThread = false;
-		private j2cs.ibp41p dataSink = null;
+		private j2cs.StreamConnection dataSink = null;
 		protected internal bool z = true;
 		private bool pauseOnModeFlag = true;
 		protected ibp41km kh = null;
@@ -113,7 +112,7 @@ namespace nsoftware.core
 		/// </summary>
 		/// <param name="setting">Configuration parameters.</param>
 		/// <returns>The current value when reading a setting, otherwise an empty string.</returns>
-		protected internal override string cw(ibp41w setting)
+		protected internal override string cw(ConfigSetting setting)
 		{
 			if (setting.a("LocalHost"))
 			{
@@ -1931,13 +1930,13 @@ namespace nsoftware.core
 					byte[] hash = cert.r();
 					if (!accept[0] && hash.Length > 0)
 					{
-						if (ibp41i.a(hash, wildcardHash))
+						if (TextUtil.a(hash, wildcardHash))
 						{
 							accept[0] = true;
 						}
 						else
 						{
-							accept[0] = ibp41i.b(hash, certificate);
+							accept[0] = TextUtil.b(hash, certificate);
 						}
 					}
 				}

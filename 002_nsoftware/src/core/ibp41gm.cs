@@ -69,7 +69,7 @@ namespace nsoftware.core {
 					
 					switch (method) {
 						case 0: 
-							d(ibp41i.f(BuildQuery()));
+							d(TextUtil.f(BuildQuery()));
 							base.e(2);
 							break;
 						
@@ -78,7 +78,7 @@ namespace nsoftware.core {
 							nsoftware.core.j2cs.ibp41d parts = multipart.j();
 							for (int i = 0; i < ap(); i++) {
 								ibp41e6 formVar = k(i);
-								formVar.a(ibp41i.f(formVar.a()));
+								formVar.a(TextUtil.f(formVar.a()));
 								formVar.a(0);
 								formVar.j("Content-Disposition: form-data; name=\"" + formVar.m() + "\"" + ibp41d4.hz);
 								parts.Add((object) formVar);

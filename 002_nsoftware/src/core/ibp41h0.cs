@@ -3,7 +3,7 @@ using System.IO;
 using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
-  internal class ibp41h0 : nsoftware.core.j2cs.ibp41p {
+  internal class ibp41h0 : nsoftware.core.j2cs.StreamConnection {
   protected internal ibp41j3 qf = null;
   protected internal IStreamControl qg = null;
     public ibp41h0() {
@@ -11,7 +11,7 @@ namespace nsoftware.core {
       qf = null;
       d = false;
     }
-    public ibp41h0(nsoftware.core.j2cs.ibp41p output) {
+    public ibp41h0(nsoftware.core.j2cs.StreamConnection output) {
       qg = new ibp41lp(output, null);
       qf = new ibp41j3(qg);
       c = false;

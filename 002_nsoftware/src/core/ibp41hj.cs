@@ -543,7 +543,7 @@ namespace nsoftware.core {
       base.a(0L);
       b0().Clear();
       if (base.h.Length > 0)
-        d(ibp41i.f(base.h));
+        d(TextUtil.f(base.h));
 
       try {
         if (ac() == 29 || ac() == 44 || ac() == 45 || ac() == 47 || ac() == 48 || ac() == 52 || ac() == 59 || ac() == 46 || ac() == 60 || ac() == 10) {
@@ -556,8 +556,8 @@ namespace nsoftware.core {
           int colon = host.LastIndexOf(":");
           if (colon < start)
             colon = -1;
-          int port = colon == -1 ? 1129 : int.Parse(ibp41i.a(host, colon + 1));
-          host = ibp41i.a(host, start, colon == -1 ? host.Length : colon);
+          int port = colon == -1 ? 1129 : int.Parse(TextUtil.a(host, colon + 1));
+          host = TextUtil.a(host, start, colon == -1 ? host.Length : colon);
           ob = 2;
           od = 1;
           u(1);
@@ -574,25 +574,25 @@ namespace nsoftware.core {
           b8();
         }
         else if (base.h.Length > 0) {
-          d(ibp41i.f(base.h));
+          d(TextUtil.f(base.h));
           n(2);
         }
         else
           @as();
       }
       catch (LibraryException error) {
-        base.c.aia = ibp41i.a(bn());
+        base.c.aia = TextUtil.a(bn());
         if (ac() == 29 || ac() == 46)
           bm(bn());
 
         throw error;
       }
 
-      base.c.aia = ibp41i.a(bn());
+      base.c.aia = TextUtil.a(bn());
       bm(bn());
     }
 
-    protected internal override string cw(ibp41w setting) {
+    protected internal override string cw(ConfigSetting setting) {
       if (setting.a("Referer")) {
         if (setting.a())
           return bk();
@@ -669,9 +669,9 @@ namespace nsoftware.core {
         bool isCredit = ibp41fq.a[36].g[3].Equals("CreditCardCredit");
         if (setting.a())
           return isCredit ? "Credit" : "Refund";
-        if (ibp41i.b(setting.c(), "Credit"))
+        if (TextUtil.b(setting.c(), "Credit"))
           ibp41fq.a[36].g[3] = "CreditCardCredit";
-        else if (ibp41i.b(setting.c(), "Refund"))
+        else if (TextUtil.b(setting.c(), "Refund"))
           ibp41fq.a[36].g[3] = "CreditCardRefund";
         else
           throw new LibraryException(202, "Unknown config setting.");
@@ -689,7 +689,7 @@ namespace nsoftware.core {
         return "";
       }
       else if (setting.a("ParseResponse")) {
-        bm(ibp41i.e(setting.c()));
+        bm(TextUtil.e(setting.c()));
         return ibp41d4.hx;
       }
       else
@@ -813,7 +813,7 @@ namespace nsoftware.core {
 
           for (int index = 0; index < 28; index++) {
             string[] names = ibp41fq.a[ac()].c;
-            if (ibp41i.b(names[index], "NULL") || (FieldValueOrEmpty(index).Length <= 0 && ac() != 49))
+            if (TextUtil.b(names[index], "NULL") || (FieldValueOrEmpty(index).Length <= 0 && ac() != 49))
               continue;
 
             buffer.b(0);
@@ -826,7 +826,7 @@ namespace nsoftware.core {
                 if (gateway == 8 || gateway == 53) {
                   f(names[index], MonthNames[card.a()]);
                 }
-                else if (ibp41i.b(names[1], "NULL")) {
+                else if (TextUtil.b(names[1], "NULL")) {
                   buffer.a(FieldValueOrEmpty(0));
                   if (gateway == 39)
                     buffer.a("/");
@@ -856,7 +856,7 @@ namespace nsoftware.core {
               }
               case 20: {
                 string[] types = ibp41fq.a[ac()].g;
-                if (ibp41i.b(types[w()], "NULL")) {
+                if (TextUtil.b(types[w()], "NULL")) {
                   string message = "Invalid transaction type for this Gateway. Please see help file.";
                   throw new LibraryException(511, message);
                 }
@@ -870,7 +870,7 @@ namespace nsoftware.core {
                 }
 
                 string[] cardTypes = ibp41fq.a[ac()].h;
-                if (ibp41i.b(cardTypes[card.d()], "NULL")) {
+                if (TextUtil.b(cardTypes[card.d()], "NULL")) {
                   string message = "Invalid credit card type for this Gateway. Please see help file.";
                   throw new LibraryException(511, message);
                 }
@@ -1019,7 +1019,7 @@ namespace nsoftware.core {
       string headers = "Content-Transfer-Encoding: text\r\nMIME-Version: 1.0\r\nRequest-Number: 1\r\nDocument-Type: Request\r\nInterface-Version: IBiz E-Payment Integrator V3.3";
       az(headers);
       a1("application/PTI40");
-      d(ibp41i.f(request.b()));
+      d(TextUtil.f(request.b()));
     }
 
     private void BuildLinkPointRequest() {
@@ -1053,7 +1053,7 @@ namespace nsoftware.core {
       ReplaceToken(request, "ADDRNUM", addressNumber.b());
       ReplaceToken(request, "TESTMODE", testModeData.b());
       a1("application/url-encoded");
-      d(ibp41i.f(request.b()));
+      d(TextUtil.f(request.b()));
     }
 
     private void BuildEwayRequest() {
@@ -1091,7 +1091,7 @@ namespace nsoftware.core {
         url += "/xmlpayment.asp";
 
       a4(url);
-      d(ibp41i.f(request.b()));
+      d(TextUtil.f(request.b()));
     }
 
     private void BuildGoEMerchantRequest() {
@@ -1152,7 +1152,7 @@ namespace nsoftware.core {
       request.a(footer);
       ReplaceFieldTokens(request);
       a1("text/xml");
-      d(ibp41i.f(request.b()));
+      d(TextUtil.f(request.b()));
     }
 
     protected internal void f(int type) {
@@ -1214,7 +1214,7 @@ namespace nsoftware.core {
       ReplaceToken(request, "TRANSID", w() == 4 ? transactionRef : "");
       ReplaceToken(request, "VOICEAUTH", w() == 5 ? voiceAuth : "");
       ReplaceFieldTokens(request);
-      d(ibp41i.f(request.b()));
+      d(TextUtil.f(request.b()));
     }
 
     private void ReplaceFieldTokens(nsoftware.core.j2cs.ibp41a template) {
@@ -1294,7 +1294,7 @@ namespace nsoftware.core {
           }
 
           string name = token.b();
-          if (ibp41i.b(name, tokenName)) {
+          if (TextUtil.b(name, tokenName)) {
             result.a(value);
           }
           else {
@@ -1337,7 +1337,7 @@ namespace nsoftware.core {
       ByteBuffer data = new ByteBuffer();
       ByteBuffer avsData = new ByteBuffer();
       nsoftware.core.j2cs.ibp41a wrapped = new nsoftware.core.j2cs.ibp41a();
-      data.b(ibp41i.a(response).Trim());
+      data.b(TextUtil.a(response).Trim());
       XmlParser parser = new XmlParser(null, base.x);
       switch (gateway) {
         case 1:
@@ -1412,7 +1412,7 @@ namespace nsoftware.core {
           char delimiter = ',';
           for (int index = 0; index < agd.c(); index++) {
             ibp41gz field = (ibp41gz) agd.d(index);
-            if (ibp41i.b("x_delim_char", field.c())) {
+            if (TextUtil.b("x_delim_char", field.c())) {
               delimiter = field.a()[0];
             }
           }
@@ -1431,11 +1431,11 @@ namespace nsoftware.core {
 
           ByteBuffer hashData = new ByteBuffer();
           hashData.a(age);
-          hashData.e(ibp41i.e(m()));
-          hashData.e(ibp41i.e(base.c.a()));
-          hashData.e(ibp41i.e(ad()));
-          string hash = ibp41i.b(ibp41i.a(8, ibp41i.a(6, hashData.f())));
-          if (!ibp41i.b(hash, base.g.b(37))) {
+          hashData.e(TextUtil.e(m()));
+          hashData.e(TextUtil.e(base.c.a()));
+          hashData.e(TextUtil.e(ad()));
+          string hash = TextUtil.b(TextUtil.a(8, TextUtil.a(6, hashData.f())));
+          if (!TextUtil.b(hash, base.g.b(37))) {
             throw new LibraryException(542, "Hash data returned from server differs from computed hash. (Use Config method to add HASHVALUE).");
           }
 
@@ -1495,7 +1495,7 @@ namespace nsoftware.core {
 
             int end = base.c.m().LastIndexOf(")");
             if (start != -1 && end != -1 && start < end) {
-              base.c.ahy = ibp41i.a(base.c.m(), start + marker.Length, end);
+              base.c.ahy = TextUtil.a(base.c.m(), start + marker.Length, end);
             }
 
           }
@@ -1513,7 +1513,7 @@ namespace nsoftware.core {
         }
         case 5: {
           ParseDelimited(data.d(), ',', true);
-          if (ibp41i.b(base.c.aif, "\"authorized\"")) {
+          if (TextUtil.b(base.c.aif, "\"authorized\"")) {
             base.c.ahy = "0";
           }
           else {
@@ -1541,7 +1541,7 @@ namespace nsoftware.core {
           break;
         }
         case 11: {
-          data.a(ibp41i.e(rawResponse));
+          data.a(TextUtil.e(rawResponse));
           int index = data.d().IndexOf('?');
           if (index == -1)
             throw new LibraryException(512, "Truncated response from Gateway.");
@@ -1559,7 +1559,7 @@ namespace nsoftware.core {
           switch (base.g.b(0)[1]) {
             case 'Y': {
               this.a(0, "0");
-              base.c.ahw = ibp41i.a(base.g.b(0), base.g.b(0).Length - 7);
+              base.c.ahw = TextUtil.a(base.g.b(0), base.g.b(0).Length - 7);
               break;
             }
             case 'N': {
@@ -1576,7 +1576,7 @@ namespace nsoftware.core {
             }
           }
 
-          base.c.aif = ibp41i.a(base.g.b(0), 2, base.g.b(0).Length - 3);
+          base.c.aif = TextUtil.a(base.g.b(0), 2, base.g.b(0).Length - 3);
           if (base.g.a() >= 2 && base.g.b(1).Length > 5) {
             base.c.ahx = base.c.ahx + base.g.b(1)[base.g.b(1).Length - 3];
           }
@@ -1587,7 +1587,7 @@ namespace nsoftware.core {
           break;
         }
         case 4: {
-          if (!ibp41i.b(data.d(), "TRANSACTION APPROVED\r\n")) {
+          if (!TextUtil.b(data.d(), "TRANSACTION APPROVED\r\n")) {
             this.a(0, "0");
             this.a(0, "1");
           }
@@ -1664,7 +1664,7 @@ namespace nsoftware.core {
           wrapped.a("<root>").a(data.d()).a("</root>");
           a(ibp41fq.a[ac()].d, wrapped.b(), "/root/");
           if (base.c.ahz.Length >= 4) {
-            base.c.ahz = ibp41i.a(base.c.ahz, 3, 4);
+            base.c.ahz = TextUtil.a(base.c.ahz, 3, 4);
           }
           else
             base.c.ahz = "";
@@ -1697,7 +1697,7 @@ namespace nsoftware.core {
           break;
         }
         case 31: {
-          int index = data.d(ibp41i.f("response_order_id"));
+          int index = data.d(TextUtil.f("response_order_id"));
           if (index != -1) {
             data.a(data.d(index));
             string text = a(data.d(), "<br>", "\n");
@@ -1915,10 +1915,10 @@ namespace nsoftware.core {
           if (parser.q() != null) {
             for (int index = 0; index < parser.q().c(); index++) {
               ibp41je attribute = (ibp41je) parser.q().d(index);
-              data.e(ibp41i.e(attribute.c()));
-              data.e(ibp41i.e("="));
-              data.e(ibp41i.e(attribute.b()));
-              data.e(ibp41i.e("\n"));
+              data.e(TextUtil.e(attribute.c()));
+              data.e(TextUtil.e("="));
+              data.e(TextUtil.e(attribute.b()));
+              data.e(TextUtil.e("\n"));
             }
 
           }
@@ -1927,12 +1927,12 @@ namespace nsoftware.core {
           break;
         }
         case 40: {
-          int index = data.d(ibp41i.e("\n"));
+          int index = data.d(TextUtil.e("\n"));
           if (index != -1)
             data.a(data.d(index + 1));
 
           ParseNameValue(data.d());
-          avsData.a(ibp41i.e(base.c.c()));
+          avsData.a(TextUtil.e(base.c.c()));
           base.c.ahx = "";
           string[] avsFields = new string[] { "-1", "-1", "1", "5", "-1", "-1", "7", "-1", "-1", "-1" };
           if (avsData.d().Length != 0)
@@ -1945,7 +1945,7 @@ namespace nsoftware.core {
           break;
         }
         case 58: {
-          int end = data.d(ibp41i.e("----"));
+          int end = data.d(TextUtil.e("----"));
           if (end != -1)
             data.a(data.b(0, end));
 
@@ -2036,7 +2036,7 @@ namespace nsoftware.core {
       string[] codes = ibp41fq.a[gateway].i;
       string responseCode = base.c.b();
       for (int index = 0; index < codes.Length; index++) {
-        if (codes[index] != null && ibp41i.b(responseCode, codes[index]))
+        if (codes[index] != null && TextUtil.b(responseCode, codes[index]))
           base.c.aih = true;
       }
 
@@ -2053,14 +2053,14 @@ namespace nsoftware.core {
       start += 37;
       int end = text.IndexOf("<!--", start);
       if (end == -1)
-        text = ibp41i.a(text, start);
+        text = TextUtil.a(text, start);
       else
-        text = ibp41i.a(text, start, end);
+        text = TextUtil.a(text, start, end);
 
       fields.p(text);
       for (int field = 0; field < fields.b(); field++) {
         for (int index = 0; index < 10; index++) {
-          if (ibp41i.b(fields.b(field), ibp41fq.a[ac()].d[index])) {
+          if (TextUtil.b(fields.b(field), ibp41fq.a[ac()].d[index])) {
             this.a(index, fields.a(field));
           }
         }
@@ -2095,15 +2095,15 @@ namespace nsoftware.core {
       if (separator == -1)
         return;
 
-      string namesText = ibp41i.b(data.b(0, separator));
-      string valuesText = ibp41i.b(data.d(separator + 1));
+      string namesText = TextUtil.b(data.b(0, separator));
+      string valuesText = TextUtil.b(data.d(separator + 1));
       ibp41ai names = new ibp41ai(0);
       ibp41ai values = new ibp41ai(0);
       ExtractQuoted(namesText, names);
       ExtractQuoted(valuesText, values);
       for (int index = 0; index < names.a(); index++) {
         for (int field = 0; field < 10; field++) {
-          if (ibp41i.b(ibp41fq.a[gateway].d[field], names.b(index)))
+          if (TextUtil.b(ibp41fq.a[gateway].d[field], names.b(index)))
             this.a(field, values.b(index));
         }
       }
@@ -2123,7 +2123,7 @@ namespace nsoftware.core {
         if (close == -1)
           return;
 
-        list.a(ibp41i.a(text, open + 1, close));
+        list.a(TextUtil.a(text, open + 1, close));
       }
 
     }
@@ -2161,7 +2161,7 @@ namespace nsoftware.core {
             buffer.a("&USER=" + m());
 
           i(0);
-          d(ibp41i.e(buffer.b()));
+          d(TextUtil.e(buffer.b()));
           break;
         }
         case 12:
@@ -2231,7 +2231,7 @@ namespace nsoftware.core {
         case 38:
         case 67: {
           if (gatewayUrl.EndsWith("/"))
-            gatewayUrl = ibp41i.a(gatewayUrl, 0, gatewayUrl.Length - 1);
+            gatewayUrl = TextUtil.a(gatewayUrl, 0, gatewayUrl.Length - 1);
 
           gatewayUrl += "/gateway/service/";
           bool directRefund = agd.IndexOf((object) "RelatedVPSTxID") == -1;
@@ -2287,7 +2287,7 @@ namespace nsoftware.core {
 
           buffer.a("");
           i(0);
-          d(ibp41i.e(buffer.b()));
+          d(TextUtil.e(buffer.b()));
           break;
         }
         case 14: {
@@ -2521,7 +2521,7 @@ namespace nsoftware.core {
         b(request, "start_date", startMonth + "/" + startYear);
 
       request.a("</XMLRequest>");
-      d(ibp41i.e(request.b()));
+      d(TextUtil.e(request.b()));
       return 0;
     }
 
@@ -2663,7 +2663,7 @@ namespace nsoftware.core {
       request.a("    </requestMessage>\n");
       request.a("  </soap:Body>\n");
       request.a("</soap:Envelope>");
-      d(ibp41i.e(request.b()));
+      d(TextUtil.e(request.b()));
     }
 
     private void ParseFixedResponse(string response) {
@@ -2673,17 +2673,17 @@ namespace nsoftware.core {
       if (response.Length < 57)
         throw new LibraryException(512, "Server response truncated.");
 
-      base.c.ahy = ibp41i.a(response, 1, 2);
-      base.c.ahw = ibp41i.a(response, 2, 8);
-      base.c.aif = ibp41i.a(response, 8, 40);
-      base.c.ahz = ibp41i.a(response, 42, 43);
-      base.c.ahx = ibp41i.a(response, 43, 44);
-      base.c.aig = ibp41i.a(response, 46, 56);
+      base.c.ahy = TextUtil.a(response, 1, 2);
+      base.c.ahw = TextUtil.a(response, 2, 8);
+      base.c.aif = TextUtil.a(response, 8, 40);
+      base.c.ahz = TextUtil.a(response, 42, 43);
+      base.c.ahx = TextUtil.a(response, 43, 44);
+      base.c.aig = TextUtil.a(response, 46, 56);
       int end = response.IndexOf('\u001C', 57);
       if (end == -1)
-        base.c.aid = ibp41i.a(response, 57);
+        base.c.aid = TextUtil.a(response, 57);
       else
-        base.c.aid = ibp41i.a(response, 57, end);
+        base.c.aid = TextUtil.a(response, 57, end);
 
     }
 

@@ -4,7 +4,7 @@ namespace nsoftware.core {
 	/// then the CRC-32 and the size of the data.
 	/// </summary>
 	internal class ibp41hl : ibp41h0 {
-	    public ibp41hl(nsoftware.core.j2cs.ibp41p stream) : base(stream) {
+	    public ibp41hl(nsoftware.core.j2cs.StreamConnection stream) : base(stream) {
 	    }
 
 	    private static byte[] gzipHeader = new byte[]{31, 139, 8, 0, 0, 0, 0, 0, 0, 255};

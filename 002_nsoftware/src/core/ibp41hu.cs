@@ -230,11 +230,11 @@ namespace nsoftware.core
         int colonIndex = entry.IndexOf(":");
         if (equalsIndex < 0 && colonIndex > -1 && !scheme.Equals("socks"))
         {
-          return ibp41i.a(entry, 0, colonIndex);
+          return TextUtil.a(entry, 0, colonIndex);
         }
         else if (colonIndex > -1 && entry.StartsWith(scheme + "="))
         {
-          return ibp41i.a(entry, equalsIndex + 1, colonIndex);
+          return TextUtil.a(entry, equalsIndex + 1, colonIndex);
         }
       }
       return ibp41d4.hx;
@@ -251,7 +251,7 @@ namespace nsoftware.core
         int colonIndex = entry.IndexOf(":");
         if (colonIndex > -1 && ((equalsIndex < 0 && !scheme.Equals("socks")) || entry.StartsWith(scheme + "=")))
         {
-          return int.Parse(ibp41i.a(entry, colonIndex + 1));
+          return int.Parse(TextUtil.a(entry, colonIndex + 1));
         }
       }
       return 0;
@@ -276,7 +276,7 @@ namespace nsoftware.core
       {
         throw new LibraryException(152, "No server specified in URL.");
       }
-      else if (!kt && !ibp41i.b(urlScheme, "http"))
+      else if (!kt && !TextUtil.b(urlScheme, "http"))
       {
         throw new LibraryException(153, "Specified URLScheme is invalid.");
       }
@@ -294,11 +294,11 @@ namespace nsoftware.core
         base.be(urlServer);
         s(urlPort);
       }
-      if (ibp41i.b(urlScheme, "http"))
+      if (TextUtil.b(urlScheme, "http"))
       {
         u(SslOff);
       }
-      else if (kt && ibp41i.b(urlScheme, "https"))
+      else if (kt && TextUtil.b(urlScheme, "https"))
       {
         u(SslOn);
       }
@@ -349,8 +349,8 @@ namespace nsoftware.core
           request.a(":" + urlPort);
         }
       }
-      string headerStart = otherHeaders.Length > 4 ? ibp41i.a(otherHeaders, 0, 5) : "";
-      bool hasHostHeader = ibp41i.b(headerStart, "host:");
+      string headerStart = otherHeaders.Length > 4 ? TextUtil.a(otherHeaders, 0, 5) : "";
+      bool hasHostHeader = TextUtil.b(headerStart, "host:");
       request.a((absoluteUri ? url : urlPath) + " HTTP/" + httpVersion + ibp41d4.hz);
       if (!hasHostHeader && !absoluteUri)
       {
@@ -559,7 +559,7 @@ namespace nsoftware.core
         readResponse();
       }
     }
-    private void uploadStream(j2cs.ibp41p source)
+    private void uploadStream(j2cs.StreamConnection source)
     {
       int count = 0;
       byte[] buffer = new byte[8192];
@@ -567,7 +567,7 @@ namespace nsoftware.core
       {
         if (useChunkedEncoding)
         {
-          e(ibp41i.a(count) + ibp41d4.hz, 1);
+          e(TextUtil.a(count) + ibp41d4.hz, 1);
         }
         a(buffer, 0, count, 2);
         if (useChunkedEncoding)
@@ -602,7 +602,7 @@ namespace nsoftware.core
         j2cs.ibp41r tokens = new j2cs.ibp41r(line);
         tokens.b();
         string code = tokens.b();
-        return ibp41i.a(line, line.IndexOf(code) + code.Length + 1);
+        return TextUtil.a(line, line.IndexOf(code) + code.Length + 1);
       }
       catch (Exception)
       {
@@ -679,7 +679,7 @@ namespace nsoftware.core
           }
           nw = null;
         }
-        string message = "HTTP protocol error. " + ibp41i.a(statusLine, statusLine.IndexOf(' ') + 1) + ".";
+        string message = "HTTP protocol error. " + TextUtil.a(statusLine, statusLine.IndexOf(' ') + 1) + ".";
         throw new LibraryException(151, message);
       }
     }
@@ -734,7 +734,7 @@ namespace nsoftware.core
         if (end > start && header[end - 1] == '"')
           end--;
       }
-      return ibp41i.a(header, start, end);
+      return TextUtil.a(header, start, end);
     }
     private void parseAuthenticateHeader(string header)
     {
@@ -768,7 +768,7 @@ namespace nsoftware.core
         digestOpaque = ibp41hu.a(header, "opaque");
         if (digestQop.Length > 0)
         {
-          string[] options = ibp41i.a(digestQop, ",", true);
+          string[] options = TextUtil.a(digestQop, ",", true);
           digestQop = "";
           for (int index = 0; index < options.Length; index++)
           {
@@ -822,7 +822,7 @@ namespace nsoftware.core
           {
             ByteBuffer headerBuffer = responseHeaders.c(line);
             headerBuffer.e(ibp41d4.l);
-            string header = ibp41i.a(line);
+            string header = TextUtil.a(line);
             string name = ibp41do.b(header);
             string value = ibp41do.a(header);
             if (redirectLocation.Length == 0)
@@ -845,7 +845,7 @@ namespace nsoftware.core
             }
             else if (name.StartsWith("proxy-connection"))
             {
-              if (ibp41i.b(value, "close"))
+              if (TextUtil.b(value, "close"))
               {
                 proxyConnectionClose = true;
               }
@@ -1029,7 +1029,7 @@ namespace nsoftware.core
             {
               try
               {
-                bytesRemaining = parseNonNegative(ibp41i.a(line).Trim(), 16);
+                bytesRemaining = parseNonNegative(TextUtil.a(line).Trim(), 16);
                 if (bytesRemaining == 0)
                 {
                   transferMode = TransferTrailer;
@@ -1059,7 +1059,7 @@ namespace nsoftware.core
             {
               ByteBuffer headerBuffer = responseHeaders.c(line);
               headerBuffer.e(ibp41d4.l);
-              string header = ibp41i.a(line);
+              string header = TextUtil.a(line);
               string name = ibp41do.b(header);
               string value = ibp41do.a(header);
               if (redirectLocation.Length == 0)
@@ -1280,7 +1280,7 @@ namespace nsoftware.core
               string[] userName = new string[] { user };
               string[] pass = new string[] { password };
               parseUrl(redirectLocation, scheme, server, path, userName, pass, port, true);
-              allowed = ibp41i.b(urlScheme, scheme[0]);
+              allowed = TextUtil.b(urlScheme, scheme[0]);
               break;
             }
         }
@@ -1487,7 +1487,7 @@ namespace nsoftware.core
       {
         if (redirect)
         {
-          if (ibp41i.b(address, url))
+          if (TextUtil.b(address, url))
           {
             a(false, false);
             string message = "Attempting to redirect to identical URL.  Aborting connection.";
@@ -1514,9 +1514,9 @@ namespace nsoftware.core
         }
         url = address;
         parseUrl(address, scheme, server, path, userName, pass, port, redirect);
-        bool sameHost = ibp41i.b(urlServer, server[0]) && urlPort == port[0];
+        bool sameHost = TextUtil.b(urlServer, server[0]) && urlPort == port[0];
         urlPath = path[0];
-        if ((!ibp41i.b(urlScheme, scheme[0]) || !ibp41i.b(urlServer, server[0]) || urlPort != port[0]))
+        if ((!TextUtil.b(urlScheme, scheme[0]) || !TextUtil.b(urlServer, server[0]) || urlPort != port[0]))
         {
           a(false, false);
         }
@@ -1557,28 +1557,28 @@ namespace nsoftware.core
       if (index > -1)
       {
         int end = address.IndexOf("]", index);
-        bracketedHost = ibp41i.a(address, index, end + 1);
-        address = ibp41i.a(address, 0, index) + ibp41i.a(address, end + 1);
+        bracketedHost = TextUtil.a(address, index, end + 1);
+        address = TextUtil.a(address, 0, index) + TextUtil.a(address, end + 1);
       }
       index = address.IndexOf("?");
       if (index > -1)
       {
-        query = ibp41i.a(address, index + 1);
-        address = ibp41i.a(address, 0, index);
+        query = TextUtil.a(address, index + 1);
+        address = TextUtil.a(address, 0, index);
       }
       index = address.IndexOf("://");
       if (index > -1)
       {
-        string foundScheme = scheme[0] = ibp41i.a(address, 0, index);
-        if (ibp41i.b(foundScheme, "http"))
+        string foundScheme = scheme[0] = TextUtil.a(address, 0, index);
+        if (TextUtil.b(foundScheme, "http"))
         {
           port[0] = 80;
         }
-        else if (ibp41i.b(foundScheme, "https"))
+        else if (TextUtil.b(foundScheme, "https"))
         {
           port[0] = 443;
         }
-        address = ibp41i.a(address, index + 3);
+        address = TextUtil.a(address, index + 3);
       }
       if (index < 0 && redirect)
       {
@@ -1590,7 +1590,7 @@ namespace nsoftware.core
         {
           if (address[0] == '.' && address[1] == '/')
           {
-            address = ibp41i.a(address, 2);
+            address = TextUtil.a(address, 2);
           }
           int directoryLength = path[0].Length;
           while (directoryLength > 0 && path[0][directoryLength - 1] != '/')
@@ -1610,8 +1610,8 @@ namespace nsoftware.core
         index = address.IndexOf("/");
         if (index > -1)
         {
-          path[0] = ibp41i.a(address, index);
-          address = ibp41i.a(address, 0, index);
+          path[0] = TextUtil.a(address, index);
+          address = TextUtil.a(address, 0, index);
         }
         index = address.IndexOf(":");
         if (index > -1)
@@ -1623,20 +1623,20 @@ namespace nsoftware.core
         }
         if (index > -1)
         {
-          port[0] = int.Parse(ibp41i.a(address, index + 1));
-          address = ibp41i.a(address, 0, index);
+          port[0] = int.Parse(TextUtil.a(address, index + 1));
+          address = TextUtil.a(address, 0, index);
         }
         server[0] = address;
         index = address.IndexOf("@");
         if (index > -1)
         {
-          server[0] = ibp41i.a(address, index + 1);
-          address = ibp41i.a(address, 0, index);
+          server[0] = TextUtil.a(address, index + 1);
+          address = TextUtil.a(address, 0, index);
           index = address.IndexOf(":");
           if (index > -1)
           {
-            pass[0] = ibp41i.a(address, index + 1);
-            address = ibp41i.a(address, 0, index);
+            pass[0] = TextUtil.a(address, index + 1);
+            address = TextUtil.a(address, 0, index);
           }
           userName[0] = address;
         }
@@ -1667,9 +1667,9 @@ namespace nsoftware.core
     {
       urlEncoder.a('/', !isQuery);
       urlEncoder.a('=', isQuery);
-      urlEncoder.a(ibp41i.f(text));
+      urlEncoder.a(TextUtil.f(text));
       urlEncoder.t();
-      return ibp41i.b(urlEncoder.m());
+      return TextUtil.b(urlEncoder.m());
     }
     public string bm()
     {
@@ -1689,7 +1689,7 @@ namespace nsoftware.core
     }
     public void d(byte[] data)
     {
-      postData = ibp41i.h(data);
+      postData = TextUtil.h(data);
     }
     public void a1(string value)
     {
@@ -1714,7 +1714,7 @@ namespace nsoftware.core
     {
       if (pb == null)
         return "";
-      return ibp41i.b(pb.f());
+      return TextUtil.b(pb.f());
     }
     public bool bu()
     {
@@ -1745,7 +1745,7 @@ namespace nsoftware.core
           be.nh = ibp41d4.hx;
           if (!(be.e().Length == 0 && be.i().Length == 0))
           {
-            be.nh = "Basic " + ibp41i.a(1, be.e() + ibp41d4.h + be.i());
+            be.nh = "Basic " + TextUtil.a(1, be.e() + ibp41d4.h + be.i());
           }
           break;
         case AuthDigest:
@@ -1772,7 +1772,7 @@ namespace nsoftware.core
           authorization = ibp41d4.hx;
           if (!(user.Length == 0 && password.Length == 0))
           {
-            authorization = "Basic " + ibp41i.a(1, user + ibp41d4.h + password);
+            authorization = "Basic " + TextUtil.a(1, user + ibp41d4.h + password);
           }
           break;
         case AuthDigest:
@@ -1806,12 +1806,12 @@ namespace nsoftware.core
       header.a(", algorithm=\"" + digestAlgorithm + "\"");
       header.a(", uri=\"" + bm() + "\"");
       header.a(", nonce=\"" + digestNonce + "\"");
-      byte[] nonceCount = ibp41i.a(8, ibp41i.a(digestNonceCount = digestNonceCount + 1, 4));
-      header.a(", nc=" + ibp41i.b(nonceCount));
+      byte[] nonceCount = TextUtil.a(8, TextUtil.a(digestNonceCount = digestNonceCount + 1, 4));
+      header.a(", nc=" + TextUtil.b(nonceCount));
       string cnonce = digestCnonce;
       if (cnonce.StartsWith("*"))
       {
-        cnonce = ibp41i.a(cnonce, 1);
+        cnonce = TextUtil.a(cnonce, 1);
       }
       header.a(", cnonce=\"" + cnonce + "\"");
       header.a(", response=\"" + computeDigestResponse(userName, pass, cnonce) + "\"");
@@ -1835,14 +1835,14 @@ namespace nsoftware.core
         }
       }
       string ha2 = requestMethod + ibp41d4.h + bm();
-      if (ibp41i.b(digestQop, "auth-int"))
+      if (TextUtil.b(digestQop, "auth-int"))
       {
-        ha2 += ibp41d4.h + hashHex(hashAlgorithm, ibp41i.b(bz()));
+        ha2 += ibp41d4.h + hashHex(hashAlgorithm, TextUtil.b(bz()));
       }
       string response = digestNonce + ibp41d4.h;
       if (digestQop.Length > 0)
       {
-        string nonceCount = ibp41i.b(ibp41i.a(8, ibp41i.a(digestNonceCount, 4)));
+        string nonceCount = TextUtil.b(TextUtil.a(8, TextUtil.a(digestNonceCount, 4)));
         response = response + nonceCount + ibp41d4.h + cnonce + ibp41d4.h + digestQop + ibp41d4.h;
       }
       response += hashHex(hashAlgorithm, ha2);
@@ -1851,10 +1851,10 @@ namespace nsoftware.core
     }
     private static string hashHex(int algorithm, string text)
     {
-      byte[] data = ibp41i.f(text);
-      data = ibp41i.a(algorithm, data);
-      data = ibp41i.a(8, data);
-      return ibp41i.b(data);
+      byte[] data = TextUtil.f(text);
+      data = TextUtil.a(algorithm, data);
+      data = TextUtil.a(8, data);
+      return TextUtil.b(data);
     }
     private static string hashHex(int algorithm, string first, string second)
     {
@@ -1862,7 +1862,7 @@ namespace nsoftware.core
     }
     public void a2(string value)
     {
-      authorization = ibp41i.h(value);
+      authorization = TextUtil.h(value);
       base.l = AuthProprietary;
     }
     public string bx()
@@ -1934,7 +1934,7 @@ namespace nsoftware.core
     {
       return transferredData.f();
     }
-    protected internal override string cw(ibp41w setting)
+    protected internal override string cw(ConfigSetting setting)
     {
       if (setting.a("HttpVersion"))
       {
@@ -1989,7 +1989,7 @@ namespace nsoftware.core
       }
       else if (setting.a("TransferredData") && setting.a())
       {
-        return ibp41i.b(bn());
+        return TextUtil.b(bn());
       }
       else if (setting.a("TransferredRequest"))
       {
@@ -1997,7 +1997,7 @@ namespace nsoftware.core
         {
           return "" + br();
         }
-        b(ibp41i.b(setting.c(), "On"));
+        b(TextUtil.b(setting.c(), "On"));
       }
       else if (setting.a("ReturnedContentType") && setting.a())
       {

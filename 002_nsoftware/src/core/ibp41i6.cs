@@ -24,8 +24,8 @@ namespace nsoftware.core {
     private static byte[] upperHexDigits = System.Text.Encoding.ASCII.GetBytes("0123456789ABCDEF");
 
     internal int mi = FormatBase64;
-    internal j2cs.ibp41p mb = null;
-    internal j2cs.ibp41p mc = null;
+    internal j2cs.StreamConnection mb = null;
+    internal j2cs.StreamConnection mc = null;
 
     private object syncRoot;
     private byte[] decodedData = new byte[0];

@@ -2,7 +2,7 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
 	internal class ibp41ib : ibp41h0 {
-	    public ibp41ib(ibp41p stream) : base(stream) {
+	    public ibp41ib(StreamConnection stream) : base(stream) {
 	    }
 	    
 	    private static byte[] zlibHeader = new byte[]{120, 156};

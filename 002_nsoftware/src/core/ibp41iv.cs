@@ -17,7 +17,7 @@ namespace nsoftware.core
 
 		public override void c8(int type, byte[] data, string storePassword)
 		{
-			string name = ibp41i.b(data);
+			string name = TextUtil.b(data);
 			StoreLocation location = type == 1 ? StoreLocation.LocalMachine : StoreLocation.CurrentUser;
 			StoreName known;
 			if (name == null || name.Length == 0)
@@ -82,7 +82,7 @@ namespace nsoftware.core
 			{
 				ibp41j6 key = da(thumbprint, keyPassword);
 				if (key != null)
-					return ibp41i.b(ibp41i.c(key.c2(), key is IExtendedValueSource ? "RSA PRIVATE KEY" : "DSA PRIVATE KEY"));
+					return TextUtil.b(TextUtil.c(key.c2(), key is IExtendedValueSource ? "RSA PRIVATE KEY" : "DSA PRIVATE KEY"));
 			}
 			catch (Exception)
 			{

@@ -166,12 +166,12 @@ internal class ibp41j9 : ibp41k5 {
     replace = true;
     if (certificate[0] == '+') {
       replace = false;
-      certificate = ibp41i.h(certificate, 1, certificate.Length - 1);
+      certificate = TextUtil.h(certificate, 1, certificate.Length - 1);
     }
     header = "-----BEGIN CERTIFICATE-----";
     footer = "-----END CERTIFICATE-----";
-    if (ibp41i.a(certificate).StartsWith(header)) certificate = ibp41i.h(certificate, header.Length,certificate.Length-header.Length);
-    if (ibp41i.a(certificate).EndsWith(footer)) certificate = ibp41i.h(certificate, 0,certificate.Length-footer.Length);
+    if (TextUtil.a(certificate).StartsWith(header)) certificate = TextUtil.h(certificate, header.Length,certificate.Length-header.Length);
+    if (TextUtil.a(certificate).EndsWith(footer)) certificate = TextUtil.h(certificate, 0,certificate.Length-footer.Length);
     if (replace) acsCertificates = new ibp41d();
     acsCertificates.Add(certificate);
     return 0;
@@ -820,7 +820,7 @@ internal class ibp41j9 : ibp41k5 {
         start = bl(r()) - 4;
         if (start<0) start = 0;
         end = bl(r());
-        if (!ibp41i.a(xml.t(), start,end).Equals(ibp41i.a(r(), start,end))) {
+        if (!TextUtil.a(xml.t(), start,end).Equals(TextUtil.a(r(), start,end))) {
           return reportError(540, "Mismatched data in response: CardNumber", "pan");
         }
         break;
@@ -1117,11 +1117,11 @@ internal class ibp41j9 : ibp41k5 {
     return 0;
   }
   private void prepare() {}
-  private void setPostData(String data, int length) { d(ibp41i.e(data)); }
+  private void setPostData(String data, int length) { d(TextUtil.e(data)); }
   internal void c(byte[] data) { if (ajo != null) ajo.a(data); }
   internal void b(byte[] data) { if (ajo != null) ajo.b(data); }
-  internal void d(String data, int length) { if (ajo != null) ajo.a(ibp41i.e(data)); }
-  internal void c(String data, int length) { if (ajo != null) ajo.b(ibp41i.e(data)); }
+  internal void d(String data, int length) { if (ajo != null) ajo.a(TextUtil.e(data)); }
+  internal void c(String data, int length) { if (ajo != null) ajo.b(TextUtil.e(data)); }
   internal void a(String first, String second, String third) { if (ajo != null) ajo.a(first, second, third); }
 
   internal int aw() {
@@ -1129,7 +1129,7 @@ internal class ibp41j9 : ibp41k5 {
     return 0;
   }
 
-  protected internal override String cw(ibp41w setting) {
+  protected internal override String cw(ConfigSetting setting) {
     if (!setting.a("IgnoreCertExpiration")) {
       if (!setting.a()) return aln ? "True" : "False";
       aln = setting.d();

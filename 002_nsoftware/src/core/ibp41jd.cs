@@ -1,7 +1,7 @@
 namespace nsoftware.core {
-	internal class ibp41jd : nsoftware.core.j2cs.ibp41p {
+	internal class ibp41jd : nsoftware.core.j2cs.StreamConnection {
 		
-		private nsoftware.core.j2cs.ibp41p source;
+		private nsoftware.core.j2cs.StreamConnection source;
 		private long totalLength;
 		private int startProgress;
 		private int endProgress;
@@ -12,7 +12,7 @@ namespace nsoftware.core {
 		private long bytesRead = 0;
 		private long lastReported = 0;
 		
-		internal ibp41jd(nsoftware.core.j2cs.ibp41p stream, long length, int start, int end, ibp41e2 target, object lockObject) {
+		internal ibp41jd(nsoftware.core.j2cs.StreamConnection stream, long length, int start, int end, ibp41e2 target, object lockObject) {
 			source = stream;
 			totalLength = length;
 			startProgress = start;

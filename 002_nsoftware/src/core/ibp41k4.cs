@@ -47,8 +47,8 @@ namespace nsoftware.core {
       if (newDomain.Length == 0) {
         int backslash = newUser.IndexOf("\\");
         if (backslash > -1) {
-          newDomain = ibp41i.a(newUser, 0, backslash);
-          newUser = ibp41i.a(newUser, backslash + 1);
+          newDomain = TextUtil.a(newUser, 0, backslash);
+          newUser = TextUtil.a(newUser, backslash + 1);
         }
       }
 
@@ -320,9 +320,9 @@ namespace nsoftware.core {
     }
     private static byte[] CreateResponse(byte[] hash, byte[] challenge) {
       // The 16-byte hash is padded with zero bytes to 21 bytes and split into three 7-byte keys.
-      byte[] passwordHash1 = ibp41i.h(hash, 0, 7);
+      byte[] passwordHash1 = TextUtil.h(hash, 0, 7);
 
-      byte[] passwordHash2 = ibp41i.h(hash, 7, 7);
+      byte[] passwordHash2 = TextUtil.h(hash, 7, 7);
 
       byte[] passwordHash3 = new byte[7];
       passwordHash3[0] = hash[14];

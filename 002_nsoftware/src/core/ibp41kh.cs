@@ -1187,7 +1187,7 @@ namespace nsoftware.core {
                         if (followStyle != 1)
                         {
                             byte[] sentData;
-                            if (wpos < dataIn.Length) sentData = ibp41i.h(dataIn, offset, wpos);
+                            if (wpos < dataIn.Length) sentData = TextUtil.h(dataIn, offset, wpos);
                             else sentData = dataIn;
                             ap(wpos, sentData);
                         }

@@ -14,7 +14,7 @@ namespace nsoftware.core
 	string[] IStringListSource.a() { string[] ak = new string[4]; ak[0] = "StoreType"; ak[1] = "Store"; ak[2] = "StorePassword"; ak[3] = "Subject"; return ak;}
 	bool IStringListSource.b() { return true; }
 	private byte[] encoded = ibp41d4.b;
-	private byte[] store = ibp41i.f("MY");
+	private byte[] store = TextUtil.f("MY");
 	private String keyPassword = ibp41d4.hx;
 	private String storePassword = "";
 	private String subject = ibp41d4.hx;
@@ -101,7 +101,7 @@ namespace nsoftware.core
 		/// <param name="subject">The subject of the certificate to load.
 		/// </param>
 		public ibp41km(int storeType, String store, String storePassword, String subject) : this(
-			storeType, ibp41i.f(store), storePassword, subject, ibp41d4.b
+			storeType, TextUtil.f(store), storePassword, subject, ibp41d4.b
 			)
 		{
 		}
@@ -118,7 +118,7 @@ namespace nsoftware.core
 		/// <param name="encoded">The encoded certificate.
 		/// </param>
 		public ibp41km(int storeType, String store, String storePassword, byte[] encoded) : this(
-			storeType, ibp41i.f(store), storePassword, ibp41d4.hx, encoded
+			storeType, TextUtil.f(store), storePassword, ibp41d4.hx, encoded
 			)
 		{
 		}
@@ -157,16 +157,16 @@ namespace nsoftware.core
 		/// <param name="file">the certificate file.
 		/// </param>
 		public ibp41km(String file)
-			: this(8, ibp41i.f(file), ibp41d4.hx, "*", ibp41d4.b)
+			: this(8, TextUtil.f(file), ibp41d4.hx, "*", ibp41d4.b)
 		{}
 
 		private void Load(int storeType, byte[] store, String storePassword, String subject, byte[] encoded)
 		{
 			this.storeType = storeType;
-			this.store = ibp41i.h(store);
+			this.store = TextUtil.h(store);
 			this.storePassword = storePassword;
 			this.subject = subject;
-			this.encoded = ibp41i.h(encoded);
+			this.encoded = TextUtil.h(encoded);
 			keyPassword = storePassword;
 
 			if (storeType >= 6) 
@@ -274,7 +274,7 @@ namespace nsoftware.core
 				}
 				else if (data.Length > 0)
 				{
-					encoded = ibp41i.c(data, "CERTIFICATE");
+					encoded = TextUtil.c(data, "CERTIFICATE");
 				}
 			}
 			return encoded;
@@ -317,7 +317,7 @@ namespace nsoftware.core
 					for (length=0; length<name.Length && name[length]!=0; length++);
 					if (result.Length > 0)
 						result += ", ";
-					result += ibp41i.d(name, 0, length);
+					result += TextUtil.d(name, 0, length);
 				}
 			}
 			return result;
@@ -365,7 +365,7 @@ namespace nsoftware.core
 						return;
 					}
 				}
-				extensions.Add(new ibp41ew(oid, ibp41i.h(value)));
+				extensions.Add(new ibp41ew(oid, TextUtil.h(value)));
 			}
 		}
 
@@ -416,7 +416,7 @@ namespace nsoftware.core
 				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 			
 			ExtKeyUsage templates = new ExtKeyUsage();
-			String[] names = ibp41i.c(value, ",");
+			String[] names = TextUtil.c(value, ",");
 
 			for (int index=0; index<names.Length; index++)
 			{
@@ -444,7 +444,7 @@ namespace nsoftware.core
 					ibp41de item = new ibp41de(reader.c());
 					item.q();
 					if (item.a().Equals(Oids.CommonName)) {
-						return ibp41i.b(item.c());
+						return TextUtil.b(item.c());
 					}
 				}
 			}
@@ -629,7 +629,7 @@ namespace nsoftware.core
 				}
 				catch (System.Exception) {}
 
-				result = ibp41i.b(ibp41i.a(8, hash, 0, hash.Length));
+				result = TextUtil.b(TextUtil.a(8, hash, 0, hash.Length));
 			}
 			return result;
 		}
@@ -655,7 +655,7 @@ namespace nsoftware.core
 			if (usage != 0) {
 				if (result.Length > 0)
 					result += ", ";
-				result += "Other Purposes: " + ibp41i.b(usage, 4);
+				result += "Other Purposes: " + TextUtil.b(usage, 4);
 			} 
 			return result;
 		}
@@ -671,14 +671,14 @@ namespace nsoftware.core
 			if (!isNew)
 				throw new LibraryException(202, "This property may not be set when a certificate is loaded.");
 
-			String[] names = ibp41i.c(keyUsages, ",");
+			String[] names = TextUtil.c(keyUsages, ",");
 			foreach (String item in names)
 			{
 				String name = item.Trim();
 
 				for (int index=0; index<vk.Length; index++)
 				{
-					if (ibp41i.b(name, vk[index])) {
+					if (TextUtil.b(name, vk[index])) {
 						usage |= vj[index];
 					}
 				}
@@ -698,7 +698,7 @@ namespace nsoftware.core
 				ibp41ff bits = new ibp41ff();
 				bits.a(value);
 
-				int usage = ibp41i.e(bits.a, 0, bits.a.Length);
+				int usage = TextUtil.e(bits.a, 0, bits.a.Length);
 				return (usage & 0xff);
 			}
 			else
@@ -719,7 +719,7 @@ namespace nsoftware.core
 			if (keyUsage > 0)
 			{
 				ibp41ff bits = new ibp41ff();
-				bits.a = ibp41i.a(keyUsage, 2);
+				bits.a = TextUtil.a(keyUsage, 2);
 
 				a(Oids.KeyUsage, bits.a());
 			}
@@ -907,7 +907,7 @@ namespace nsoftware.core
 
 				flags |= 0x4000;
 
-				vy = ibp41df.a(flags, ibp41i.b(store));
+				vy = ibp41df.a(flags, TextUtil.b(store));
 			}
 			else if (storeType == 2 || storeType == 3)
 			{
@@ -921,11 +921,11 @@ namespace nsoftware.core
 				byte[] data = store;
 				if (storeType == 2)
 				{
-					data = ibp41g0.a(ibp41i.b(store));
+					data = ibp41g0.a(TextUtil.b(store));
 				}
 
-				if (!ibp41i.c(data))
-					data = ibp41i.b(1, data);
+				if (!TextUtil.c(data))
+					data = TextUtil.b(1, data);
 
 				try
 				{
@@ -1076,13 +1076,13 @@ namespace nsoftware.core
 		int algorithm = KeyAlgorithm(context);
 		if (algorithm == 1)
 		{
-			key = ibp41i.c(key, "RSA PUBLIC KEY");
+			key = TextUtil.c(key, "RSA PUBLIC KEY");
 		}
 		else if (algorithm == 2)
 		{
-			key = ibp41i.c(key, "DSA PUBLIC KEY");
+			key = TextUtil.c(key, "DSA PUBLIC KEY");
 		}
-		return ibp41i.b(key);
+		return TextUtil.b(key);
 	}
 
 	// gets the list of extensions for a specified certificate pointer
@@ -1117,13 +1117,13 @@ namespace nsoftware.core
 		int algorithm = KeyAlgorithm(certContext);
 		if (algorithm == 1)
 		{
-			result = ibp41i.c(result, "RSA PRIVATE KEY");
+			result = TextUtil.c(result, "RSA PRIVATE KEY");
 		}
 		else if (algorithm == 2)
 		{
-			result = ibp41i.c(result, "DSA PRIVATE KEY");
+			result = TextUtil.c(result, "DSA PRIVATE KEY");
 		}
-		return ibp41i.b(result);
+		return TextUtil.b(result);
 	}
 
 	// Retrieves the private key
@@ -1161,7 +1161,7 @@ namespace nsoftware.core
 				// Decode private key information
 				ibp41b8 keyParams = null;
 				ibp41jl factory = null;
-				String magic = ibp41i.d(blob, 8, 4);
+				String magic = TextUtil.d(blob, 8, 4);
 				int bitLength = System.BitConverter.ToInt32(blob, 12);
 
 				int byteLength = bitLength/8;
@@ -1221,7 +1221,7 @@ namespace nsoftware.core
 
 	private byte[] ReverseCopy(byte[] data, int offset, int length)
 	{
-		byte[] result = ibp41i.h(data, offset, length);
+		byte[] result = TextUtil.h(data, offset, length);
 
 		Array.Reverse(result);
 		return result;

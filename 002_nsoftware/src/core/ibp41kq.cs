@@ -41,7 +41,7 @@ namespace nsoftware.core
 		}
 		private void LoadStore(int type, byte[] data)
 		{
-			string text = ibp41i.b(data);
+			string text = TextUtil.b(data);
 			bool isRaw;
 			switch (type)
 			{
@@ -60,7 +60,7 @@ namespace nsoftware.core
 			if (!isRaw)
 			{
 				data = ibp41g0.a(text);
-				text = ibp41i.b(data);
+				text = TextUtil.b(data);
 			}
 			ibp41o pem = new ibp41o(ibp41g0.f, 6);
 			if (pem.a(text))
@@ -99,17 +99,17 @@ namespace nsoftware.core
 							keyKind = "PUBLIC";
 						}
 					}
-					if (label != null && ibp41i.b(label, "CERTIFICATE"))
+					if (label != null && TextUtil.b(label, "CERTIFICATE"))
 					{
 						ibp41bt entry = new ibp41bt();
-						entry.b = ParseCertificate(ibp41g0.a(ibp41i.f(body)));
+						entry.b = ParseCertificate(ibp41g0.a(TextUtil.f(body)));
 						wl.Add(entry);
 					}
 					else
 					{
-						if (ibp41i.b(keyKind, "PUBLIC"))
+						if (TextUtil.b(keyKind, "PUBLIC"))
 						{
-							publicKeyBytes = ibp41i.f(whole);
+							publicKeyBytes = TextUtil.f(whole);
 						}
 						storeKey = CreateKey(body, password, headers, keyKind, keyType, keyName);
 					}
@@ -132,7 +132,7 @@ namespace nsoftware.core
 						if (sshKey.a(text))
 						{
 							text = sshKey.a(2);
-							data = ibp41i.f(text);
+							data = TextUtil.f(text);
 						}
 						publicKeyBytes = data;
 						storeKey = CreateKey(data, "", "", "PUBLIC", "SSH2 PUBLIC", keyName);
@@ -153,13 +153,13 @@ namespace nsoftware.core
 		}
 		private static ibp41hv CreateKey(string data, string keyPassword, string headers, string keyKind, string keyType, string name)
 		{
-			return CreateKey(ibp41i.f(data), keyPassword, headers, keyKind, keyType, name);
+			return CreateKey(TextUtil.f(data), keyPassword, headers, keyKind, keyType, name);
 		}
 		private static ibp41hv CreateKey(byte[] data, string keyPassword, string headers, string keyKind, string keyType, string name)
 		{
 			byte[] iv = null;
 			string cipher = null;
-			bool isPrivate = keyKind != null && ibp41i.b(keyKind, "PRIVATE");
+			bool isPrivate = keyKind != null && TextUtil.b(keyKind, "PRIVATE");
 			ibp41hv key = null;
 			if (headers != null && headers.Length > 0)
 			{
@@ -173,11 +173,11 @@ namespace nsoftware.core
 						if (headerValue != null && headerValue.Length > 0)
 						{
 							headerValue = headerValue.Trim();
-							if (ibp41i.b(headerName, "DEK-Info"))
+							if (TextUtil.b(headerName, "DEK-Info"))
 							{
-								string[] parts = ibp41i.a(headerValue, ",", true);
+								string[] parts = TextUtil.a(headerValue, ",", true);
 								cipher = parts[0];
-								iv = ibp41i.b(8, ibp41i.f(parts[1]));
+								iv = TextUtil.b(8, TextUtil.f(parts[1]));
 							}
 						}
 					}
@@ -185,7 +185,7 @@ namespace nsoftware.core
 				}
 			}
 			data = ibp41g0.a(data);
-			if (ibp41i.b(keyType, "SSH2 ENCRYPTED PRIVATE"))
+			if (TextUtil.b(keyType, "SSH2 ENCRYPTED PRIVATE"))
 			{
 				Packet reader = new Packet(data);
 				if (!(reader.h() == 1064303083))
@@ -216,13 +216,13 @@ namespace nsoftware.core
 				if (isPrivate)
 				{
 					data = ibp41g0.a(data, keyPassword, cipher, iv, false);
-					if (ibp41i.b(keyType, "RSA PRIVATE"))
+					if (TextUtil.b(keyType, "RSA PRIVATE"))
 					{
 						key = new ibp41jk(data, name);
 					}
 					else
 					{
-						if (ibp41i.b(keyType, "DSA PRIVATE"))
+						if (TextUtil.b(keyType, "DSA PRIVATE"))
 						{
 							key = new ibp41dm(data, name);
 						}
@@ -230,29 +230,29 @@ namespace nsoftware.core
 				}
 				else
 				{
-					if (ibp41i.b(keyType, "RSA PUBLIC"))
+					if (TextUtil.b(keyType, "RSA PUBLIC"))
 					{
 						key = new ibp41in(data, name);
 					}
 					else
 					{
-						if (ibp41i.b(keyType, "DSA PUBLIC"))
+						if (TextUtil.b(keyType, "DSA PUBLIC"))
 						{
 							key = new ibp41fv(data, name);
 						}
 						else
 						{
-							if (ibp41i.b(keyType, "SSH2 PUBLIC"))
+							if (TextUtil.b(keyType, "SSH2 PUBLIC"))
 							{
 								Packet reader = new Packet(data);
 								string algorithm = reader.c();
-								if (ibp41i.b(algorithm, "ssh-rsa"))
+								if (TextUtil.b(algorithm, "ssh-rsa"))
 								{
 									key = new ibp41g(reader, name);
 								}
 								else
 								{
-									if (ibp41i.b(algorithm, "ssh-dss"))
+									if (TextUtil.b(algorithm, "ssh-dss"))
 									{
 										key = new ibp41ef(reader, name);
 									}
@@ -287,7 +287,7 @@ namespace nsoftware.core
 				}
 				else
 				{
-					if (ibp41i.b(candidateSubject, subject))
+					if (TextUtil.b(candidateSubject, subject))
 					{
 						found = candidate;
 					}
@@ -299,7 +299,7 @@ namespace nsoftware.core
 						}
 					}
 				}
-				if (ibp41i.a(encoded, e(candidate.b)))
+				if (TextUtil.a(encoded, e(candidate.b)))
 				{
 					found = candidate;
 				}
@@ -343,7 +343,7 @@ namespace nsoftware.core
 		}
 		protected internal byte[] e(ExtendedCertificateOrCertificate certificate)
 		{
-			return ibp41i.h(certificate.a());
+			return TextUtil.h(certificate.a());
 		}
 		protected internal string c(ExtendedCertificateOrCertificate certificate)
 		{
@@ -385,11 +385,11 @@ namespace nsoftware.core
 					string attributeValue = ibp41d4.hx;
 					if (attribute.b.ug == 30)
 					{
-						attributeValue = ibp41i.a(attribute.b.uh, "UTF-16BE");
+						attributeValue = TextUtil.a(attribute.b.uh, "UTF-16BE");
 					}
 					else
 					{
-						attributeValue = ibp41i.b(attribute.b.uh);
+						attributeValue = TextUtil.b(attribute.b.uh);
 					}
 					if (attributeValue.IndexOf(",") >= 0)
 					{
@@ -417,16 +417,16 @@ namespace nsoftware.core
 			string algorithm = certificate.a.a.g.a.a.a;
 			if (algorithm.Equals(Oids.RsaEncryption))
 			{
-				keyData = ibp41i.c(keyData, "RSA PUBLIC KEY");
+				keyData = TextUtil.c(keyData, "RSA PUBLIC KEY");
 			}
 			else
 			{
 				if (algorithm.Equals(Oids.Dsa))
 				{
-					keyData = ibp41i.c(keyData, "DSA PUBLIC KEY");
+					keyData = TextUtil.c(keyData, "DSA PUBLIC KEY");
 				}
 			}
-			return ibp41i.b(keyData);
+			return TextUtil.b(keyData);
 		}
 		protected internal string d(ExtendedCertificateOrCertificate certificate)
 		{
@@ -519,11 +519,11 @@ namespace nsoftware.core
 					string attributeValue = ibp41d4.hx;
 					if (attribute.b.ug == 30)
 					{
-						attributeValue = ibp41i.a(attribute.b.uh, "UTF-16BE");
+						attributeValue = TextUtil.a(attribute.b.uh, "UTF-16BE");
 					}
 					else
 					{
-						attributeValue = ibp41i.b(attribute.b.uh);
+						attributeValue = TextUtil.b(attribute.b.uh);
 					}
 					if (attributeValue.IndexOf(",") >= 0)
 					{
@@ -605,7 +605,7 @@ namespace nsoftware.core
 							}
 						}
 					}
-					if (ibp41i.a(encoded, e(candidate.b)))
+					if (TextUtil.a(encoded, e(candidate.b)))
 					{
 						found = candidate;
 					}
@@ -681,7 +681,7 @@ namespace nsoftware.core
 						}
 					}
 				}
-				if (ibp41i.a(encoded, e(candidate.b)))
+				if (TextUtil.a(encoded, e(candidate.b)))
 				{
 					found = candidate;
 				}
@@ -718,16 +718,16 @@ namespace nsoftware.core
 			}
 			if (algorithm.Equals(ibp41km.vl))
 			{
-				keyData = ibp41i.c(keyData, "RSA PUBLIC KEY");
+				keyData = TextUtil.c(keyData, "RSA PUBLIC KEY");
 			}
 			else
 			{
 				if (algorithm.Equals(ibp41km.vm))
 				{
-					keyData = ibp41i.c(keyData, "DSA PUBLIC KEY");
+					keyData = TextUtil.c(keyData, "DSA PUBLIC KEY");
 				}
 			}
-			return ibp41i.b(keyData);
+			return TextUtil.b(keyData);
 		}
 		public virtual string dd(string subject, string keyPassword)
 		{
@@ -747,16 +747,16 @@ namespace nsoftware.core
 				{
 					case 1:
 					{
-						keyData = ibp41i.c(keyData, "RSA PRIVATE KEY");
+						keyData = TextUtil.c(keyData, "RSA PRIVATE KEY");
 						break;
 					}
 					case 2:
 					{
-						keyData = ibp41i.c(keyData, "DSA PRIVATE KEY");
+						keyData = TextUtil.c(keyData, "DSA PRIVATE KEY");
 						break;
 					}
 				}
-				return ibp41i.b(keyData);
+				return TextUtil.b(keyData);
 			}
 			catch (System.Exception)
 			{
@@ -811,7 +811,7 @@ namespace nsoftware.core
 			}
 			if (certificate != null)
 			{
-				chain.Add(new ibp41km(ibp41i.c(e(certificate), "CERTIFICATE")));
+				chain.Add(new ibp41km(TextUtil.c(e(certificate), "CERTIFICATE")));
 				AddIssuerChain(f(certificate), b(certificate), chain);
 			}
 			return (ibp41km[])chain.ToArray(typeof(ibp41km));
@@ -828,7 +828,7 @@ namespace nsoftware.core
 				string entrySubject = f(entry.b);
 				if (issuer.Equals(entrySubject))
 				{
-					chain.Add(new ibp41km(ibp41i.c(e(entry.b), "CERTIFICATE")));
+					chain.Add(new ibp41km(TextUtil.c(e(entry.b), "CERTIFICATE")));
 					AddIssuerChain(f(entry.b), b(entry.b), chain);
 					break;
 				}
@@ -840,7 +840,7 @@ namespace nsoftware.core
 			for (int index = 0; index < certificates.Length; index++)
 			{
 				ExtendedCertificateOrCertificate certificate = ((ibp41bt)wl.d(index)).b;
-				certificates[index] = new ibp41km(ibp41i.c(e(certificate), "CERTIFICATE"));
+				certificates[index] = new ibp41km(TextUtil.c(e(certificate), "CERTIFICATE"));
 			}
 			return certificates;
 		}
@@ -889,8 +889,8 @@ namespace nsoftware.core
 			IExtendedValueSource rsaKey = (IExtendedValueSource)storeKey.wd;
 			int keyBits = (rsaKey.bk().j() + 7) / 8 * 8;
 			ByteBuffer blob = new ByteBuffer();
-			blob.e(ibp41i.f(""));
-			blob.e(ibp41i.f("RSA2"));
+			blob.e(TextUtil.f(""));
+			blob.e(TextUtil.f("RSA2"));
 			blob.e(System.BitConverter.GetBytes(keyBits));
 			blob.e(System.BitConverter.GetBytes(rsaKey.bd().i()));
 			blob.c(ReverseBytes(rsaKey.bk().l()), 0, keyBits / 8);
@@ -914,7 +914,7 @@ namespace nsoftware.core
 					keyContainer.a(null, containerName, flags);
 				}
 				keyContainer.a(blobBytes, 1);
-				char[] containerChars = ibp41i.a(containerName);
+				char[] containerChars = TextUtil.a(containerName);
 				bool success = nsoftware.Sys.Internal.Public.ibp41i.a(certContext, 1, flags, containerChars);
 				if (!success)
 				{

@@ -14,10 +14,10 @@ internal class ibp41lp : IStreamControl
 	internal long c = 0L;
 	internal byte[] f = new byte[1000];
 	internal int g = 0;
-	private ibp41p target;
+	private StreamConnection target;
 	private IByteWriter mirror;
 	private bool forwardClose = false;
-	public ibp41lp(ibp41p output, IByteWriter copy)
+	public ibp41lp(StreamConnection output, IByteWriter copy)
 	{
 		this.target = output;
 		this.mirror = copy;

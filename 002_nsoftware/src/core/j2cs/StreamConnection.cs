@@ -1,4 +1,3 @@
-using StreamConnection = nsoftware.core.j2cs.ibp41p;
 
 namespace nsoftware.core.j2cs
 {
@@ -7,7 +6,7 @@ namespace nsoftware.core.j2cs
 /// bytes and byte arrays. By default it works on a memory stream.
 /// </summary>
 
-internal class ibp41p
+internal class StreamConnection
 {
 
 
@@ -17,12 +16,12 @@ internal class ibp41p
 
 	protected internal System.IO.Stream stream;
 
-	internal ibp41p(System.IO.Stream stream)
+	internal StreamConnection(System.IO.Stream stream)
 	{
 	  this.stream = stream;
 	}
 
-	internal ibp41p() : this(new System.IO.MemoryStream()) {}
+	internal StreamConnection() : this(new System.IO.MemoryStream()) {}
 
 	public static System.IO.Stream GetStream(StreamConnection connection) {
 	  return connection.stream;

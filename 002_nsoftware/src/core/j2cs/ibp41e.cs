@@ -6,7 +6,7 @@ namespace nsoftware.core.j2cs
 	/// <summary>
 	/// Input stream reading a file.
 	/// </summary>
-	internal class ibp41e : ibp41p
+	internal class ibp41e : StreamConnection
 	{
 		internal ibp41e(string path) : base(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)) { }
 

@@ -5,12 +5,12 @@ namespace nsoftware.core.j2cs
   {
     public static string a(byte[] data)
     {
-      return data == null ? null : nsoftware.core.ibp41i.GetString(data, nsoftware.core.ibp41i.Latin1);
+      return data == null ? null : nsoftware.core.TextUtil.GetString(data, nsoftware.core.TextUtil.Latin1);
     }
 
     public static byte[] a(string text)
     {
-      return text == null ? null : nsoftware.core.ibp41i.Latin1Bytes(text);
+      return text == null ? null : nsoftware.core.TextUtil.Latin1Bytes(text);
     }
   }
 

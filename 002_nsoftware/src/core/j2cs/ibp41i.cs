@@ -5,7 +5,7 @@ namespace nsoftware.core.j2cs
 /// <summary>
 /// Write-only System.IO.Stream over a compressing output stream (ibp41h0),
 /// and the string and byte helpers the socket client uses, served by the text
-/// helpers (nsoftware.core.ibp41i): text and bytes map one to one (ISO-8859-1).
+/// helpers (nsoftware.core.TextUtil): text and bytes map one to one (ISO-8859-1).
 /// </summary>
 internal class ibp41i : System.IO.Stream
 {
@@ -62,23 +62,23 @@ internal class ibp41i : System.IO.Stream
 	// substring from start to end (exclusive)
 	public static string a(string text, int start, int end)
 	{
-		return nsoftware.core.ibp41i.Substring(text, start, end);
+		return nsoftware.core.TextUtil.Substring(text, start, end);
 	}
 
 	// substring from start to the end of the text
 	public static string a(string text, int start)
 	{
-		return nsoftware.core.ibp41i.Substring(text, start);
+		return nsoftware.core.TextUtil.Substring(text, start);
 	}
 
 	public static string b(byte[] data)
 	{
-		return nsoftware.core.ibp41i.Latin1String(nsoftware.core.ibp41i.NotNull(data));
+		return nsoftware.core.TextUtil.Latin1String(nsoftware.core.TextUtil.NotNull(data));
 	}
 
 	public static string c(byte[] data, int offset, int count)
 	{
-		return nsoftware.core.ibp41i.Latin1String(data, offset, count);
+		return nsoftware.core.TextUtil.Latin1String(data, offset, count);
 	}
 
 	// decimal text of the number
@@ -90,24 +90,24 @@ internal class ibp41i : System.IO.Stream
 	// hex text of the bytes, for binary replies in messages
 	public static string e(byte[] data)
 	{
-		return nsoftware.core.ibp41i.ToHexString(data, "");
+		return nsoftware.core.TextUtil.ToHexString(data, "");
 	}
 
 	public static byte[] f(string text)
 	{
-		return nsoftware.core.ibp41i.Latin1Bytes(nsoftware.core.ibp41i.NotNull(text));
+		return nsoftware.core.TextUtil.Latin1Bytes(nsoftware.core.TextUtil.NotNull(text));
 	}
 
 	// copy of the bytes (an empty array for null)
 	public static byte[] h(byte[] data)
 	{
-		return nsoftware.core.ibp41i.Copy(data);
+		return nsoftware.core.TextUtil.Copy(data);
 	}
 
 	// the text, or an empty one for null
 	public static string h(string text)
 	{
-		return nsoftware.core.ibp41i.NotNull(text);
+		return nsoftware.core.TextUtil.NotNull(text);
 	}
 }
 }

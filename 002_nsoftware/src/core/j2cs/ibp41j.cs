@@ -6,7 +6,7 @@ namespace nsoftware.core.j2cs
 	/// <summary>
 	/// Output stream writing a file, from its start or at its end.
 	/// </summary>
-	internal class ibp41j : ibp41p
+	internal class ibp41j : StreamConnection
 	{
 		internal ibp41j(string path) : this(path, false) { }
 

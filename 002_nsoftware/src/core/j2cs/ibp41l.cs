@@ -6,7 +6,7 @@ namespace nsoftware.core.j2cs
 	/// <summary>
 	/// Output stream collecting what is written in a byte array.
 	/// </summary>
-	internal class ibp41l : ibp41p
+	internal class ibp41l : StreamConnection
 	{
 		internal ibp41l() : base(new MemoryStream()) { }
 
