@@ -98,8 +98,7 @@ Public Class frmAuthorize
 
     ''' <summary>
     ''' The log opens in Load and closes in CloseMe, or in FormClosing when the window is closed
-    ''' directly. The result writer is opened and closed inside
-    ''' each ProcResultFile call.
+    ''' directly. The result writer is opened and closed inside each ProcResultFile call.
     ''' </summary>
     Dim IchargeRsltWriter As StreamWriter
     Dim IchargeLogWriter As StreamWriter
