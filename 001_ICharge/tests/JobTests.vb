@@ -224,6 +224,13 @@ Public Class JobTests
         Assert.AreEqual("2", run.Value("RESPONSE CODE"))
         Assert.AreEqual("Exit button pushed", run.Value("RESPONSE TXT"))
         Assert.AreEqual("False", run.Value("APPRV STAT"))
+
+        ' Closing the window from its title bar ends the same way, the log written out.
+        Dim closed As ProgramRun = ProgramRun.Start(ProgramRun.Param())
+        closed.CloseWindow()
+        closed.Finish()
+        Assert.AreEqual("Exit button pushed", closed.Value("RESPONSE TXT"))
+        StringAssert.EndsWith("Closing log file" & vbLf, closed.Log.Replace(vbCr, ""))
     End Sub
 
     <Test>

@@ -3,6 +3,7 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Runtime.InteropServices
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Threading
@@ -151,6 +152,38 @@ Friend Class ProgramRun
     ''' <summary>Clicks the button with this text (with its ampersand), then lets the form work.</summary>
     Friend Sub Click(buttonText As String)
         X("mousemove --window " & Window(buttonText) & " 5 5 click 1")
+        Thread.Sleep(700)
+    End Sub
+
+    ''' <summary>X's ClientMessage event as a window manager sends it, with the WM_PROTOCOLS data.</summary>
+    <StructLayout(LayoutKind.Sequential, Size:=192)>
+    Private Structure XClientMessageEvent
+        Dim type As Integer
+        Dim serial As IntPtr
+        Dim sendEvent As Integer
+        Dim display As IntPtr
+        Dim window As IntPtr
+        Dim messageType As IntPtr
+        Dim format As Integer
+        Dim protocol As IntPtr
+    End Structure
+
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (name As IntPtr) As IntPtr
+    Private Declare Ansi Function XInternAtom Lib "libX11.so.6" (display As IntPtr, name As String, onlyIfExists As Integer) As IntPtr
+    Private Declare Function XSendEvent Lib "libX11.so.6" (display As IntPtr, window As IntPtr, propagate As Integer, mask As IntPtr, ByRef message As XClientMessageEvent) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (display As IntPtr) As Integer
+
+    ''' <summary>Closes the form as the close button of a window manager's title bar does.</summary>
+    Friend Sub CloseWindow()
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Dim message As New XClientMessageEvent()
+        message.type = 33 ' ClientMessage
+        message.window = New IntPtr(Long.Parse(Window(FormTitle, exact:=False)))
+        message.messageType = XInternAtom(display, "WM_PROTOCOLS", 0)
+        message.format = 32
+        message.protocol = XInternAtom(display, "WM_DELETE_WINDOW", 0)
+        XSendEvent(display, message.window, 0, IntPtr.Zero, message)
+        XCloseDisplay(display)
         Thread.Sleep(700)
     End Sub
 
