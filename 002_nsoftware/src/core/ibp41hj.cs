@@ -268,8 +268,12 @@ namespace nsoftware.core {
           case 50: {
             q("https://epaysecure.transfirst.com/eLink/creditpd.asp");
             n("");
-            RunTransaction(3, originalId, amount);
-            g(50);
+            try {
+              RunTransaction(3, originalId, amount);
+            }
+            finally {
+              g(50);
+            }
             break;
           }
           case 58: {
@@ -370,8 +374,12 @@ namespace nsoftware.core {
             o("");
             i("");
             q("https://epaysecure.transfirst.com/eLink/voidpd.asp");
-            RunTransaction(4, originalId, "");
-            g(50);
+            try {
+              RunTransaction(4, originalId, "");
+            }
+            finally {
+              g(50);
+            }
             break;
           }
           case 25: {
@@ -467,8 +475,12 @@ namespace nsoftware.core {
             i("");
             q("https://epaysecure.transfirst.com/eLink/settlePD.asp");
             d("SettlementAmount", amount);
-            RunTransaction(2, originalId, "");
-            g(50);
+            try {
+              RunTransaction(2, originalId, "");
+            }
+            finally {
+              g(50);
+            }
             break;
           }
           default: {
@@ -1367,39 +1379,39 @@ namespace nsoftware.core {
             base.c.aif = base.i.t();
             try {
               base.i.j("/response/ResponseCode");
+              base.c.ahy = base.i.t();
             }
             catch (LibraryException) {
             }
 
-            base.c.ahy = base.i.t();
             try {
               base.i.j("/response/AuthCode");
+              base.c.ahw = base.i.t();
             }
             catch (LibraryException) {
             }
 
-            base.c.ahw = base.i.t();
             try {
               base.i.j("/response/AVSResultCode");
+              base.c.ahx = base.i.t();
             }
             catch (LibraryException) {
             }
 
-            base.c.ahx = base.i.t();
             try {
               base.i.j("/response/CVVResultCode");
+              base.c.ahz = base.i.t();
             }
             catch (LibraryException) {
             }
 
-            base.c.ahz = base.i.t();
             try {
               base.i.j("/response/TransID");
+              base.c.aig = base.i.t();
             }
             catch (LibraryException) {
             }
 
-            base.c.aig = base.i.t();
           }
           catch (LibraryException) {
             base.i = null;
@@ -1587,10 +1599,10 @@ namespace nsoftware.core {
           break;
         }
         case 4: {
-          if (!TextUtil.b(data.d(), "TRANSACTION APPROVED\r\n")) {
+          if (TextUtil.b(data.d(), "TRANSACTION APPROVED"))
             this.a(0, "0");
+          else
             this.a(0, "1");
-          }
 
           this.a(1, data.d());
           break;
@@ -2230,6 +2242,10 @@ namespace nsoftware.core {
         }
         case 38:
         case 67: {
+          int servicePath = gatewayUrl.IndexOf("/gateway/service/");
+          if (servicePath != -1)
+            gatewayUrl = TextUtil.a(gatewayUrl, 0, servicePath);
+
           if (gatewayUrl.EndsWith("/"))
             gatewayUrl = TextUtil.a(gatewayUrl, 0, gatewayUrl.Length - 1);
 
@@ -2266,6 +2282,11 @@ namespace nsoftware.core {
         case 56: {
           if (ibp41fq.a[56].g[w()].Equals("NULL"))
             throw new LibraryException(511, "Invalid Transaction Type for this gateway.");
+
+          for (int index = 0; index < ibp41fq.a[56].g.Length; index++) {
+            if (gatewayUrl.EndsWith(ibp41fq.a[56].g[index]))
+              gatewayUrl = TextUtil.a(gatewayUrl, 0, gatewayUrl.Length - ibp41fq.a[56].g[index].Length);
+          }
 
           gatewayUrl += ibp41fq.a[56].g[w()];
           break;
@@ -2553,7 +2574,7 @@ namespace nsoftware.core {
       request.a("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
       request.a("  <soap:Header>\n");
       request.a("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n");
-      request.a("");
+      request.a("      <wsse:UsernameToken>\n        ");
       b(request, "wsse:Username", m());
       request.a("        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">");
       request.a(v());
