@@ -295,11 +295,14 @@ namespace nsoftware.core
 						c(0);
 						break;
 					case 50: //TransFirst
-						m("https://epaysecure.transfirst.com/eLink /checkcreditpd.asp");
+						m("https://epaysecure.transfirst.com/eLink/checkcreditpd.asp");
 	        			e(transactionId);
 						j(amount);
-						e();
-						d(50);
+						try{
+							e();
+						}finally{
+							d(50);
+						}
 						break;
 						default:
 						g(transactionId);
@@ -844,7 +847,7 @@ namespace nsoftware.core
 			request.a("<soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\">\n");
 			request.a("  <soap:Header>\n");
 			request.a("    <wsse:Security mustUnderstand=\"1\" xmlns:wsse=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-wssecurity-secext-1.0.xsd\">\n");
-			request.a("");
+			request.a("      <wsse:UsernameToken>\n        ");
 			b(request, "wsse:Username", d());
 			request.a("\n        <wsse:Password Type=\"http://docs.oasis-open.org/wss/2004/01/oasis-200401-wss-username-token-profile-1.0#PasswordText\">");
 			request.a(j());
