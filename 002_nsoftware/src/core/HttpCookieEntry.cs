@@ -53,6 +53,15 @@ namespace nsoftware.core {
     public bool d() {
       return secure;
     }
+    // Whether the cookie goes with a request to this host and path: its domain is the host or a
+    // parent of it, and its path starts the request's. A server's cookie holds at least that
+    // server's name as its domain; one the caller adds without a domain goes to every host.
+    public bool Matches(string host, string requestPath) {
+      string cookieDomain = domain.StartsWith(".") ? domain.Substring(1).ToLower() : domain.ToLower();
+      host = host.ToLower();
+      bool domainMatches = cookieDomain.Length == 0 || host.Equals(cookieDomain) || host.EndsWith("." + cookieDomain);
+      return domainMatches && (path.Length == 0 || requestPath.StartsWith(path));
+    }
     public override bool Equals(object o) {
       if (o is string) {
         return name.Equals(o);

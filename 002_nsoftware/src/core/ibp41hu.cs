@@ -74,6 +74,7 @@ namespace nsoftware.core
     private bool encodeRedirectLocation = false;
     private bool getOn302Redirect = false;
     private int followRedirects = 0;
+    private const int MaxRedirects = 20;
     private string redirectLocation = "";
     private string user = "";
     private string password = "";
@@ -403,15 +404,17 @@ namespace nsoftware.core
           request.a("Connection: close" + ibp41d4.hz);
         }
       }
-      if (cookies.c() > 0)
+      string cookieHeader = "";
+      for (int index = 0; index < cookies.c(); index++)
       {
-        request.a("Cookie: ").a(l(0).ToString());
-        int count = cookies.c();
-        for (int index = 1; index < count; index++)
+        if (l(index).Matches(urlServer, urlPath))
         {
-          request.a("; ").a(l(index).ToString());
+          cookieHeader += (cookieHeader.Length > 0 ? "; " : "") + l(index).ToString();
         }
-        request.a(ibp41d4.hz);
+      }
+      if (cookieHeader.Length > 0)
+      {
+        request.a("Cookie: " + cookieHeader + ibp41d4.hz);
       }
       bool hasBody = (postData != null && postData.Length > 0) || nw != null || currentAction == ActionPost || currentAction == ActionPut;
       if (hasBody)
@@ -941,6 +944,10 @@ namespace nsoftware.core
               ibp41f cookie = ibp41f.a(value);
               if (cookie != null)
               {
+                if (cookie.f().Length == 0)
+                {
+                  cookie = new ibp41f(cookie.e(), cookie.a(), cookie.b(), urlServer, cookie.c(), cookie.d());
+                }
                 b(cookie);
               }
             }
@@ -1365,6 +1372,7 @@ namespace nsoftware.core
       try
       {
         bool wasConnected = co();
+        int redirects = 0;
         while (true)
         {
           ai();
@@ -1429,8 +1437,9 @@ namespace nsoftware.core
             {
               case 151:
               case 32000:
-                if (tryRedirect())
+                if (redirects < MaxRedirects && tryRedirect())
                 {
+                  redirects++;
                   authAttempts = 0;
                   continue;
                 }
