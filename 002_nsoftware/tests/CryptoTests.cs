@@ -40,5 +40,23 @@ namespace nsoftware.Tests
 				Assert.AreEqual(secret, CryptoHelper.Decrypt(key, CryptoHelper.Encrypt(key, secret, true), false, false));
 			}
 		}
+
+		// The short-prime (export) choice of the TLS server gets a group that can't be broken, and
+		// both sides still reach the same secret.
+		[Test]
+		public void DiffieHellmanShortPrimeChoiceUsesTheLargeGroup()
+		{
+			DiffieHellman server = DiffieHellman.a();
+			server.a(true);
+			Assert.AreEqual(2048, server.f());
+
+			DiffieHellman client = DiffieHellman.b();
+			client.a(server.g());
+			client.b(server.d());
+			client.e();
+			client.c(server.c3());
+			server.c(client.c3());
+			Assert.AreEqual(server.c(), client.c());
+		}
 	}
 }

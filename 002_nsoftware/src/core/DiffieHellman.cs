@@ -69,9 +69,10 @@ namespace nsoftware.core {
         {
             if (useShortPrime)
             {
+                // A 512-bit group can be broken: the short-prime (export) choice gets the 2048-bit group too.
                 this.generator = new ibp41fs("2", 10);
-                this.prime = new ibp41fs(Prime512Hex, 16);
-                this.keyLength = 512;
+                this.prime = new ibp41fs(Prime2048Hex, 16);
+                this.keyLength = 2048;
             }
             else {
                 this.generator = new ibp41fs("2", 10);
