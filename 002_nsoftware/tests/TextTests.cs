@@ -33,5 +33,19 @@ namespace nsoftware.Tests
 			Assert.AreEqual(new byte[] { 1, 2, 3, 4 }, buffer);
 			Assert.AreEqual(0x04030201L, TextUtil.ReadLongLittleEndian(buffer, 0, 4));
 		}
+
+		// A path step [@name] selects the element that has the attribute, whatever its value.
+		[Test]
+		public void XmlPathAttributePredicateTestsPresence()
+		{
+			XmlParser parser = new XmlParser(null, new object());
+			parser.d(true);
+			parser.q("<r><e>first</e><e id=\"7\">second</e></r>");
+			parser.j("/r/e[@id]");
+			Assert.AreEqual("second", parser.t());
+			parser.j("/r/e[@id=7]");
+			Assert.AreEqual("second", parser.t());
+			Assert.Throws<LibraryException>(() => parser.j("/r/e[@name]"));
+		}
 	}
 }

@@ -189,6 +189,7 @@ namespace nsoftware.core
 						else 
 						{
 							attributeName = TextUtil.a(predicate, 1).Trim();
+							attributeValue = null;
 						}
 						if (!matchSelf) 
 						{
@@ -287,6 +288,7 @@ namespace nsoftware.core
 			return result;
 		}
 
+		// A null attributeValue asks only that the attribute is there.
 		public bool HasAttribute(string attributeName, string attributeValue)
 		{
 			string prefix = "";
@@ -303,7 +305,7 @@ namespace nsoftware.core
 				{
 					continue;
 				}
-				if (attribute.GetName().Equals(attributeName) && attribute.GetValue().Equals(attributeValue)) 
+				if (attribute.GetName().Equals(attributeName) && (attributeValue == null || attribute.GetValue().Equals(attributeValue))) 
 				{
 					return true;
 				}
