@@ -864,6 +864,10 @@ namespace nsoftware.core
 		}
 		public void dk(System.IntPtr context)
 		{
+			if (context == certContext)
+			{
+				return;
+			}
 			if (certContext != System.IntPtr.Zero)
 			{
 				nsoftware.Sys.Internal.Public.ibp41i.a(certContext);
@@ -928,7 +932,7 @@ namespace nsoftware.core
 					throw new ibp41li(nsoftware.Sys.Internal.Public.ibp41v.a(), "Can't add certificate to store.");
 				}
 				nsoftware.Sys.Internal.Public.ibp41h exportBlob = pfxBlob.a();
-				success = nsoftware.Sys.Internal.Public.ibp41i.a(memoryStore, exportBlob, "-", 4);
+				success = nsoftware.Sys.Internal.Public.ibp41i.a(memoryStore, ref exportBlob, "-", 4);
 				if (!success)
 				{
 					throw new ibp41li(nsoftware.Sys.Internal.Public.ibp41v.a(), "Can't export certificate.");

@@ -163,9 +163,12 @@ namespace nsoftware.Sys.Internal.Public
 			return ibp41d.CryptAcquireCertificatePrivateKey((ibp41x*)(void*)context, flags, null, ref provider, ref keySpec, ref callerFree);
 		}
 
-		public static unsafe bool ExportCertStore(nint store, ibp41h blob, string password, uint flags)
+		public static unsafe bool ExportCertStore(nint store, ref ibp41h blob, string password, uint flags)
 		{
-			return ibp41d.PFXExportCertStore(store, &blob, password, flags);
+			fixed (ibp41h* data = &blob)
+			{
+				return ibp41d.PFXExportCertStore(store, data, password, flags);
+			}
 		}
 	}
 }

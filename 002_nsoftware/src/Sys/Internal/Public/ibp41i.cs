@@ -53,9 +53,9 @@ namespace nsoftware.Sys.Internal.Public
 			return AddCertificateContextToStore(store, context, disposition);
 		}
 
-		internal static bool a(IntPtr store, ibp41h blob, string password, int flags)
+		internal static bool a(IntPtr store, ref ibp41h blob, string password, int flags)
 		{
-			return ExportCertStore(store, blob, password, (uint)flags);
+			return ExportCertStore(store, ref blob, password, (uint)flags);
 		}
 
 		internal static int a(IntPtr context)
