@@ -52,7 +52,7 @@ internal class DateUtil {
 				RegistryKey rk = Registry.LocalMachine.OpenSubKey("SYSTEM\\CurrentControlSet\\Control\\TimeZoneInformation");
 				if (rk != null) {
 					bool b = ((int)rk.GetValue("DisableAutoDaylightTimeSet", 0) == 1);
-					if (!b) {
+					if (!b && dt.Kind != DateTimeKind.Local) {
 						TimeZone tz = TimeZone.CurrentTimeZone;
 						if (tz.IsDaylightSavingTime(dt) && !tz.IsDaylightSavingTime(DateTime.Now)) dt = dt.AddHours(-1);
 						else if (!(tz.IsDaylightSavingTime(dt)) && tz.IsDaylightSavingTime(DateTime.Now)) dt = dt.AddHours(1);

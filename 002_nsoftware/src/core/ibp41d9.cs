@@ -186,8 +186,8 @@ namespace nsoftware.core {
 		}
 
 		internal String l() {
+			output = new StringWriter();
 			if (ibp41d4.q) {
-				output = new StringWriter();
 				bool ok = nsoftware.Sys.Internal.Public.ibp41i.a(131072, System.IntPtr.Zero, System.IntPtr.Zero, storeCallback);
 				if (!ok) {
 					dh();
