@@ -146,7 +146,7 @@ Friend Class ProgramRun
             If program.HasExited Then Exit For
             Thread.Sleep(200)
         Next
-        Throw New AssertionException("No window " & name)
+        Throw New AssertionException("No window " & name & If(program.HasExited, " (the program closed: " & Errors.ToString() & ")", ""))
     End Function
 
     ''' <summary>Clicks the button with this text (with its ampersand), then lets the form work.</summary>
